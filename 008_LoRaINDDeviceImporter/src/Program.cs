@@ -1,0 +1,20 @@
+using System;
+using System.Windows.Forms;
+
+namespace LoRa_IND_DeviceImporter
+{
+    static class Program
+    {
+        /// <summary>
+        /// The main entry point for the application.
+        /// </summary>
+        [STAThread]
+        static void Main()
+        {
+            Application.EnableVisualStyles();
+            Application.SetCompatibleTextRenderingDefault(false);
+            Application.Run(new frmLoRaDeviceImporter());
+        }
+    }
+    
+}

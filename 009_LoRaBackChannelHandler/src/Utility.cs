@@ -1,0 +1,6 @@
+namespace LoRaBackChannelHandler
+{
+    public class Utility
+    {
+    }
+}
