@@ -130,6 +130,7 @@ namespace UpdateConfig {
               sb.Append (Environment.NewLine);
               sb.Append (changeValue (lines[i], "18").Replace ("centerY6", "brightCountThreshold"));
               sb.Append (Environment.NewLine);
+              replacedResize = false;
               continue;
             }
 

@@ -1,0 +1,28 @@
+#!/usr/bin/env bash
+# Installs what a fresh machine lacks, builds every part and runs every test.
+# ./test.sh            all parts
+# ./test.sh 014 011    only the tests of the parts named
+set -e
+cd "$(dirname "$0")"
+scripts/install.sh
+export MONO_REGISTRY_PATH=/tmp/lora-suite-test/registry
+rm -rf /tmp/lora-suite-test
+. scripts/env.sh
+dotnet build LoRaSensorSuite.sln
+if [ -x stubs/sqlserver/start.sh ]; then
+  stubs/sqlserver/start.sh
+  trap 'stubs/sqlserver/stop.sh' EXIT
+fi
+fail=0; passed=0; failed=0
+for proj in */tests/*.Tests.*proj; do
+  part=${proj%%_*}
+  if [ $# -gt 0 ] && [[ " $* " != *" $part "* ]]; then continue; fi
+  out=$(mktemp)
+  xvfb-run -a dotnet test "$proj" --no-build 2>&1 | tee "$out" || fail=1
+  line=$(grep -E "^(Passed|Failed)!" "$out" | tail -1)
+  passed=$((passed + $(echo "$line" | sed -E 's/.*Passed: *([0-9]+).*/\1/;t;s/.*/0/')))
+  failed=$((failed + $(echo "$line" | sed -E 's/.*Failed: *([0-9]+),.*/\1/;t;s/.*/0/')))
+  [ -n "$line" ] || fail=1
+done
+echo "$passed passed, $failed failed"
+exit $fail
