@@ -540,7 +540,7 @@ Public Class AlarmProcessorClass
                             If .Excursion_Counter(_nodeID) = 0 Then
                                 .Excursion_Time(_nodeID) = _timestamp 'TimeOfDay with Hr&Min
                             End If
-                            S = _timestamp - .Excursion_Time(_nodeID)
+                            S = CDate(_timestamp) - .Excursion_Time(_nodeID)
                         End If
                         .Excursion_Counter(_nodeID) = .Excursion_Counter(_nodeID) + 1
                         _logData.Log(".Excursion_Counter(NodeID)=" & .Excursion_Counter(_nodeID), MODULE_NAME, TextLogger.clsLog._logLevelType.flow)

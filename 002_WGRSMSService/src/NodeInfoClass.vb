@@ -36,6 +36,7 @@ Public Class NodeInfoClass
         Public Excursion_Limit As Integer
         Public Excursion_Counter As Integer
         Public Excursion_Counter_Second As Integer
+        Public Excursion_Time As DateTime
         Public DeviceID As Long
         Public NodeDetail As String
         Public TSCounter As DateTime
@@ -319,6 +320,20 @@ Public Class NodeInfoClass
         Set(ByVal value As Integer)
             Dim ns As NodeStructure = NodeList(NodeID)
             ns.Excursion_Counter_Second = value
+            NodeList(NodeID) = ns
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Time of the first excursion of the current run of excursions (in memory only).
+    ''' </summary>
+    Public Property Excursion_Time(ByVal NodeID As Integer) As DateTime
+        Get
+            Return NodeList(NodeID).Excursion_Time
+        End Get
+        Set(ByVal value As DateTime)
+            Dim ns As NodeStructure = NodeList(NodeID)
+            ns.Excursion_Time = value
             NodeList(NodeID) = ns
         End Set
     End Property

@@ -144,6 +144,15 @@ Public Class SiteSettingsClass
         End Get
     End Property
 
+    ''' <summary>
+    ''' Phone number of recipient index (0 to NumSMSRecipients - 1).
+    ''' </summary>
+    Public ReadOnly Property SMSRecipients(ByVal index As Integer) As String
+        Get
+            Return Me.PhonenumRead(index)
+        End Get
+    End Property
+
     Private Sub Initialize()
 
         _logData.Log("Enter Initialize()", MODULE_NAME, clsLog._logLevelType.LogLevelDebug)

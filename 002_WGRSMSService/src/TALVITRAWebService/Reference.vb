@@ -782,12 +782,12 @@ Namespace TALVITRAWebService
         End Sub
         
         '''<remarks/>
-        Public ReadOnly Property Result() As WGRSMSService.TALVITRAWebService.FileInformation()
+        Public ReadOnly Property Result() As Global.WGRSMSService.TALVITRAWebService.FileInformation()
             Get
                 Me.RaiseExceptionIfNecessary
                 ' The array can be Nothing, and its entries can be Nothing, so check both before
                 ' iterating.
-                Return CType(Me.results(0),WGRSMSService.TALVITRAWebService.FileInformation())
+                Return CType(Me.results(0),Global.WGRSMSService.TALVITRAWebService.FileInformation())
             End Get
         End Property
     End Class
