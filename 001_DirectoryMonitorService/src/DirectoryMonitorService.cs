@@ -515,7 +515,7 @@ namespace DirectoryMonitorService
             var destRect = new Rectangle(0, 0, width, height);
             var destImage = new Bitmap(width, height);
 
-            destImage.SetResolution(image.HorizontalResolution, image.VerticalResolution);
+            if (image.HorizontalResolution > 0) destImage.SetResolution(image.HorizontalResolution, image.VerticalResolution); // new bitmaps have 0 dpi on Mono (libgdiplus)
 
             using (var graphics = Graphics.FromImage(destImage))
             {
