@@ -124,11 +124,6 @@ Partial Public Class NodeDetails
     Protected WithEvents Panel7 As Global.System.Web.UI.WebControls.Panel
     Protected WithEvents form1 As Global.System.Web.UI.HtmlControls.HtmlForm
 
-    ''' <summary>
-    ''' This is another fixed absolute path on the server's disk, with the same access and location
-    ''' rules as the list file above.
-    ''' </summary>
-    Const OPC_TAGINFO_FILE As String = "c:\\WGRlog\\FabrikamOPCTagInfo.csv"
 
 
 End Class
