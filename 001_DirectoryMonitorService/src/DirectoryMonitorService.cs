@@ -896,7 +896,7 @@ namespace DirectoryMonitorService
                 if (duplicateFragments[i] > 1)
                 {
                     logger.Trace("CheckAllFragmentsReceived - Duplicates of fragment number :" + i.ToString());
-                    string duplicateSearchString = nodeIDstr +"_"+ imageTypeStr + "_" + imageNumberStr + "_" + fragmentNumberStr  +"*.*";
+                    string duplicateSearchString = nodeIDstr +"_"+ (i == 0 ? "00" : "01") + "_" + imageNumberStr + "_" + i.ToString("D2")  +"*.*";
                     string[] duplicatedImageFiles = Directory.GetFiles(incomingPath, duplicateSearchString);
 
                     logger.Trace("length: " + duplicatedImageFiles.Length);
