@@ -184,7 +184,7 @@ namespace LoRaDataCollector
                     break;
                 case MessageFormat.TALVITRAReport:
                 case MessageFormat.TALVITRAReport_Humidity:
-                    if (baseMessage.Version < 25)
+                    if (baseMessage.Version < 25 || !(baseMessage is ExtendedReportMessage)) // an ENG report (Version 30) is a ReportMessage
                         OnReportMessageReceived(baseMessage as ReportMessage);
                     else
                         OnExtendedReportMessageReceived(baseMessage as ExtendedReportMessage);
@@ -357,7 +357,8 @@ namespace LoRaDataCollector
                 m_Socket = new Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp);
 
                 const int SIO_UDP_CONNRESET = -1744830452; //IOC_IN | IOC_VENDOR | 12
-                m_Socket.IOControl(SIO_UDP_CONNRESET, new byte[] { System.Convert.ToByte(false) }, null);
+                if (Environment.OSVersion.Platform == PlatformID.Win32NT) // SIO_UDP_CONNRESET is Windows only; Mono throws
+                    m_Socket.IOControl(SIO_UDP_CONNRESET, new byte[] { System.Convert.ToByte(false) }, null);
 
                 IPEndPoint ipEndPoint = new IPEndPoint(IPAddress.Any, m_PortNumber);
 
