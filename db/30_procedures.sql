@@ -3,9 +3,9 @@
 -- Stores one reading of node NodeID+DataChannel: Readings, Diagnostic when AddDiagnostic, NodeStatus when
 -- BatteryStatus is given, and the device's WTRReadings row for a multi-channel node; Inserted = false
 -- when the node is unknown. Parameters are used as $n because their names are also column names.
-CREATE FUNCTION sp_InsertDataExtended("timestamp" timestamp, NodeID int, Data real, DataChannel smallint,
-  BatteryStatus smallint, Health1 smallint, Error1 smallint, Error2 smallint, Error3 smallint,
-  AddDiagnostic boolean, Sequence smallint, RSSI smallint, RXPercent smallint,
+CREATE FUNCTION sp_InsertDataExtended("timestamp" timestamp, NodeID int, Data double precision, DataChannel int,
+  BatteryStatus int, Health1 int, Error1 int, Error2 int, Error3 int,
+  AddDiagnostic boolean, Sequence int, RSSI int, RXPercent int,
   INOUT Inserted boolean DEFAULT NULL, OUT return_value int) LANGUAGE plpgsql AS $$
 #variable_conflict use_column
 DECLARE n int := $2 + coalesce($4, 0); dev bigint; det varchar;
@@ -27,30 +27,30 @@ BEGIN
   Inserted := true;
 END $$;
 
-CREATE FUNCTION sp_InsertData("timestamp" timestamp, NodeID int, Data real, DataChannel smallint,
-  AddDiagnostic boolean, Sequence smallint, RSSI smallint, RXPercent smallint,
+CREATE FUNCTION sp_InsertData("timestamp" timestamp, NodeID int, Data double precision, DataChannel int,
+  AddDiagnostic boolean, Sequence int, RSSI int, RXPercent int,
   INOUT Inserted boolean DEFAULT NULL, OUT return_value int) LANGUAGE sql AS $$
 SELECT * FROM sp_InsertDataExtended($1, $2, $3, $4, NULL, NULL, NULL, NULL, NULL, $5, $6, $7, $8) $$;
 
-CREATE FUNCTION sp_InsertTALVITRAData("timestamp" timestamp, NodeID int, Data real,
-  AddDiagnostic boolean, Sequence smallint, RSSI smallint, RXPercent smallint,
+CREATE FUNCTION sp_InsertTALVITRAData("timestamp" timestamp, NodeID int, Data double precision,
+  AddDiagnostic boolean, Sequence int, RSSI int, RXPercent int,
   INOUT Inserted boolean DEFAULT NULL, OUT return_value int) LANGUAGE sql AS $$
 SELECT * FROM sp_InsertDataExtended($1, $2, $3, NULL, NULL, NULL, NULL, NULL, NULL, $4, $5, $6, $7) $$;
 
-CREATE FUNCTION sp_InsertTALVITRAData_ENG("timestamp" timestamp, NodeID int, Data real,
-  AddDiagnostic boolean, Sequence smallint, RSSI smallint, RXPercent smallint, UnitStr varchar,
+CREATE FUNCTION sp_InsertTALVITRAData_ENG("timestamp" timestamp, NodeID int, Data double precision,
+  AddDiagnostic boolean, Sequence int, RSSI int, RXPercent int, UnitStr varchar,
   INOUT Inserted boolean DEFAULT NULL, OUT return_value int) LANGUAGE sql AS $$
 SELECT * FROM sp_InsertDataExtended($1, $2, $3, NULL, NULL, NULL, NULL, NULL, NULL, $4, $5, $6, $7) $$;
 
-CREATE FUNCTION sp_InsertTALVITRADataExtended("timestamp" timestamp, NodeID int, Data real,
-  BatteryStatus smallint, Health1 smallint, Error1 smallint, Error2 smallint, Error3 smallint,
-  AddDiagnostic boolean, Sequence smallint, RSSI smallint, RXPercent smallint,
+CREATE FUNCTION sp_InsertTALVITRADataExtended("timestamp" timestamp, NodeID int, Data double precision,
+  BatteryStatus int, Health1 int, Error1 int, Error2 int, Error3 int,
+  AddDiagnostic boolean, Sequence int, RSSI int, RXPercent int,
   INOUT Inserted boolean DEFAULT NULL, OUT return_value int) LANGUAGE sql AS $$
 SELECT * FROM sp_InsertDataExtended($1, $2, $3, NULL, $4, $5, $6, $7, $8, $9, $10, $11, $12) $$;
 
-CREATE FUNCTION sp_InsertTALVITRADataExtended_ENG("timestamp" timestamp, NodeID int, Data real,
-  BatteryStatus smallint, Health1 smallint, Error1 smallint, Error2 smallint, Error3 smallint,
-  AddDiagnostic boolean, Sequence smallint, RSSI smallint, RXPercent smallint, UnitStr varchar,
+CREATE FUNCTION sp_InsertTALVITRADataExtended_ENG("timestamp" timestamp, NodeID int, Data double precision,
+  BatteryStatus int, Health1 int, Error1 int, Error2 int, Error3 int,
+  AddDiagnostic boolean, Sequence int, RSSI int, RXPercent int, UnitStr varchar,
   INOUT Inserted boolean DEFAULT NULL, OUT return_value int) LANGUAGE sql AS $$
 SELECT * FROM sp_InsertDataExtended($1, $2, $3, NULL, $4, $5, $6, $7, $8, $9, $10, $11, $12) $$;
 
@@ -84,12 +84,12 @@ ORDER BY n.NodeID $$;
 
 -- creates or updates a steam trap monitor: its alarm profile, DeviceInfo row and the NodeSettings rows
 -- of its inlet, outlet and cold junction channels (NodeIDs DeviceID..DeviceID+2)
-CREATE FUNCTION sp_WSTM_SetDeviceCfg(DeviceID int, Name varchar, SampleRateSec real, TempUnit varchar,
+CREATE FUNCTION sp_WSTM_SetDeviceCfg(DeviceID int, Name varchar, SampleRateSec double precision, TempUnit varchar,
   NodeDetail varchar, NodeConfigDetail1 varchar, NodeConfigDetail2 varchar, NodeConfigDetail3 varchar,
   "precision" int, DeviceType varchar, DeviceDetail varchar, Location varchar, ModelNumber varchar,
-  AppName varchar, TypeName varchar, MfrName varchar, SizeStr varchar, Pressure numeric, PUnitName varchar,
-  ProfileID int, ProfileName varchar, AlarmEnabled boolean, ExcursionLimit int, InletMinGoodTemp numeric,
-  InletMaxOSTemp numeric, OutletMaxLeakingTemp numeric, OutletMaxGoodTemp numeric, OutletMaxOSTemp numeric,
+  AppName varchar, TypeName varchar, MfrName varchar, SizeStr varchar, Pressure double precision, PUnitName varchar,
+  ProfileID int, ProfileName varchar, AlarmEnabled boolean, ExcursionLimit int, InletMinGoodTemp double precision,
+  InletMaxOSTemp double precision, OutletMaxLeakingTemp double precision, OutletMaxGoodTemp double precision, OutletMaxOSTemp double precision,
   newDeviceFlag boolean, newProfileFlag boolean, OUT return_value int) LANGUAGE plpgsql AS $$
 #variable_conflict use_column
 DECLARE prof int := coalesce($20, (SELECT coalesce(max(AlarmProfileID), 0) + 1 FROM AlarmProfiles));
