@@ -22,7 +22,7 @@ using System.IO;
 
 namespace PelvaRen.Controllers
 {
-	public class TALVITRALoRaNodeDataController : ApiController
+	public partial class TALVITRALoRaNodeDataController : ApiController
 	{
 		private TALVITRADataContext db = new TALVITRADataContext();
 

@@ -12,6 +12,7 @@ namespace PelvaRen.Controllers
     {
 
         [ResponseType(typeof(TALVITRALoRaNodeDataDto))]
+        [NonAction]
         public async System.Threading.Tasks.Task<IHttpActionResult> GetTALVITRALoRaNodeData(DateTime startDateTime, DateTime endDateTime, int group_id, int node_id)
         {
             int part_id = group_id << 8 | node_id;

@@ -398,6 +398,8 @@ namespace PelvaRen.Dtos
 
         public int? BatteryStatus { get; set; }
 
+        public short? Status { get; set; }
+
         [MaxLength(8)]
         [IgnoreDataMember]
         public byte[] Errors

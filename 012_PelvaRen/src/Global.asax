@@ -1,0 +1,1 @@
+<%@ Application Inherits="PelvaRen.WebApiApplication" Language="C#" %>
