@@ -3,7 +3,7 @@ CREATE VIEW Readings_EngValue AS
 SELECT r.Timestamp, r.NodeID, r.Data AS Reading, n.Units,
   CASE WHEN r.Data > n.UCL THEN 'TRUE' ELSE '' END AS "above ucl",
   CASE WHEN r.Data < n.LCL THEN 'TRUE' ELSE '' END AS "below lcl",
-  n.Description, n.LCL, n.UCL, n.NodeDetail, nd.Part_ID, iv.Intsid
+  n.Description, n.LCL, n.UCL, n.NodeDetail, coalesce(nd.Part_ID, 0) AS Part_ID, iv.Intsid
 FROM Readings r
 JOIN NodeSettings n ON n.NodeID = r.NodeID
 LEFT JOIN Nodes nd ON nd.Node_ID = r.NodeID
