@@ -6,7 +6,7 @@ namespace PelvaRen.Dtos
     {
         public DateTime TimeStamp { get; set; }
         public int NodeID { get; set; }
-        public double? Reading { get; set; }
+        public float? Reading { get; set; }
         public byte? Sequence { get; set; }
     }
 
@@ -30,7 +30,7 @@ namespace PelvaRen.Dtos
         public short? RSSI { get; set; }
         public byte[] Errors { get; set; }
         public string NodeName { get; set; }
-        public string Health { get; set; }
+        public int? Health { get; set; }
         public int LoRaNodeID { get; set; }
     }
 

@@ -39,7 +39,7 @@ namespace PelvaRen.Models
         public DateTime Timestamp { get; set; }
         [Key, Column(Order = 0), DatabaseGenerated(DatabaseGeneratedOption.None)]
         public int NodeID { get; set; }
-        public double? Reading { get; set; }
+        public float? Reading { get; set; }
         public string Units { get; set; }
         [Column("Above UCL")]
         public string Above_UCL { get; set; }
@@ -48,7 +48,7 @@ namespace PelvaRen.Models
         public string Description { get; set; }
         public string NodeDetail { get; set; }
         public int Part_ID { get; set; }
-        public int Intsid { get; set; }
+        public int? Intsid { get; set; }
     }
 
     public class Diagnostic
@@ -107,7 +107,7 @@ namespace PelvaRen.Models
     {
         [Key, DatabaseGenerated(DatabaseGeneratedOption.None)]
         public int NodeID { get; set; }
-        public string Status { get; set; }
+        public int? Status { get; set; }
     }
 
     public class Intsvalid
