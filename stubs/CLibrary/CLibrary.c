@@ -1,8 +1,8 @@
 /* Stand-in for the native digit classifier CLibrary.dll of DirectoryMonitorService (001).
    Adding99(x): start-up library check. digitAnalysis(modelFolder, imageFile): compares the P5 PGM
    imageFile with one template per digit (modelFolder + "<d>.pgm", P2 or P5, scaled to the image's size)
-   and returns a pointer to 10 float confidences (digits 0-9, summing to 1): a softmax of the
-   correlation between the image and each template. */
+   and returns a pointer to 10 float confidences (digits 0-9, summing to 1): a softmax of each template's
+   best correlation with the image over vertical shifts of up to half a digit (a wheel between two digits). */
 #include <math.h>
 #include <stdio.h>
 #include <stdlib.h>
@@ -40,14 +40,15 @@ static unsigned char *read_pgm(const char *path, int *w, int *h)
     return pix;
 }
 
-/* Pearson correlation of the image with the template scaled (nearest neighbour) to the image's size. */
-static double correlate(const unsigned char *img, int w, int h, const unsigned char *tpl, int tw, int th)
+/* Pearson correlation of the image with the template scaled (nearest neighbour) to the image's size and
+   moved down by shift rows (rows moved in from outside are 0): a wheel caught between two digits. */
+static double correlate(const unsigned char *img, int w, int h, const unsigned char *tpl, int tw, int th, int shift)
 {
     double sa = 0, sb = 0, saa = 0, sbb = 0, sab = 0, n = (double)w * h, cov, va, vb;
     int x, y;
     for (y = 0; y < h; y++)
         for (x = 0; x < w; x++) {
-            double a = img[y * w + x], b = tpl[(y * th / h) * tw + x * tw / w];
+            double a = img[y * w + x], b = y - shift < 0 || y - shift >= h ? 0 : tpl[((y - shift) * th / h) * tw + x * tw / w];
             sa += a; sb += b; saa += a * a; sbb += b * b; sab += a * b;
         }
     cov = sab - sa * sb / n; va = saa - sa * sa / n; vb = sbb - sb * sb / n;
@@ -62,11 +63,16 @@ float *digitAnalysis(const char *modelFolder, const char *imageFile)
     unsigned char *img = read_pgm(imageFile, &w, &h);
     for (d = 0; d < 10; d++) {
         char path[4096];
-        int tw, th;
+        int tw, th, shift;
+        double best = -1;
         unsigned char *tpl;
         snprintf(path, sizeof path, "%s%d.pgm", modelFolder, d);
         tpl = img ? read_pgm(path, &tw, &th) : NULL;
-        score[d] = tpl ? exp(10.0 * correlate(img, w, h, tpl, tw, th)) : 0;
+        for (shift = -h / 2; tpl && shift <= h / 2; shift++) {
+            double r = correlate(img, w, h, tpl, tw, th, shift);
+            if (r > best) best = r;
+        }
+        score[d] = tpl ? exp(5.0 * best) : 0;
         sum += score[d];
         free(tpl);
     }

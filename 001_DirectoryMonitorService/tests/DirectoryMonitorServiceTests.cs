@@ -1,0 +1,195 @@
+using System;
+using System.Data.SqlClient;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using Xunit;
+using Service = DirectoryMonitorService.DirectoryMonitorService;
+
+namespace DirectoryMonitorService.Tests
+{
+    // One class: the service runs in-process in one working folder (the config's folders are relative to it).
+    public class DirectoryMonitorServiceTests : IDisposable
+    {
+        const int Node = 1000; // configured in App.config: 6 digits 12x16, 1 decimal
+        const string Db = "Data Source=127.0.0.1,1433;Initial Catalog=TALVITRAData;User ID=sa;Password=sa";
+        static readonly string[] Font = {
+            "01110 10001 10011 10101 11001 10001 01110", "00100 01100 00100 00100 00100 00100 01110",
+            "01110 10001 00001 00010 00100 01000 11111", "11111 00010 00100 00010 00001 10001 01110",
+            "00010 00110 01010 10010 11111 00010 00010", "11111 10000 11110 00001 00001 10001 01110",
+            "00110 01000 10000 11110 10001 10001 01110", "11111 00001 00010 00100 01000 01000 01000",
+            "01110 10001 10001 01110 10001 10001 01110", "01110 10001 10001 01111 00001 00010 01100" };
+        static readonly Service service;
+        static int imageNumber;
+
+        static DirectoryMonitorServiceTests()
+        {
+            string work = Path.Combine(Path.GetTempPath(), "dms" + Guid.NewGuid().ToString("N"));
+            foreach (string d in new[] { "incoming", "assembled", "processed", "imageArchive", "digits", "rules" })
+                Directory.CreateDirectory(Path.Combine(work, d));
+            string bin = AppDomain.CurrentDomain.BaseDirectory;
+            Directory.CreateDirectory(Path.Combine(work, "model"));
+            foreach (string f in Directory.GetFiles(Path.Combine(bin, "model")))
+                File.Copy(f, Path.Combine(work, "model", Path.GetFileName(f)));
+            Environment.CurrentDirectory = work;
+            service = new Service();
+        }
+
+        // Odometer picture: one 12x16 cell per wheel; a wheel at 2.5 shows the lower half of 2 over the upper half of 3.
+        static byte[] Picture(params double[] wheels)
+        {
+            var px = new byte[16, 12 * wheels.Length];
+            for (int k = 0; k < wheels.Length; k++)
+                for (int y = 0; y < 16; y++)
+                {
+                    int s = (int)Math.Round(wheels[k] * 16) + y, row = s % 16;
+                    for (int x = 0; x < 12; x++)
+                        px[y, 12 * k + x] = (byte)(!double.IsNaN(wheels[k]) && row >= 1 && row <= 14 && x >= 1 && x <= 10
+                            && Font[s / 16 % 10].Split(' ')[(row - 1) / 2][(x - 1) / 2] == '1' ? 220 : 30);
+                }
+            return px.Cast<byte>().ToArray();
+        }
+
+        // Fragment files as 011 writes them: 190 bytes, then 198 per fragment; returns their names.
+        static string[] Fragments(string folder, int node, byte[] image, int width)
+        {
+            int number = Interlocked.Increment(ref imageNumber);
+            long ticks = DateTime.Now.Ticks;
+            var names = new System.Collections.Generic.List<string>();
+            for (int i = 0, at = 0; at < image.Length; at += i++ == 0 ? 190 : 198)
+            {
+                string name = $"{node}_{(i == 0 ? "00" : "01")}_{number}_{i:D2}_{width}_80_200_{image.Length}_{ticks + i}";
+                File.WriteAllBytes(Path.Combine("rules", "tmp"), image.Skip(at).Take(i == 0 ? 190 : 198).ToArray());
+                File.Move(Path.Combine("rules", "tmp"), Path.Combine(folder, name));
+                names.Add(name);
+            }
+            return names.ToArray();
+        }
+
+        static object Call(string method, params object[] args)
+        {
+            MethodInfo m = typeof(Service).GetMethod(method, BindingFlags.NonPublic | BindingFlags.Instance);
+            return m.Invoke(service, args);
+        }
+
+        static object Sql(string text, params object[] values)
+        {
+            using (var c = new SqlConnection(Db))
+            using (var cmd = new SqlCommand(text, c))
+            {
+                for (int i = 0; i < values.Length; i++) cmd.Parameters.AddWithValue("@p" + i, values[i]);
+                c.Open();
+                return cmd.ExecuteScalar();
+            }
+        }
+
+        static float WaitForReading(DateTime since)
+        {
+            for (int i = 0; i < 300; i++, Thread.Sleep(100))
+            {
+                object data = Sql("SELECT Data FROM Readings WHERE NodeID = @p0 AND Timestamp >= @p1", Node, since);
+                if (data != null) return Convert.ToSingle(data);
+            }
+            throw new TimeoutException("no reading row for node " + Node);
+        }
+
+        static bool started;
+
+        void StartService()
+        {
+            Sql("DELETE FROM NodeSettings WHERE NodeID = @p0", Node);
+            Sql("INSERT INTO NodeSettings (NodeID, Description, Units) VALUES (@p0, 'odometer test', 'm3')", Node);
+            if (!started) service.Start();
+            started = true;
+        }
+
+        public void Dispose()
+        {
+            if (!started) return;
+            foreach (string table in new[] { "Readings", "NodeStatus", "Diagnostic", "NodeSettings" })
+                Sql("DELETE FROM " + table + " WHERE NodeID = @p0", Node);
+        }
+
+        [Fact]
+        public void FragmentsBecomeReadingRowAndArchivedFiles()
+        {
+            StartService();
+            DateTime since = DateTime.Now.AddSeconds(-1);
+            string[] names = Fragments("incoming", Node, Picture(double.NaN, 0, 4, 5, 2, 7), 72);
+
+            Assert.Equal(452.7f, WaitForReading(since), 3);
+            Thread.Sleep(500);
+            Assert.All(names, n => Assert.True(File.Exists(Path.Combine("processed", n))));
+            Assert.Empty(Directory.GetFiles("incoming"));
+            Assert.True(File.Exists(Path.Combine("imageArchive", names.Last() + ".pgm")));
+            Assert.Equal(6, Directory.GetFiles("digits", names.Last() + "_?.pgm").Length);
+        }
+
+        [Fact]
+        public void WheelsBetweenDigitsRollOverIntoTheNextDigit()
+        {
+            StartService();
+            DateTime since = DateTime.Now.AddSeconds(-1);
+            Fragments("incoming", Node, Picture(double.NaN, 0, 0, 1, 2.5, 9.5), 72); // 012.9 rolling to 013.0
+            Assert.Equal(13.0f, WaitForReading(since), 3);
+        }
+
+        [Fact]
+        public void FragmentCountDuplicatesAndUnknownNodes()
+        {
+            if (!Service.GlobalVariables.deviceList.Contains(Node)) Service.GlobalVariables.deviceList.Add(Node);
+            string folder = "rules/count/";
+            Directory.CreateDirectory(folder);
+            Directory.CreateDirectory("rules/archive");
+            string[] names = Fragments(folder, Node, new byte[1152], 72);
+            Func<string, object[]> check = name => new object[] { folder + name, folder, "rules/archive/", 0, 0 };
+
+            // 190 bytes + 5 x 198: six fragments; ready only once all six are in
+            File.Move(folder + names[5], "rules/" + names[5]);
+            Assert.Equal((false, 6), Call("CheckAllFragmentsReceived", check(names[4])));
+            File.Move("rules/" + names[5], folder + names[5]);
+            // a second copy of fragment 2 goes to the archive when any fragment comes in
+            File.Copy(folder + names[2], folder + names[2] + "1");
+            Assert.Equal((true, 6), Call("CheckAllFragmentsReceived", check(names[5])));
+            Assert.Single(Directory.GetFiles("rules/archive", names[2].Substring(0, 12) + "*"));
+            Assert.Equal(6, Directory.GetFiles(folder).Length);
+            // one fragment for 190 bytes, two for 191
+            Assert.Equal(1, ((ValueTuple<bool, int>)Call("CheckAllFragmentsReceived", check(names[0].Replace("_1152_", "_190_")))).Item2);
+            Assert.Equal(2, ((ValueTuple<bool, int>)Call("CheckAllFragmentsReceived", check(names[0].Replace("_1152_", "_191_")))).Item2);
+            // a node missing from the configuration is never assembled
+            string[] other = Fragments(folder, 1999, new byte[190], 72);
+            Assert.Equal((false, 1), Call("CheckAllFragmentsReceived", check(other[0])));
+        }
+
+        [Fact]
+        public void FragmentsReassembleToPgmOfRasterWidth()
+        {
+            string folder = "rules/assemble/";
+            Directory.CreateDirectory(folder);
+            Directory.CreateDirectory("rules/assembled");
+            byte[] image = Picture(1, 2, 3, 4, 5, 6);
+            string[] names = Fragments(folder, Node, image, 72);
+
+            var result = ((int, string, int, int, int, string, long))Call("ReconstructImage", folder + names[5], folder, "rules/assembled/", "rules/", 6, 0);
+
+            Assert.Equal((Node, 72, 16), (result.Item1, result.Item4, result.Item5));
+            byte[] pgm = File.ReadAllBytes("rules/assembled/" + result.Item6);
+            Assert.Equal("P5\n72 16\n255\n", new string(pgm.Take(pgm.Length - image.Length).Select(b => (char)b).ToArray()));
+            Assert.Equal(image, pgm.Skip(pgm.Length - image.Length));
+        }
+
+        [Fact]
+        public void BlankDigitsAreTold()
+        {
+            Func<double, int> check = wheel =>
+            {
+                string file = "digits/blank" + wheel + ".pgm";
+                File.WriteAllBytes(file, System.Text.Encoding.ASCII.GetBytes("P5\n12 16\n255\n").Concat(Picture(wheel)).ToArray());
+                return (((int, int, int))Call("BlankDigitCheck", Node, 0, file)).Item1;
+            };
+            Assert.Equal(0, check(double.NaN));
+            Assert.Equal(1, check(1));
+        }
+    }
+}
