@@ -52,7 +52,7 @@ namespace LoRa_IND_DeviceImporter
             AddColumn("DB Device ID", "NodeID", 90);
             AddColumn("Description", "Description", 200);
             AddColumn("Sample Rate (Sec.)", "SampleRateSec", 75);
-            AddColumn("Unit", "Unit", 75);
+            AddColumn("Unit", "Units", 75);
             AddColumn("Min Gauge", "MinValue", 75);
             AddColumn("Max Gauge", "MaxValue", 75);
             AddColumn("Min Alarm Trigger", "LCL", 75);
