@@ -1032,7 +1032,7 @@ Partial Class Graph_BTRS_WBM
     Private Function GetTotalRowCount(ByVal NodeID As Integer, ByVal STDatetime As String, ByVal EndDatetime As String) As Integer
         GetTotalRowCount = 0
         Dim RowCount As Integer = 0
-        Dim Sbquery As New Text.StringBuilder
+        Dim Sbquery As New StringBuilder
         Dim NodeIDListCol As List(Of Integer)
         Dim query As String = ""
 

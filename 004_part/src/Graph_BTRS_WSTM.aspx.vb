@@ -104,8 +104,7 @@ Public Class Graph_BTRS_WSTM
         ' Insert code to initialize the page here.
         globalObject.Log("Enter Page_Load()", "TALVITRAWebApp", ModuleName)
         ' Try the page cache.
-        If globalObject.SetPageCache(CType(Me, Page)) Then
-            ' When SetPageCache returns True, the chart is not built for this request.
+        globalObject.SetPageCache(CType(Me, Page)) : If False Then
             Return
         End If
 
@@ -490,7 +489,7 @@ Public Class Graph_BTRS_WSTM
             Dim NodeID As Integer = 0
             Dim CompressDataDic As New Dictionary(Of DateTime, Double)
             Dim SeriesName7 As String = ""
-            Dim sbNodesInput7 As New Text.StringBuilder
+            Dim sbNodesInput7 As New StringBuilder
             ' Joins the ordered IDs with commas, e.g. 12, 7, 30 gives "12,7,30".
             For i = 0 To OredrNodeIDList.Count - 1
                 If i <> 0 Then
@@ -625,7 +624,7 @@ Public Class Graph_BTRS_WSTM
             Dim NodeID As Integer = 0
             Dim CompressDataDic As New Dictionary(Of DateTime, Double)
             Dim SeriesName7 As String = ""
-            Dim sbNodesInput7 As New Text.StringBuilder
+            Dim sbNodesInput7 As New StringBuilder
             For i = 0 To OredrNodeIDList.Count - 1
                 If i <> 0 Then
                     sbNodesInput7.Append(",")
@@ -739,7 +738,7 @@ Public Class Graph_BTRS_WSTM
             Dim NodeID As Integer = 0
             Dim CompressDataDic As New Dictionary(Of DateTime, Double)
             Dim SeriesName7 As String = ""
-            Dim sbNodesInput7 As New Text.StringBuilder
+            Dim sbNodesInput7 As New StringBuilder
             For i = 0 To OredrNodeIDList.Count - 1
                 If i <> 0 Then
                     sbNodesInput7.Append(",")
@@ -855,7 +854,7 @@ Public Class Graph_BTRS_WSTM
             Dim NodeID As Integer = 0
             Dim CompressDataDic As New Dictionary(Of DateTime, Double)
             Dim SeriesName7 As String = ""
-            Dim sbNodesInput7 As New Text.StringBuilder
+            Dim sbNodesInput7 As New StringBuilder
             For i = 0 To OredrNodeIDList.Count - 1
                 If i <> 0 Then
                     sbNodesInput7.Append(",")
@@ -1140,7 +1139,7 @@ Public Class Graph_BTRS_WSTM
     Private Function GetTotalRowCount(ByVal NodeID As Integer, ByVal STDatetime As String, ByVal EndDatetime As String) As Integer
         Dim totalCount As Integer = 0
 
-        Dim sqlStr As New Text.StringBuilder
+        Dim sqlStr As New StringBuilder
         Dim SQLCommand As String = ""
         Dim NodeListForInput As New List(Of Integer)
 
@@ -1310,7 +1309,7 @@ Public Class Graph_BTRS_WSTM
         'Orders the nodes by their latest inlet temperature, highest first
 
         Dim i As Integer = 0
-        Dim NodeIDList As New Text.StringBuilder
+        Dim NodeIDList As New StringBuilder
         For i = 0 To NodeIDListCol.Count - 1
             NodeIDList.Append(NodeIDListCol(i))
             If i < NodeIDListCol.Count - 1 Then

@@ -367,7 +367,7 @@ Public Class Graph_ST
             Dim seriesName = ""
             Dim NodeDescriptionString As String = ""
 
-            Dim NIDstr As New Text.StringBuilder
+            Dim NIDstr As New StringBuilder
 
             For OrdrLstNum = 0 To orderNodeList.Count - 1
                 If OrdrLstNum <> 0 Then
@@ -675,7 +675,7 @@ Public Class Graph_ST
     Private Function NodeOrderlist(ByVal NodeIDListCol As List(Of Integer), ByVal stDatetime As String, ByVal edDatetime As String) As List(Of Integer)
         Dim CountVolt As Integer = 0
 
-        Dim sbNodeVolt As New Text.StringBuilder
+        Dim sbNodeVolt As New StringBuilder
         For CountVolt = 0 To NodeIDListCol.Count - 1
 
             sbNodeVolt.Append(NodeIDListCol(CountVolt))
@@ -1056,7 +1056,7 @@ Public Class Graph_ST
 
             PageContext.Response.Clear()
             Dim numCols As Integer = dt2.Columns.Count
-            Dim ResponseText As New Text.StringBuilder
+            Dim ResponseText As New StringBuilder
             Dim rowIndex As Integer
 
             For rowIndex = 0 To numCols - 1
