@@ -6,7 +6,8 @@ set -e
 dir=${LORA_COLLECTOR_DIR:-/tmp/lora-suite/LoRaDataCollectorService}
 lock="$dir/LoRaDataCollectorService.lock"
 if [ "$1" = stop ]; then
-  [ -s "$lock" ] && kill "$(cat "$lock")" 2>/dev/null && while kill -0 "$(cat "$lock")" 2>/dev/null; do sleep 0.2; done
+  pid=$(cat "$lock" 2>/dev/null || true)
+  [ -n "$pid" ] && kill "$pid" 2>/dev/null && while kill -0 "$pid" 2>/dev/null; do sleep 0.2; done
   rm -f "$lock"; exit 0
 fi
 bin="$SUITE_ROOT/011_LoRaDataCollectorService/src/bin/Debug/net48"

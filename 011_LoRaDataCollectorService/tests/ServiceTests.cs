@@ -180,4 +180,74 @@ public class ServiceTests
             Assert.Equal(ServiceFixture.Port, from.Port);
         }
     }
+
+    [Fact]
+    public void ReadingOfEachFormatIsStoredAndAnUnknownNodeIsLogged()
+    {
+        // node: reading the packet carries (legacy 0x12, 0x14, WTR 0x18/0x19 two channels, humidity 0x22/0x24, ENG, Modbus)
+        var expected = new Dictionary<int, float> {
+            { 11001, 1234 }, { 11002, 2345 }, { 11003, 100 }, { 11003 + 0x400000, 200 }, { 11004, 300 }, { 11004 + 0x400000, 400 },
+            { 11005, 74565 }, { 11006, 70000 }, { 11007, 12.5f },
+            { Utility.GetLoRaDBNodeID_NewScheme("0", "0", "1", "0", "0", "0"), 5 }, { Utility.GetLoRaDBNodeID_NewScheme("0", "0", "1", "0", "0", "1"), 6 } };
+        int[] nodes = expected.Keys.Concat(new[] { 11999 }).ToArray();
+        Cleanup(nodes);
+        foreach (int node in expected.Keys)
+            ServiceFixture.Sql("INSERT INTO NodeSettings (NodeID, Description, Units) VALUES (@p0, 'test 011', 'PSI')", node);
+        try
+        {
+            ServiceFixture.Send(new[] { "00120004D201C400002AF9", "0014000929015A14C400002AFA", "00180001006400C8C400002AFB",
+                "00190001012C01905A14C400002AFC", "002201234501C400002AFD", "0024011170015A14C400002AFE",
+                "030000FF002A014148000000C4", "11000000050006C400000001", "001200000101C400002EDF" }.Select(ServiceFixture.Hex).ToArray());
+
+            foreach (int node in nodes)
+                Assert.Equal(node == 11999 ? new float[0] : new[] { expected[node] },
+                    ServiceFixture.Rows("SELECT Data FROM Readings WHERE NodeID = @p0", node).Select(row => Convert.ToSingle(row[0])));
+            Assert.Contains("Node ID 11999:6/1/223/0/5/0 does not exist in the database.", ServiceFixture.Log());
+        }
+        finally
+        {
+            Cleanup(nodes);
+        }
+    }
+
+    [Fact]
+    public void FinishedImageIsAnsweredWithTheBackChannelReading()
+    {
+        Cleanup(11040);
+        ServiceFixture.Sql("INSERT INTO NodeSettings (NodeID, Description, Units, Precision, DeviceID, IPAddress, DEV_EUI) " +
+            "VALUES (11040, 'test 011', 'PSI', 2, 11041, '127.0.0.2', '0011223344556677')");
+        ServiceFixture.Sql("INSERT INTO Readings (Timestamp, NodeID, Data) VALUES (@p0, 11040, 123.45)", DateTime.Now.AddHours(1));
+        try
+        {
+            // the downlink goes to 127.0.0.2 at the collector's own port, which this machine can't bind twice: watch it raw
+            using (var raw = new Socket(AddressFamily.InterNetwork, SocketType.Raw, ProtocolType.Udp))
+            {
+                raw.Bind(new IPEndPoint(IPAddress.Parse("127.0.0.2"), 0));
+                raw.ReceiveTimeout = 5000;
+                ServiceFixture.Send(ServiceFixture.Image(11041, 70));
+                byte[] buffer = new byte[2048];
+                for (;;)
+                {
+                    int length = raw.Receive(buffer);
+                    int udp = (buffer[0] & 0xF) * 4;
+                    if ((buffer[udp + 2] << 8 | buffer[udp + 3]) != ServiceFixture.Port)
+                        continue;
+                    // 1 2 3 . 4 5 in BCD with the decimal position 3, unit 0 (PSI), then DEV_EUI
+                    Assert.Equal("123453000011223344556677", BitConverter.ToString(buffer, udp + 8, length - udp - 8).Replace("-", ""));
+                    break;
+                }
+            }
+        }
+        finally
+        {
+            Cleanup(11040);
+        }
+    }
+
+    static void Cleanup(params int[] nodes)
+    {
+        foreach (int node in nodes)
+            foreach (string table in new[] { "Readings", "Diagnostic", "NodeStatus", "WTRReadings", "NodeSettings" })
+                ServiceFixture.Sql("DELETE FROM " + table + " WHERE NodeID = @p0", node);
+    }
 }
