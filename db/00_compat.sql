@@ -1,0 +1,35 @@
+-- T-SQL functions and operators PostgreSQL lacks, for the SQL Server stand-in (stubs/sqlserver).
+-- Loaded first into talvitradata and talvitradata_arch. The stand-in's rewriter quotes the date part of
+-- DATEADD (DATEADD(second, -5, x) -> dateadd('second', -5, x)), turns ISNULL into COALESCE and CONVERT into CAST/to_char.
+CREATE FUNCTION getdate() RETURNS timestamp LANGUAGE sql VOLATILE AS $$ SELECT clock_timestamp()::timestamp(3) $$;
+CREATE FUNCTION getutcdate() RETURNS timestamp LANGUAGE sql VOLATILE AS $$ SELECT (clock_timestamp() AT TIME ZONE 'UTC')::timestamp(3) $$;
+CREATE FUNCTION dateadd(part text, n double precision, d timestamp) RETURNS timestamp LANGUAGE sql IMMUTABLE AS $$
+  SELECT d + trunc(n) * CASE lower(part)
+    WHEN 'year' THEN interval '1 year' WHEN 'yy' THEN interval '1 year' WHEN 'yyyy' THEN interval '1 year'
+    WHEN 'quarter' THEN interval '3 months' WHEN 'qq' THEN interval '3 months'
+    WHEN 'month' THEN interval '1 month' WHEN 'mm' THEN interval '1 month' WHEN 'm' THEN interval '1 month'
+    WHEN 'week' THEN interval '7 days' WHEN 'wk' THEN interval '7 days' WHEN 'ww' THEN interval '7 days'
+    WHEN 'hour' THEN interval '1 hour' WHEN 'hh' THEN interval '1 hour'
+    WHEN 'minute' THEN interval '1 minute' WHEN 'mi' THEN interval '1 minute' WHEN 'n' THEN interval '1 minute'
+    WHEN 'second' THEN interval '1 second' WHEN 'ss' THEN interval '1 second' WHEN 's' THEN interval '1 second'
+    WHEN 'millisecond' THEN interval '1 millisecond' WHEN 'ms' THEN interval '1 millisecond'
+    ELSE interval '1 day' END $$;
+CREATE FUNCTION charindex(find text, s text) RETURNS int LANGUAGE sql IMMUTABLE AS $$ SELECT strpos(lower(s), lower(find)) $$;
+CREATE FUNCTION charindex(find text, s text, start int) RETURNS int LANGUAGE sql IMMUTABLE AS $$
+  SELECT CASE WHEN strpos(lower(substr(s, greatest(start, 1))), lower(find)) = 0 THEN 0
+    ELSE strpos(lower(substr(s, greatest(start, 1))), lower(find)) + greatest(start, 1) - 1 END $$;
+CREATE FUNCTION len(s text) RETURNS int LANGUAGE sql IMMUTABLE AS $$ SELECT length(rtrim(s)) $$;
+CREATE FUNCTION serverproperty(name text) RETURNS int LANGUAGE sql IMMUTABLE AS $$
+  SELECT CASE WHEN lower(name) = 'engineedition' THEN 3 END $$;
+-- string + string
+CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);
+-- bit columns are boolean: SMSAlarm = 1, SET LCL_Tripped = 0 and INSERT ... VALUES (1) work as in T-SQL
+CREATE FUNCTION bit_eq(a boolean, b int) RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT a = (b <> 0) $$;
+CREATE FUNCTION bit_eq(a int, b boolean) RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT (a <> 0) = b $$;
+CREATE FUNCTION bit_ne(a boolean, b int) RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT a <> (b <> 0) $$;
+CREATE FUNCTION bit_ne(a int, b boolean) RETURNS boolean LANGUAGE sql IMMUTABLE AS $$ SELECT (a <> 0) <> b $$;
+CREATE OPERATOR = (LEFTARG = boolean, RIGHTARG = int, FUNCTION = bit_eq, COMMUTATOR = =, NEGATOR = <>);
+CREATE OPERATOR = (LEFTARG = int, RIGHTARG = boolean, FUNCTION = bit_eq, COMMUTATOR = =, NEGATOR = <>);
+CREATE OPERATOR <> (LEFTARG = boolean, RIGHTARG = int, FUNCTION = bit_ne, COMMUTATOR = <>, NEGATOR = =);
+CREATE OPERATOR <> (LEFTARG = int, RIGHTARG = boolean, FUNCTION = bit_ne, COMMUTATOR = <>, NEGATOR = =);
+UPDATE pg_cast SET castcontext = 'a' WHERE castsource = 'int'::regtype AND casttarget = 'boolean'::regtype;
