@@ -132,13 +132,13 @@ class Session(TcpClient client)
         int n = r.U16();
         string proc = n == 0xFFFF ? (r.U16() == 10 ? "sp_executesql" : "sp_unknown") : r.Chars(n);
         r.U16();
-        var ps = new List<(string name, bool output, Col col, object val)>();
+        var ps = new List<(string name, string given, bool output, Col col, object val)>();
         while (r.More && d[r.Pos] != 0x80 && d[r.Pos] != 0xFF)
         {
             string name = r.BVarChar();
             byte status = r.U8();
             var col = Col.ReadInfo(r);
-            ps.Add((name.TrimStart('@').ToLowerInvariant(), (status & 1) != 0, col, col.ReadValue(r)));
+            ps.Add((name.TrimStart('@').ToLowerInvariant(), name, (status & 1) != 0, col, col.ReadValue(r)));
         }
         done = 0xFF;
         int ret = 0;
@@ -157,7 +157,7 @@ class Session(TcpClient client)
         }
         w.ReturnStatus(ret);
         for (int i = 0; i < ps.Count; i++)
-            if (ps[i].output) w.ReturnValue(i, "@" + ps[i].name, ps[i].col, outs.GetValueOrDefault(ps[i].name));
+            if (ps[i].output) w.ReturnValue(i, ps[i].given, ps[i].col, outs.GetValueOrDefault(ps[i].name));
         w.Done(0xFE, 0, 0, 0);
     }
 
