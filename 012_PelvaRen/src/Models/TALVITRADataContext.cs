@@ -71,6 +71,7 @@ namespace PelvaRen.Models
         public byte[] Errors { get; set; }
     }
 
+    [Table("NodeSettings")]
     public class NodeSetting
     {
         [Key, DatabaseGenerated(DatabaseGeneratedOption.None)]
@@ -92,6 +93,7 @@ namespace PelvaRen.Models
         public string DeviceType { get; set; }
     }
 
+    [Table("Nodes")]
     public class Node
     {
         [Key, DatabaseGenerated(DatabaseGeneratedOption.None)]
