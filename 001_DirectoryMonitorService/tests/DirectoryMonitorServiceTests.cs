@@ -122,8 +122,9 @@ namespace DirectoryMonitorService.Tests
             Thread.Sleep(500);
             Assert.All(names, n => Assert.True(File.Exists(Path.Combine("processed", n))));
             Assert.Empty(Directory.GetFiles("incoming"));
-            Assert.True(File.Exists(Path.Combine("imageArchive", names.Last() + ".pgm")));
-            Assert.Equal(6, Directory.GetFiles("digits", names.Last() + "_?.pgm").Length);
+            // the assembled image is named after the fragment that completed it
+            string image = Path.GetFileNameWithoutExtension(Assert.Single(Directory.GetFiles("imageArchive", names[0].Substring(0, 5) + "*_" + names[0].Split('_')[2] + "_*.pgm")));
+            Assert.Equal(6, Directory.GetFiles("digits", image + "_?.pgm").Length);
         }
 
         [Fact]
