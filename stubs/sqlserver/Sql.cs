@@ -211,6 +211,7 @@ static class Sql
                 i = from - 1;
             }
             else if (x.Is("ISNULL") && next.Op("(")) x.S = "COALESCE";
+            else if (x.Is("LIKE")) x.S = "ILIKE";                   // SQL Server compares without case here
             else if (x.Is("DELETE") && !next.Is("FROM")) t.Insert(i + 1, new Tok(K.Word, "FROM"));
             else if (x.Is("INSERT") && !next.Is("INTO")) t.Insert(i + 1, new Tok(K.Word, "INTO"));
             else if (x.Is("AS") && next.K == K.Str)
