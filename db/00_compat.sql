@@ -33,3 +33,6 @@ CREATE OPERATOR = (LEFTARG = int, RIGHTARG = boolean, FUNCTION = bit_eq, COMMUTA
 CREATE OPERATOR <> (LEFTARG = boolean, RIGHTARG = int, FUNCTION = bit_ne, COMMUTATOR = <>, NEGATOR = =);
 CREATE OPERATOR <> (LEFTARG = int, RIGHTARG = boolean, FUNCTION = bit_ne, COMMUTATOR = <>, NEGATOR = =);
 UPDATE pg_cast SET castcontext = 'a' WHERE castsource = 'int'::regtype AND casttarget = 'boolean'::regtype;
+UPDATE pg_cast SET castcontext = 'a' WHERE castsource = 'boolean'::regtype AND casttarget = 'int'::regtype;
+-- T-SQL tinyint: the stand-in sends a column of this domain as tinyint (clients read it with GetByte)
+CREATE DOMAIN tinyint AS smallint;

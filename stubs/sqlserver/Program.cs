@@ -1,6 +1,6 @@
 // Stand-in for SQL Server (the suite's database server, which can't be had here): listens for TDS 7.4 on
 // 127.0.0.1:1433 as System.Data.SqlClient speaks it, rewrites the T-SQL into PostgreSQL and runs it on the
-// PostgreSQL 15 cluster of stubs/sqlserver/start.sh through Npgsql. Usage: SqlServerStandIn [port] [npgsql base] [db dir]
+// PostgreSQL 15 cluster of stubs/sqlserver/start.sh through Npgsql. Usage: SqlServerStandIn [port] [npgsql base] [db dir] [pid file]
 using System.Net;
 using System.Net.Sockets;
 using SqlServerStandIn;
@@ -16,6 +16,7 @@ if (args.Length > 2 && Directory.Exists(args[2]))
                 Session.SchemaNames[lower] = word;
 var listener = new TcpListener(IPAddress.Loopback, port);
 listener.Start();
+if (args.Length > 3) File.WriteAllText(args[3], Environment.ProcessId.ToString());
 Console.WriteLine($"SQL Server stand-in listening on 127.0.0.1:{port}");
 while (true)
 {

@@ -239,7 +239,7 @@ class Session(TcpClient client)
             var col = new Col { Name = name, Len = 8000, Type = Col.NVarChar };
             if (t == typeof(int)) (col.Type, col.Len) = (Col.IntN, 4);
             else if (t == typeof(long)) (col.Type, col.Len) = (Col.IntN, 8);
-            else if (t == typeof(short)) (col.Type, col.Len) = (Col.IntN, 2);
+            else if (t == typeof(short)) (col.Type, col.Len) = (Col.IntN, TinyInt(rd.GetColumnSchema()[i]) ? 1 : 2);
             else if (t == typeof(bool)) (col.Type, col.Len) = (Col.BitN, 1);
             else if (t == typeof(float)) (col.Type, col.Len) = (Col.FltN, 4);
             else if (t == typeof(double)) (col.Type, col.Len) = (Col.FltN, 8);
@@ -264,6 +264,24 @@ class Session(TcpClient client)
         w.Done(done, TdsWriter.DoneMore | TdsWriter.DoneCount, 0xC1, rows.Count);
     }
 
+    static readonly Dictionary<(uint, int), bool> tinyints = new();
+
+    // a column of a table (or of a view over one) declared with the domain tinyint (db/00_compat.sql)
+    bool TinyInt(Npgsql.Schema.NpgsqlDbColumn c)
+    {
+        if (c.TableOID == 0 || c.ColumnAttributeNumber is not short n) return false;
+        lock (tinyints)
+        {
+            if (tinyints.TryGetValue((c.TableOID, n), out var yes)) return yes;
+            using var conn = new NpgsqlConnection($"{PgBase};Database={db}");
+            conn.Open();
+            using var q = new NpgsqlCommand("SELECT t.typname FROM pg_attribute a JOIN pg_type t ON t.oid = a.atttypid WHERE a.attrelid = @o AND a.attnum = @n", conn);
+            q.Parameters.AddWithValue("o", (long)c.TableOID);
+            q.Parameters.AddWithValue("n", n);
+            return tinyints[(c.TableOID, n)] = q.ExecuteScalar() as string == "tinyint";
+        }
+    }
+
     /// <summary>Calls a stored procedure (a PostgreSQL function of that name, see DB_CONTRACT.md); returns its
     /// return value and its INOUT values by parameter name. Rows it returns go to the client.</summary>
     (int, Dictionary<string, object>) Call(string proc, List<(string Name, string Sql, bool Out)> args)
@@ -277,7 +295,8 @@ class Session(TcpClient client)
             if (!rd.Read()) throw new InvalidOperationException($"Could not find stored procedure '{proc}'.");
             p = procs[db + "." + proc] = (rd.GetFieldValue<string[]>(0), rd.GetFieldValue<string[]>(1).Select(m => m[0]).ToArray(), rd.GetString(2));
         }
-        var outOnly = p.names.Where((n, i) => i < p.modes.Length && p.modes[i] is 'o' or 't').ToHashSet();
+        var inputs = p.names.Where((n, i) => i >= p.modes.Length || p.modes[i] is 'i' or 'b').ToHashSet();
+        var outOnly = p.names.Where(n => !inputs.Contains(n)).ToHashSet();
         var sql = $"SELECT * FROM \"{proc}\"(" + string.Join(", ", args.Where(a => a.Name == null || !outOnly.Contains(a.Name.ToLowerInvariant()))
             .Select(a => a.Name == null ? a.Sql : $"\"{a.Name.ToLowerInvariant()}\" => {a.Sql}")) + ")";
         var outs = new Dictionary<string, object>();

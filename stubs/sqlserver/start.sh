@@ -24,7 +24,6 @@ out=$here/bin/out
 if [ ! -f $out/SqlServerStandIn.dll ] || [ -n "$(find $here -maxdepth 1 -name '*.cs' -newer $out/SqlServerStandIn.dll)" ]; then
   dotnet publish "$here/SqlServerStandIn.csproj" -c Release -o $out >/tmp/lora-suite-sqlserver-build.log 2>&1 || { cat /tmp/lora-suite-sqlserver-build.log; exit 1; }
 fi
-nohup dotnet $out/SqlServerStandIn.dll 1433 "Host=127.0.0.1;Port=55432;Username=postgres" "$root/db" >/tmp/lora-suite-sqlserver.log 2>&1 &
-echo $! >/tmp/lora-suite-sqlserver.pid
+nohup dotnet $out/SqlServerStandIn.dll 1433 "Host=127.0.0.1;Port=55432;Username=postgres" "$root/db" /tmp/lora-suite-sqlserver.pid >/tmp/lora-suite-sqlserver.log 2>&1 &
 for i in $(seq 60); do answers 1433 && exit 0; sleep 0.5; done
 echo "SQL Server stand-in did not start; see /tmp/lora-suite-sqlserver.log" >&2; exit 1
