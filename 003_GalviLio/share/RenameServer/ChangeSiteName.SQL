@@ -1,0 +1,4 @@
+UPDATE SiteSettings SET SiteName = 'SITE_NAME_VAL'
+GO
+SELECT SiteName FROM SiteSettings
+GO
