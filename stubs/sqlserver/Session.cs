@@ -42,13 +42,13 @@ class Session(TcpClient client)
                 done = 0xFD;
                 try
                 {
-                    if ((status & 0x08) != 0 && db != Map(loginDb)) Use(loginDb, false);
+                    if ((status & 0x08) != 0 && db != Map(loginDb) || pg.State != System.Data.ConnectionState.Open) Use((status & 0x08) != 0 ? loginDb : dbShown, false);
                     if (type == 1) Batch(data);
                     else if (type == 3) Rpc(data);
                     else if (type == 14) Transaction(data);
                     else if (type == 6) { w.Done(0xFD, TdsWriter.DoneAttn, 0, 0); }
                 }
-                catch (Exception e) when (e is NpgsqlException or NotSupportedException or InvalidOperationException or InvalidCastException or FormatException or OverflowException or KeyNotFoundException)
+                catch (Exception e) when (e is not IOException)
                 {
                     Console.Error.WriteLine($"error: {e.Message}");
                     w.Error(e is PostgresException pe ? pe.MessageText : e.Message);
@@ -57,7 +57,8 @@ class Session(TcpClient client)
                 io.Send(4, w.Ms.ToArray());
             }
         }
-        catch (IOException) { }
+        catch (Exception e) when (e is IOException or SocketException or ObjectDisposedException) { }
+        catch (Exception e) { Console.Error.WriteLine($"session ended: {e}"); }
         finally { pg?.Dispose(); client.Dispose(); }
     }
 
