@@ -1,4 +1,4 @@
--- TALVITRAData tables (PostgreSQL dialect of the suite's SQL Server schema)
+-- TALVITRAData tables (PostgreSQL dialect of the suite's SQL Server schema; tinyint is 00_compat.sql's domain)
 CREATE TABLE NodeSettings (
   NodeID int PRIMARY KEY,
   Description varchar(50),
@@ -46,8 +46,8 @@ CREATE TABLE WTRReadings (
 CREATE TABLE Diagnostic (
   NodeID int NOT NULL,
   Timestamp timestamp NOT NULL,
-  Sequence smallint,
-  RXPercent smallint,
+  Sequence tinyint,
+  RXPercent tinyint,
   RSSI0 smallint, RSSI1 smallint, RSSI2 smallint, RSSI3 smallint, RSSI4 smallint,
   Path0 int, Path1 int, Path2 int, Path3 int, Path4 int,
   PRIMARY KEY (NodeID, Timestamp)
@@ -56,11 +56,11 @@ CREATE TABLE Diagnostic (
 CREATE TABLE NodeStatus (
   NodeID int NOT NULL,
   Timestamp timestamp NOT NULL,
-  BatteryStatus smallint,
-  Health1 smallint,
-  Error1 smallint,
-  Error2 smallint,
-  Error3 smallint,
+  BatteryStatus tinyint,
+  Health1 tinyint,
+  Error1 tinyint,
+  Error2 tinyint,
+  Error3 tinyint,
   PRIMARY KEY (NodeID, Timestamp)
 );
 
