@@ -256,6 +256,7 @@ class Session(TcpClient client)
             else
             {
                 if (t == typeof(byte[])) col.Type = Col.BigVarBinary;
+                else if (pgType.StartsWith("character") && pgType.EndsWith(')')) col.Len = Math.Min(8000, 2 * int.Parse(pgType[(pgType.IndexOf('(') + 1)..^1]));
                 if (rows.Any(v => v[i] is not DBNull && col.Bytes(v[i]).Length > 8000)) col.Len = 0xFFFF;
             }
             cols.Add(col);
