@@ -63,6 +63,7 @@ namespace DirectoryMonitorService.Tests
                 File.WriteAllBytes(Path.Combine("rules", "tmp"), image.Skip(at).Take(i == 0 ? 190 : 198).ToArray());
                 File.Move(Path.Combine("rules", "tmp"), Path.Combine(folder, name));
                 names.Add(name);
+                Thread.Sleep(50); // fragments come over the radio one by one
             }
             return names.ToArray();
         }

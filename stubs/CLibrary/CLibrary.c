@@ -57,7 +57,7 @@ static double correlate(const unsigned char *img, int w, int h, const unsigned c
 
 float *digitAnalysis(const char *modelFolder, const char *imageFile)
 {
-    static float confidence[10];
+    static __thread float confidence[10]; /* per calling thread: the service may analyse two images at once */
     double score[10], sum = 0;
     int w, h, d;
     unsigned char *img = read_pgm(imageFile, &w, &h);
