@@ -1,4 +1,2 @@
 UPDATE SiteSettings SET SiteName = 'SITE_NAME_VAL'
 GO
-SELECT SiteName FROM SiteSettings
-GO

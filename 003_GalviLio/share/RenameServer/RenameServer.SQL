@@ -4,5 +4,3 @@ EXEC sp_dropserver 'OLD_MACHINE_NAME'
 GO
 EXEC sp_addserver 'MACHINE_NAME', 'local'
 GO
-SELECT SiteName FROM SiteSettings
-GO
