@@ -16,9 +16,14 @@ fi
 if ! answers 55432; then
   as_pg $pgbin/pg_ctl -D $pgdir -l /tmp/lora-suite-pg.log -w -o "-p 55432 -k /tmp -c listen_addresses=127.0.0.1" start >/dev/null
 fi
-if [ -z "$(psql -tAc "select 1 from pg_database where datname='talvitradata'" postgres)" ]; then
-  if [ -x "$root/db/load.sh" ]; then "$root/db/load.sh" talvitradata talvitradata_arch
-  else for d in talvitradata talvitradata_arch; do createdb $d; psql -q -v ON_ERROR_STOP=1 -f "$root/db/00_compat.sql" $d; done; fi
+# (re)load the databases when they are missing or db/ changed since they were loaded
+sum=$(cat "$root"/db/*.sql "$root"/db/arch/*.sql "$root/db/load.sh" 2>/dev/null | md5sum | cut -d' ' -f1)
+if [ -z "$(psql -tAc "select 1 from pg_database where datname='talvitradata'" postgres)" ] || [ "$(cat $pgdir/db-loaded.sum 2>/dev/null)" != "$sum" ]; then
+  for d in talvitradata talvitradata_arch; do dropdb --if-exists --force $d; done
+  if ! "$root/db/load.sh" talvitradata talvitradata_arch; then
+    for d in talvitradata talvitradata_arch; do dropdb --if-exists --force $d; done; exit 1
+  fi
+  echo "$sum" >$pgdir/db-loaded.sum
 fi
 out=$here/bin/out
 if [ ! -f $out/SqlServerStandIn.dll ] || [ -n "$(find $here -maxdepth 1 -name '*.cs' -newer $out/SqlServerStandIn.dll)" ]; then
