@@ -115,6 +115,7 @@ namespace DirectoryMonitorService
         }
 
         // Called for every file created in the incoming directory
+        [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)] // one file at a time: events come on several threads, and fragments arriving together were each assembled and stored
         private void DirectoryChanged(Object sender, FileSystemEventArgs e)
         {
 

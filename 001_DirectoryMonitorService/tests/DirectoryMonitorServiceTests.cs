@@ -63,7 +63,6 @@ namespace DirectoryMonitorService.Tests
                 File.WriteAllBytes(Path.Combine("rules", "tmp"), image.Skip(at).Take(i == 0 ? 190 : 198).ToArray());
                 File.Move(Path.Combine("rules", "tmp"), Path.Combine(folder, name));
                 names.Add(name);
-                Thread.Sleep(50); // fragments come over the radio one by one
             }
             return names.ToArray();
         }
@@ -121,6 +120,7 @@ namespace DirectoryMonitorService.Tests
 
             Assert.Equal(452.7f, WaitForReading(since), 3);
             Thread.Sleep(500);
+            Assert.Equal(1, Convert.ToInt32(Sql("SELECT count(*) FROM Readings WHERE NodeID = @p0", Node)));
             Assert.All(names, n => Assert.True(File.Exists(Path.Combine("processed", n))));
             Assert.Empty(Directory.GetFiles("incoming"));
             // the assembled image is named after the fragment that completed it
