@@ -57,7 +57,7 @@ namespace PelvaRen.Tests
         static JToken Get(string url, HttpStatusCode expected = HttpStatusCode.OK)
         {
             var response = client.GetAsync(url).Result;
-            string body = response.Content.ReadAsStringAsync().Result;
+            string body = response.Content == null ? "" : response.Content.ReadAsStringAsync().Result;
             Assert.True(expected == response.StatusCode, url + ": " + body);
             return body.Length > 0 && (body[0] == '[' || body[0] == '{') ? JToken.Parse(body) : body;
         }
