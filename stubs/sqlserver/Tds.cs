@@ -71,7 +71,7 @@ class Col
                 return b[0] == 1 ? v : -v;
             case DateTimeN:
                 return len == 4 ? new DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(b)).AddMinutes(BitConverter.ToUInt16(b, 2))
-                    : new DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(b)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(b, 4) * 10 / 3.0));
+                    : new DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(b)).AddTicks((long)Math.Round(BitConverter.ToUInt32(b, 4) * 1e7 / 300)); // 1/300 s, exact
             case DateN: return new DateTime(1, 1, 1).AddDays(b[0] | b[1] << 8 | b[2] << 16);
             case TimeN or DateTime2N or DateTimeOffsetN:
                 int tl = Scale <= 2 ? 3 : Scale <= 4 ? 4 : 5;
