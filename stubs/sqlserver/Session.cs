@@ -10,7 +10,6 @@ class Session(TcpClient client)
 {
     public static string PgBase = "Host=127.0.0.1;Port=55432;Username=postgres";
     public static readonly Dictionary<string, string> SchemaNames = new();
-    static readonly Dictionary<string, (string[] names, char[] modes, string ret)> procs = new();
 
     readonly TdsStream io = new(client.GetStream());
     TdsWriter w;
@@ -289,13 +288,13 @@ class Session(TcpClient client)
     (int, Dictionary<string, object>) Call(string proc, List<(string Name, string Sql, bool Out)> args)
     {
         proc = proc.Split('.')[^1].Trim('[', ']').ToLowerInvariant();
-        if (!procs.TryGetValue(db + "." + proc, out var p))
+        (string[] names, char[] modes, string ret) p;
+        using (var c = new NpgsqlCommand("SELECT coalesce(proargnames, '{}'), coalesce(proargmodes::text[], '{}'), prorettype::regtype::text FROM pg_proc WHERE proname = @n", pg))
         {
-            using var c = new NpgsqlCommand("SELECT coalesce(proargnames, '{}'), coalesce(proargmodes::text[], '{}'), prorettype::regtype::text FROM pg_proc WHERE proname = @n", pg);
             c.Parameters.AddWithValue("n", proc);
             using var rd = c.ExecuteReader();
             if (!rd.Read()) throw new InvalidOperationException($"Could not find stored procedure '{proc}'.");
-            p = procs[db + "." + proc] = (rd.GetFieldValue<string[]>(0), rd.GetFieldValue<string[]>(1).Select(m => m[0]).ToArray(), rd.GetString(2));
+            p = (rd.GetFieldValue<string[]>(0), rd.GetFieldValue<string[]>(1).Select(m => m[0]).ToArray(), rd.GetString(2));
         }
         var inputs = p.names.Where((n, i) => i >= p.modes.Length || p.modes[i] is 'i' or 'b').ToHashSet();
         var outOnly = p.names.Where(n => !inputs.Contains(n)).ToHashSet();
