@@ -115,14 +115,22 @@ namespace PelvaRen.Tests
         }
 
         [Fact]
-        public void ServedSiteShowsHomeAndTakesDatesWithColons()
+        public void ServedSiteShowsHomeTakesDatesWithColonsAndChecksTheGateway()
         {
+            // the collector's log as the start script links it: one gateway, heard from just now
+            System.IO.Directory.CreateDirectory("/tmp/lora-suite/LoRaDataCollectorService");
+            System.IO.File.WriteAllText("/tmp/lora-suite/LoRaDataCollectorService/LoRaDataCollectorLog.txt",
+                DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss") + ",000 [1] INFO  LoRaDataCollector - Received message from 127.0.0.1:11100\n");
             var start = Process.Start(new ProcessStartInfo("bash", "-c \"$SUITE_ROOT/start.sh PelvaRen\"") { UseShellExecute = false });
             start.WaitForExit();
             using (var web = new WebClient())
             {
                 Assert.Contains("PelvaRen", web.DownloadString("http://127.0.0.1:8081/"));
                 Assert.Contains("\"NodeID\":12001", web.DownloadString("http://127.0.0.1:8081/api/LoRaNodeData/" + Range));
+                var gateway = JObject.Parse(web.DownloadString("http://127.0.0.1:8081/api/LoRaHealthCheckGBCData/127_0_0_1"));
+                Assert.Equal("127.0.0.1", (string)gateway["Gateway_IPs"]);
+                Assert.Equal(1, (int)gateway["Gateway_Software_OK"]);
+                Assert.Equal(1, (int)gateway["Gateway_Ping_OK"]);   // logged in to the gateway stand-in
             }
         }
 
