@@ -36,3 +36,9 @@ UPDATE pg_cast SET castcontext = 'a' WHERE castsource = 'int'::regtype AND castt
 UPDATE pg_cast SET castcontext = 'a' WHERE castsource = 'boolean'::regtype AND casttarget = 'int'::regtype;
 -- T-SQL tinyint: the stand-in sends a column of this domain as tinyint (clients read it with GetByte)
 CREATE DOMAIN tinyint AS smallint;
+-- the server's own names, which sp_dropserver / sp_addserver change when the machine is renamed (003 RenameServer.SQL)
+CREATE TABLE sysservers (srvname text PRIMARY KEY, islocal boolean);
+CREATE FUNCTION sp_dropserver(server text, droplogins text DEFAULT NULL) RETURNS void LANGUAGE sql AS $$
+  DELETE FROM sysservers WHERE lower(srvname) = lower($1) $$;
+CREATE FUNCTION sp_addserver(server text, local text DEFAULT NULL, duplicate_ok text DEFAULT NULL) RETURNS void LANGUAGE sql AS $$
+  INSERT INTO sysservers VALUES ($1, lower($2) = 'local') $$;
