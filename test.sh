@@ -8,7 +8,9 @@ scripts/install.sh
 export MONO_REGISTRY_PATH=/tmp/lora-suite-test/registry
 rm -rf /tmp/lora-suite-test
 . scripts/env.sh
-dotnet build LoRaSensorSuite.sln
+# no build servers or compiler servers left holding the output pipe
+export MSBUILDDISABLENODEREUSE=1 DOTNET_CLI_USE_MSBUILD_SERVER=0 UseSharedCompilation=false
+dotnet build LoRaSensorSuite.sln -nologo -v q
 if [ -x stubs/sqlserver/start.sh ]; then
   stubs/sqlserver/start.sh
   trap 'stubs/sqlserver/stop.sh' EXIT
@@ -18,7 +20,9 @@ for proj in */tests/*.Tests.*proj; do
   part=${proj%%_*}
   if [ $# -gt 0 ] && [[ " $* " != *" $part "* ]]; then continue; fi
   out=$(mktemp)
-  xvfb-run -a dotnet test "$proj" --no-build 2>&1 | tee "$out" || fail=1
+  # to a file: services a test starts must not hold this script's output open
+  xvfb-run -a dotnet test "$proj" --no-build > "$out" 2>&1 || fail=1
+  cat "$out"
   line=$(grep -E "^(Passed|Failed)!" "$out" | tail -1)
   passed=$((passed + $(echo "$line" | sed -E 's/.*Passed: *([0-9]+).*/\1/;t;s/.*/0/')))
   failed=$((failed + $(echo "$line" | sed -E 's/.*Failed: *([0-9]+),.*/\1/;t;s/.*/0/')))
