@@ -43,13 +43,13 @@ Public Class CmdProcessorClass
         ParsedResult = ParseCmd(SMSPayload)
         Dim sb As New StringBuilder()
         If ParsedResult.valid Then
-            Dim nodedescStr As String = nodeinfo.Description(ParsedResult.NodeID) & "(" & ParsedResult.NodeID & ")"
+            Dim nodedescStr As String = If(ParsedResult.CmdString = SMS_help_cmd, "", nodeinfo.Description(ParsedResult.NodeID)) & "(" & ParsedResult.NodeID & ")"
             Dim condition As String = ""
             Dim location As String = ""
             Dim sitenodeStr As String = SiteSettings.SiteName & "(" & ParsedResult.NodeID & ")"
-            Dim detail As String = nodeinfo.NodeDetail(ParsedResult.NodeID)
-            Dim DeviceType As String = nodeinfo.DeviceType(ParsedResult.NodeID)
-            Dim DeviceID As String = nodeinfo.DeviceID(ParsedResult.NodeID)
+            Dim detail As String = If(ParsedResult.CmdString = SMS_help_cmd, "", nodeinfo.NodeDetail(ParsedResult.NodeID))
+            Dim DeviceType As String = If(ParsedResult.CmdString = SMS_help_cmd, "", nodeinfo.DeviceType(ParsedResult.NodeID))
+            Dim DeviceID As String = If(ParsedResult.CmdString = SMS_help_cmd, "", nodeinfo.DeviceID(ParsedResult.NodeID))
             Dim ChannelCount = nodeinfo.GetChannelCountForNode(ParsedResult.NodeID) 'get channel count for this node id
             If DeviceType = "UPS" Then
                 ChannelCount = nodeinfo.GetChannelCountForNode(DeviceID)

@@ -315,9 +315,10 @@ Public Class WGRSMSService
                 If _uploadSMS IsNot Nothing Then
                     ' The loop trusts messageBoxCount, not the array length, so indices 0 to
                     ' count-1 must exist in both _uploadSMS and _SiteSettings.Email. An exception
-                    ' on any message ends the pass, skipping the remaining messages and all sensor
-                    ' checks until the next tick.
+                    ' on a message (e.g. an unknown node) is logged, the message stays pending and
+                    ' the loop goes on, so the sensor checks below still run.
                     For messageCounter = 1 To messageBoxCount
+                      Try
                         If _uploadSMS(messageCounter - 1).Payload.Contains("RB") Or _uploadSMS(messageCounter - 1).Payload.Contains("RS") Then
                             Dim temp() = _uploadSMS(messageCounter - 1).Payload.Split("?")
                             ' The payload needs at least three "?"-separated parts. For example,
@@ -343,6 +344,9 @@ Public Class WGRSMSService
                             ws.UpdateSMSCommand(SiteID, commandString)
                             _logData.Log(_uploadSMS(messageCounter - 1).Payload, MODULE_NAME, clsLog._logLevelType.LOG_DIAG)
                         End If
+                      Catch ex As Exception
+                        _logData.LogException(ex, CStr(0))
+                      End Try
                     Next messageCounter
                 End If
 
