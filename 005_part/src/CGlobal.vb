@@ -177,8 +177,8 @@ Public Class CGlobal
     ''' file on every call. Failures go to the event log, and WriteToEventLog in turn calls Log.
     ''' </summary>
     Public Sub Log(ByVal TextValue As String, Optional ByVal LogFileName As String = "TALVITRAWebApp", Optional ByVal ModuleName As String = "")
-        Dim PathName As String = "c:\WGRlog\" & LogFileName & ".txt"
-        Dim PathName_old As String = "c:\WGRlog\" & LogFileName & "_old.txt"
+        Dim PathName As String = "c:/WGRlog/" & LogFileName & ".txt"
+        Dim PathName_old As String = "c:/WGRlog/" & LogFileName & "_old.txt"
         Dim S As StreamWriter = Nothing
         Try
             If Not (File.Exists(PathName)) Then
@@ -197,7 +197,7 @@ Public Class CGlobal
                     ' since neither is allowed in a file name. Spaces and other characters stay.
                     Dim strCurrntDate As String = CurrntDate.Replace("/", "_")
                     strCurrntDate = strCurrntDate.Replace(":", "_")
-                    PathName_old = "c:\WGRlog\" & LogFileName & "_" & strCurrntDate & ".txt"
+                    PathName_old = "c:/WGRlog/" & LogFileName & "_" & strCurrntDate & ".txt"
                     ' If a file with that name already exists, Move throws. The IOException goes
                     ' to the event log, S stays Nothing, and this entry is not written.
                     File.Move(PathName, PathName_old)

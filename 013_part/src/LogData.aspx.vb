@@ -18,7 +18,7 @@ Public Class LogData
             ' The whole raw query string picks the log, as in LogData.aspx?NODECONFIG. Any other
             ' value leaves the box empty.
             If ClientQueryString <> "" Then
-                QueryString = ClientQueryString
+                QueryString = ClientQueryString.TrimStart("?"c)
             End If
             If QueryString = "" Then Exit Sub
             If QueryString = "NODECONFIG" Then
