@@ -412,8 +412,8 @@ Public Class NodeInfoClass
             Else
                 tmp = CType(NodeList(NodeID).UCL, Int64) >> 8
                 ' Shifted values at or above &H8000 are treated as below zero by subtracting
-                ' &HFFFF before the divide by 10.
-                tmp = IIf(tmp < &H8000, tmp, tmp - &HFFFF)
+                ' &H10000 before the divide by 10.
+                tmp = IIf(tmp < &H8000, tmp, tmp - &H10000)
                 tmp = tmp / 10
                 If NodeList(NodeID).Units = "F" OrElse NodeList(NodeID).Units = "°F" Then
                     tmp = CType(32 + CType(tmp, Double) * 1.8, Decimal)
@@ -435,7 +435,7 @@ Public Class NodeInfoClass
 
             Else
                 tmp = CType(NodeList(NodeID).LCL, Int64) >> 8
-                tmp = IIf(tmp < &H8000, tmp, tmp - &HFFFF)
+                tmp = IIf(tmp < &H8000, tmp, tmp - &H10000)
                 tmp = tmp / 10
                 If NodeList(NodeID).Units = "F" OrElse NodeList(NodeID).Units = "°F" Then
                     tmp = CType(32 + CType(tmp, Double) * 1.8, Decimal)
