@@ -339,7 +339,7 @@ namespace Syncfusion.Web.UI.WebControls.Chart
             foreach (var a in Axes) if (a.Orientation == ChartOrientation.Vertical && !vAxes.Contains(a)) vAxes.Add(a);
             var left = vAxes.FindAll(a => !a.OpposedPosition); var right = vAxes.FindAll(a => a.OpposedPosition);
             float x0 = 20 + 70 * left.Count, x1 = W - 20 - 70 * right.Count - (legend && LegendPosition == ChartDock.Right ? 170 : 0);
-            float y0 = 35, y1 = H - (PrimaryXAxis.LabelRotate ? 120 : 50) - (legend && LegendPosition == ChartDock.Bottom ? 16 * ((series.Count + 3) / 4) : 0);
+            float bottom = PrimaryXAxis.LabelRotate ? 175 : 50, y0 = 35, y1 = H - bottom - (legend && LegendPosition == ChartDock.Bottom ? 16 * ((series.Count + 3) / 4) : 0);
             // Ranges from the data of the series each axis carries.
             double xl = double.PositiveInfinity, xh = double.NegativeInfinity;
             foreach (var s in series) for (int i = 0; i < s.SeriesModel.Count; i++) { double x = X(s, i); xl = Math.Min(xl, x); xh = Math.Max(xh, x); }
@@ -395,7 +395,7 @@ namespace Syncfusion.Web.UI.WebControls.Chart
             if (!legend) return;
             for (int i = 0; i < series.Count; i++)
             {
-                var p = LegendPosition == ChartDock.Right ? new PointF(W - 180, y0 + 18 * i + 10) : new PointF(x0 + 180 * (i % 4), y1 + (PrimaryXAxis.LabelRotate ? 120 : 50) + 16 * (i / 4));
+                var p = LegendPosition == ChartDock.Right ? new PointF(W - 180, y0 + 18 * i + 10) : new PointF(x0 + 180 * (i % 4), y1 + bottom + 16 * (i / 4));
                 c.Lines(series[i].BackColor, 3, new[] { p, new PointF(p.X + 16, p.Y) });
                 c.Text(series[i].Text, font, Color.Black, new PointF(p.X + 20, p.Y), 0, false);
             }
@@ -403,19 +403,24 @@ namespace Syncfusion.Web.UI.WebControls.Chart
 
         byte[] Picture(ImageFormat format)
         {
-            using (var bmp = new Bitmap(W, H))
-            using (var g = Graphics.FromImage(bmp))
-            using (var ms = new MemoryStream())
+            // Saved through a file: libgdiplus' stream callbacks abort Mono after the site's app domain restarts.
+            string tmp = Path.GetTempFileName();
+            try
             {
-                Draw(new GdiCanvas(g));
-                bmp.Save(ms, format);
-                return ms.ToArray();
+                using (var bmp = new Bitmap(W, H))
+                {
+                    using (var g = Graphics.FromImage(bmp)) Draw(new GdiCanvas(g));
+                    bmp.Save(tmp, format);
+                }
+                return File.ReadAllBytes(tmp);
             }
+            finally { File.Delete(tmp); }
         }
 
         /// <summary>Writes the picture (PNG, or JPEG for a .jpg name) to the file.</summary>
         public void SaveImage(string path)
         {
+            if (Path.DirectorySeparatorChar == '/') path = path.Replace('\\', '/'); // Windows paths on Mono
             var ext = Path.GetExtension(path).ToLowerInvariant();
             File.WriteAllBytes(path, Picture(ext == ".jpg" || ext == ".jpeg" ? ImageFormat.Jpeg : ImageFormat.Png));
         }
