@@ -49,7 +49,7 @@ Public Class ServiceTests
             Using c As New TcpClient("127.0.0.1", port)
             End Using
         Catch ex As SocketException
-            Process.Start(New ProcessStartInfo("python3", """" & script & """ " & arg & " " & port) With {.UseShellExecute = False})
+            Process.Start(New ProcessStartInfo("sh", "-c ""python3 '" & script & "' " & arg & " " & port & " >/dev/null 2>&1 &""") With {.UseShellExecute = False}).WaitForExit()
             Threading.Thread.Sleep(1500)
         End Try
     End Sub
