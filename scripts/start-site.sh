@@ -36,7 +36,10 @@ for part in 004_part 005_part 007_part 013_part; do
   done
 done
 cp -u "$SUITE_ROOT/013_part/src/Web.config" "$site/Web.config"
+# The code writes both c:\... and C:\...: one folder under both names.
 mkdir -p "$site/c:/WGRlog" "$site/c:/TALVITRALog"
+if [ -d "$site/C:" ] && [ ! -L "$site/C:" ]; then cp -r "$site/C:/." "$site/c:/" && rm -rf "$site/C:"; fi
+[ -e "$site/C:" ] || ln -s "c:" "$site/C:"
 
 [ -x "$SUITE_ROOT/stubs/sqlserver/start.sh" ] && "$SUITE_ROOT/stubs/sqlserver/start.sh"
 
