@@ -150,7 +150,7 @@ namespace Syncfusion.Web.UI.WebControls.Grid.Grouping
 
         internal DataView View()
         {
-            object d = DataSource;
+            object d = dataSourceSet || string.IsNullOrEmpty(DataSourceID) ? DataSource : null;
             if (d == null && !string.IsNullOrEmpty(DataSourceID))
             {
                 var ds = (IDataSource)(NamingContainer.FindControl(DataSourceID) ?? Page.FindControl(DataSourceID));
