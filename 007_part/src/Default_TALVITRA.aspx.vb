@@ -147,7 +147,7 @@ Partial Public Class Default_TALVITRA
     ''' </summary>
     ''' <remarks></remarks>
     Protected Sub Update()
-        GridGroupingControl_TALVITRA.DataSource = wgrdata
+        GridGroupingControl_TALVITRA.DataSource = wgrdata.Select(DataSourceSelectArguments.Empty)
         GridGroupingControl_TALVITRA.DataBind()
     End Sub
 

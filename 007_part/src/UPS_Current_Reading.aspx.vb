@@ -215,7 +215,7 @@ Partial Class UPS_Current_Reading
         globalObject.Log("Enter Export_Button_Click()", "TALVITRAWebApp", ModuleName)
         Try
             ' The export reads the table bound to the grid, not the filtered or grouped view.
-            Dim dataSource As DataTable = CType(GridGroupingControl_WBC.DataSource, DataTable)
+            Dim dataSource As DataTable = CType(SqlDataSource1.Select(DataSourceSelectArguments.Empty), DataView).ToTable()
             Dim current As HttpContext = HttpContext.Current
             Dim response As HttpResponse = current.Response
             response.Clear()
