@@ -241,7 +241,7 @@ Public Class admin
 #End Region
 
     Protected Sub Button7_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button7.Click
-        Dim strBase As String = Path.GetFullPath("C:\TALVITRALog" & "\")
+        Dim strBase As String = Path.GetFullPath("C:\TALVITRALog")
         Dim strPath As String = Path.GetFullPath(ListBox1.SelectedItem.Text)
 
         ' only files inside the log folder are shown
