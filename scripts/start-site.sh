@@ -36,6 +36,9 @@ for part in 004_part 005_part 007_part 013_part; do
   done
 done
 cp -u "$SUITE_ROOT/013_part/src/Web.config" "$site/Web.config"
+# 007's nodeStatus.aspx and 004's NodeStatus.aspx differ only in letter case, which Mono's case-blind paths
+# (MONO_IOMAP) make one page: 007's is served from a folder of its own, /007/nodeStatus.aspx.
+if [ -f "$site/nodeStatus.aspx" ]; then mkdir -p "$site/007" && mv -f "$site/nodeStatus.aspx" "$site/007/"; fi
 # The code writes both c:\... and C:\...: one folder under both names.
 mkdir -p "$site/c:/WGRlog" "$site/c:/TALVITRALog"
 if [ -d "$site/C:" ] && [ ! -L "$site/C:" ]; then cp -r "$site/C:/." "$site/c:/" && rm -rf "$site/C:"; fi
