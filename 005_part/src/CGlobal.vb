@@ -1033,7 +1033,7 @@ Public Class CGlobal
             ' that is already raised stays as it is.
             LastCount = key.GetValue("NodeIsDirty")
             If LastCount = 0 Then
-                key.SetValue("NodeIsDirty", 1, RegistryValueKind.String)
+                key.SetValue("NodeIsDirty", "1", RegistryValueKind.String)
             End If
             key.Close()
 
@@ -1051,7 +1051,7 @@ Public Class CGlobal
             ' Follows the same rules as NodeIsDirty, applied to the OPCTagIsDirty value.
             LastCount = key.GetValue("OPCTagIsDirty")
             If LastCount = 0 Then
-                key.SetValue("OPCTagIsDirty", 1, RegistryValueKind.String)
+                key.SetValue("OPCTagIsDirty", "1", RegistryValueKind.String)
             End If
             key.Close()
 
