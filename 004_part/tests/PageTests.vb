@@ -1,0 +1,132 @@
+Imports System.Data
+Imports System.Drawing
+Imports System.IO
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+' 004's jobs through its pages as the site serves them, on rows of NodeIDs 4100-4399.
+<Collection("site004")>
+Public Class PageTests
+    Implements IDisposable
+    Private ReadOnly site As Site004
+
+    Public Sub New(site As Site004)
+        Me.site = site
+        Dispose()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Site004.Sql("DELETE FROM Readings WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM NodeStatus WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM NodeSettings WHERE NodeID BETWEEN 4100 AND 4399")
+    End Sub
+
+    Private Shared Sub AddNode(id As Integer, description As String, deviceType As String)
+        Site004.Sql("INSERT INTO NodeSettings (NodeID, Description, Units, LCL, UCL, NodeDetail, DeviceType, DeviceDetail, DeviceID) VALUES (@p0, @p1, 'PSI', 0, 500, 'Pressure', @p2, @p2, @p0)", id, description, deviceType)
+    End Sub
+
+    ''' <summary>Readings of a node, one a second back from now, as one statement per 500 rows.</summary>
+    Private Shared Sub AddReadings(id As Integer, values As IList(Of Double))
+        Dim start = DateTime.Now.AddMinutes(-50)
+        For first = 0 To values.Count - 1 Step 500
+            Dim rows = Enumerable.Range(first, Math.Min(500, values.Count - first)).Select(Function(i) String.Format(Globalization.CultureInfo.InvariantCulture, "('{0:yyyy-MM-dd HH:mm:ss}', {1}, {2})", start.AddSeconds(i), id, values(i)))
+            Site004.Sql("INSERT INTO Readings (Timestamp, NodeID, Data) VALUES " & String.Join(",", rows))
+        Next
+    End Sub
+
+    Private Shared Function Body(r As Net.Http.HttpResponseMessage) As String
+        Return r.Content.ReadAsStringAsync().Result
+    End Function
+
+    <Fact>
+    Public Sub TableShowsAndExportsTheChosenNodesReadings()
+        AddNode(4101, "Kettle", "TALVITRA") : AddNode(4102, "Still", "TALVITRA")
+        AddReadings(4101, {42.5}) : AddReadings(4102, {77.25})
+        Dim page = Body(site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{"SelectedNodeID_TextBox", "4101-4102"}}, "Update_Button"))
+        Assert.Contains(">42.5<", page)
+        Assert.Contains(">77.25<", page)
+        Dim export = site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{"SelectedNodeID_TextBox", "4101"}}, "Export_Button")
+        Assert.Contains("attachment", export.Content.Headers.ContentDisposition.ToString())
+        Assert.Contains("42.5", Body(export))
+        Assert.DoesNotContain("77.25", Body(export))
+    End Sub
+
+    <Fact>
+    Public Sub NodeStatusGreysNodesWithoutStatus()
+        AddNode(4201, "Has status", "WFM") : AddNode(4202, "No status", "WFM")
+        Site004.Sql("INSERT INTO NodeStatus (NodeID, Timestamp, BatteryStatus) VALUES (4201, @p0, 3)", DateTime.Now)
+        Dim page = site.Client.GetStringAsync(Site004.Url & "NodeStatus.aspx").Result
+        Assert.Matches("<tr style=""background-color:LightGrey;"">\s*<td>4202<", page)
+        Assert.Matches("<tr>\s*<td>4201<", page)
+    End Sub
+
+    <Fact>
+    Public Sub AlarmResetUpsClearsAllFlagsThenOneRow()
+        AddNode(4301, "UPS1 Bank1 Batt1", "UPS") : AddNode(4302, "UPS1 Bank1 Batt2", "UPS")
+        Site004.Sql("UPDATE NodeSettings SET LCL_Tripped = 1, UCL_Tripped = 1, BATT_Tripped = 1 WHERE NodeID IN (4301, 4302)")
+        site.PostBack("AlarmReset_UPS.aspx", New Dictionary(Of String, String), "Button1")
+        Assert.Equal(0, CInt(Site004.Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID IN (4301, 4302) AND (LCL_Tripped = 1 OR UCL_Tripped = 1)")))
+        Assert.Equal(2, CInt(Site004.Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID IN (4301, 4302) AND BATT_Tripped = 1")))
+        Dim page = site.Client.GetStringAsync(Site004.Url & "AlarmReset_UPS.aspx").Result
+        Dim index = Regex.Matches(page, "<tr>\s*<td><a[^>]*>Reset</a></td><td>(\d+)</td>").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList().IndexOf("4302")
+        site.PostBack("AlarmReset_UPS.aspx", New Dictionary(Of String, String) From {{"__EVENTTARGET", "ctl00$ContentPlaceHolder1$GridView1"}, {"__EVENTARGUMENT", "Reset$" & index}})
+        Assert.Equal(4301, CInt(Site004.Sql("SELECT NodeID FROM NodeSettings WHERE NodeID IN (4301, 4302) AND BATT_Tripped = 1")))
+    End Sub
+
+    <Fact>
+    Public Sub GraphSavesTheChosenNodesPictureWhereTheRequestSays()
+        AddNode(4103, "Boiler", "TALVITRA")
+        AddReadings(4103, Enumerable.Range(0, 60).Select(Function(i) 100.0 + i).ToList())
+        Dim file = Path.Combine(Site004.Folder, "c:/WGRlog/NodeReading_7_4103.png")
+        IO.File.Delete(file)
+        Dim range = "&SD=" & Uri.EscapeDataString(DateTime.Now.AddHours(-1).ToString("M/d/yyyy H:mm")) & "&ED=" & Uri.EscapeDataString(DateTime.Now.AddHours(1).ToString("M/d/yyyy H:mm"))
+        site.Client.GetStringAsync(Site004.Url & "Graph.aspx?CR=1&SID=7&NID=4103&FP=c:%5CWGRlog" & range).Wait()
+        Using bmp As New Bitmap(file)
+            ' the series is drawn in the first colour of the page's palette
+            Dim drawn = Enumerable.Range(0, bmp.Width \ 2).Any(Function(x) Enumerable.Range(0, bmp.Height \ 2).Any(Function(y) bmp.GetPixel(2 * x, 2 * y).ToArgb() = Color.SandyBrown.ToArgb()))
+            Assert.True(drawn)
+        End Using
+    End Sub
+
+    ''' <summary>Above the compression limit (2000 points) a steady node is drawn with at most half its points; below it, each point.</summary>
+    <Fact>
+    Public Sub GraphCompressesANodeWithManyPoints()
+        AddNode(4104, "Steady", "TALVITRA") : AddNode(4105, "Few", "TALVITRA")
+        AddReadings(4104, Enumerable.Repeat(50.0, 2100).ToList())
+        AddReadings(4105, {1.0, 2, 3, 4, 5})
+        Dim page = Body(site.PostBack("Graph.aspx", New Dictionary(Of String, String) From {{"SelectedNodeID_TextBox", "4104,4105"}, {"Tooltip_CheckBox", "on"}}, "AddNode_Button"))
+        Dim tips = Regex.Matches(page, "<area [^>]*title='(\d+)&lt;br").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
+        Assert.Equal(5, tips.Where(Function(t) t = "4105").Count())
+        Dim steady = tips.Where(Function(t) t = "4104").Count()
+        Assert.InRange(steady, 1, 1050)
+    End Sub
+
+    <Fact>
+    Public Sub AdminSavesTheDeviceListAndDeletesReadingsInARange()
+        Dim oldList = Site004.Sql("SELECT Modem_PhoneNum FROM SiteSettings")
+        Try
+            Dim page = Body(site.PostBack("admin.aspx", New Dictionary(Of String, String) From {{"DeviceType_CheckBoxList$0", Nothing}, {"DeviceType_CheckBoxList$1", "WFM"}, {"DeviceType_CheckBoxList$3", "WBM"}}, "Update_Button"))
+            Assert.Equal(";WFM;WBM", Site004.Sql("SELECT Modem_PhoneNum FROM SiteSettings"))
+            Assert.Contains(">WBM<", page)
+        Finally
+            Site004.Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", oldList)
+        End Try
+        Site004.Sql("INSERT INTO Readings (Timestamp, NodeID, Data) VALUES ('2001-01-01 10:00', 4106, 1), ('2001-01-03 10:00', 4106, 2)")
+        site.PostBack("admin.aspx", New Dictionary(Of String, String) From {{"StartDT_TextBox", "1/1/2001"}, {"EndDT_TextBox", "1/2/2001"}}, "Delete_Button")
+        Assert.Equal(2.0, CDbl(Site004.Sql("SELECT SUM(Data) FROM Readings WHERE NodeID = 4106")))
+    End Sub
+End Class
+
+' The chart data model the graph pages bind their series to.
+Public Class ChartModelTests
+    <Fact>
+    Public Sub ModelReadsTimeAndValueColumnsAndHasNoPointsWithoutATable()
+        Dim t As New DataTable()
+        t.Columns.Add("X", GetType(DateTime)) : t.Columns.Add("Y")
+        t.Rows.Add(#3/5/2024 10:00:00 AM#, "12.5") : t.Rows.Add(#3/5/2024 11:00:00 AM#, "-3")
+        Dim model As New ChartImportData.ChartOversizedDataBindModel(Nothing, t, "X", "Y")
+        Assert.Equal(2, model.Count)
+        Assert.Equal(#3/5/2024 11:00:00 AM#, model.GetXData(1))
+        Assert.Equal(#3/5/2024 10:00:00 AM#.ToOADate(), model.GetX(0))
+        Assert.Equal({-3.0}, model.GetY(1))
+        Assert.Equal(0, New ChartImportData.ChartOversizedDataBindModel(Nothing, Nothing, "X", "Y").Count)
+    End Sub
+End Class

@@ -1,0 +1,66 @@
+Imports System.Data.SqlClient
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Net
+Imports System.Net.Http
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+' Starts the site as its user does (scripts/start-site.sh) and drives 004's pages over HTTP as a
+' browser does: logged in as master, full postbacks with the page's own hidden fields.
+Public Class Site004
+    Public Const Url As String = "http://127.0.0.1:8080/"
+    Public Const Folder As String = "/tmp/lora-suite/site"
+    Private Const ConnStr As String = "Data Source=127.0.0.1,1433;Initial Catalog=TALVITRAData;User ID=sa;Password=sa"
+    Public ReadOnly Client As HttpClient
+
+    Public Sub New()
+        Dim d = AppDomain.CurrentDomain.BaseDirectory
+        While Not File.Exists(Path.Combine(d, "LoRaSensorSuite.sln"))
+            d = Path.GetDirectoryName(d.TrimEnd("/"c))
+        End While
+        Dim p = Process.Start(New ProcessStartInfo("bash", Path.Combine(d, "scripts/start-site.sh") & " nobuild") With {.UseShellExecute = False})
+        p.WaitForExit()
+        Client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()})
+        Client.DefaultRequestHeaders.Add("Accept-Language", "en-US")
+        PostBack("login.aspx", New Dictionary(Of String, String) From {{"Login1$UserName", "master"}, {"Login1$Password", "Talvitra1"}}, "Login1$LoginButton")
+    End Sub
+
+    ''' <summary>Opens the page, sets the fields named (by the end of their name) and clicks the button.</summary>
+    Public Function PostBack(page As String, values As Dictionary(Of String, String), Optional button As String = Nothing) As HttpResponseMessage
+        Dim html = Client.GetStringAsync(Url & page).Result
+        Dim form As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(html, "<input [^>]*>")
+            Dim tag = m.Value, name = Regex.Match(tag, "name=""([^""]+)"""), value = Regex.Match(tag, "value=""([^""]*)""")
+            If Not name.Success OrElse Regex.IsMatch(tag, "type=""(submit|image)""") OrElse (tag.Contains("type=""checkbox""") AndAlso Not tag.Contains("checked")) Then Continue For
+            form(name.Groups(1).Value) = If(value.Success, WebUtility.HtmlDecode(value.Groups(1).Value), "on")
+        Next
+        For Each m As Match In Regex.Matches(html, "<select name=""([^""]+)""[^>]*>\s*(?:<option[^>]*>[^<]*</option>\s*)*?<option selected=""selected"" value=""([^""]*)""")
+            form(m.Groups(1).Value) = m.Groups(2).Value
+        Next
+        Dim names = Regex.Matches(html, "name=""([^""]+)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
+        For Each kv In values
+            Dim name = If(names.FirstOrDefault(Function(n) n.EndsWith(kv.Key)), kv.Key)
+            If kv.Value Is Nothing Then form.Remove(name) Else form(name) = kv.Value
+        Next
+        If button IsNot Nothing Then form(names.First(Function(n) n.EndsWith(button))) = "x"
+        Dim body = String.Join("&", form.Select(Function(kv) WebUtility.UrlEncode(kv.Key) & "=" & WebUtility.UrlEncode(kv.Value)))
+        Return Client.PostAsync(Url & page, New StringContent(body, Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result
+    End Function
+
+    Public Shared Function Sql(text As String, ParamArray values() As Object) As Object
+        Using c As New SqlConnection(ConnStr)
+            c.Open()
+            Dim cmd As New SqlCommand(text, c)
+            For i = 0 To values.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i, values(i))
+            Next
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+End Class
+
+<CollectionDefinition("site004")>
+Public Class Site004Collection
+    Implements ICollectionFixture(Of Site004)
+End Class
