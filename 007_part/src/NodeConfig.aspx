@@ -1,4 +1,4 @@
-<%@ Page Language="C#" AutoEventWireup="false" Inherits="NodeConfig" MasterPageFile="~/Site.master" ClientIDMode="AutoID" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="NodeConfig" MasterPageFile="~/Site.master" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
     <syncfusion:WaitingPopup ID="WaitingPopup2" runat="server" />
     <asp:Label ID="Version_Label" runat="server" /><br />

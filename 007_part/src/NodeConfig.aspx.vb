@@ -414,7 +414,7 @@ Partial Public Class NodeConfig
                     Exit Sub
                 End If
 
-                Dim oSR As StreamReader = New StreamReader("c:\\WGRlog\\Nodeconfiguration.xls")
+                Dim oSR As StreamReader = New StreamReader("c:/WGRlog/Nodeconfiguration.xls")
                 ' Exported lines end in CR LF, so splitting on CR alone leaves a leading LF on
                 ' every element after the first. The Trim calls below remove it. The text after
                 ' the last CR LF is only that LF, so it counts as a blank row and is skipped.
@@ -553,8 +553,8 @@ Partial Public Class NodeConfig
                     End If
 
                     If (NodeIDmatch) Then
-                        ' The comparison is case-sensitive: only the exact text FALSE stores 0,
-                        ' and any other value, including False or 0, stores 1. An UPDATE never
+                        ' The comparison ignores case: FALSE or False (as the export writes it)
+                        ' stores 0, and any other value, including 0, stores 1. An UPDATE never
                         ' touches LCL_Tripped or UCL_Tripped. Only the INSERT takes them, from
                         ' columns 9 and 10.
                         sqlQuery = "UPDATE [dbo].[NodeSettings]" _
@@ -565,7 +565,7 @@ Partial Public Class NodeConfig
                         & ",[MaxValue]=@MaxValue" _
                         & ",[LCL]=@LCL" _
                         & ",[UCL]=@UCL" _
-                        & ",[SMSAlarm]=" & IIf(Fields(8) = "FALSE", "0", "1") _
+                        & ",[SMSAlarm]=" & IIf(UCase(Fields(8)) = "FALSE", "0", "1") _
                         & ",[Excursion_Limit]=@Excursion_Limit" _
                         & ",[DeviceID]=@DeviceID" _
                         & ",[Precision]=@Precision" _
@@ -611,9 +611,9 @@ Partial Public Class NodeConfig
                         & ",@MaxValue" _
                         & ",@LCL" _
                         & ",@UCL" _
-                        & "," & IIf(Fields(8) = "FALSE", "0", "1") _
-                        & "," & IIf(Fields(9) = "FALSE", "0", "1") _
-                        & "," & IIf(Fields(10) = "FALSE", "0", "1") _
+                        & "," & IIf(UCase(Fields(8)) = "FALSE", "0", "1") _
+                        & "," & IIf(UCase(Fields(9)) = "FALSE", "0", "1") _
+                        & "," & IIf(UCase(Fields(10)) = "FALSE", "0", "1") _
                         & ",@Excursion_Limit" _
                         & ",@DeviceID" _
                         & ",@Precision" _
@@ -675,7 +675,7 @@ Partial Public Class NodeConfig
                 Exit Sub
             End If
 
-            Dim oSR As StreamReader = New StreamReader("c:\\WGRlog\\Nodeconfiguration.xls")
+            Dim oSR As StreamReader = New StreamReader("c:/WGRlog/Nodeconfiguration.xls")
             Dim ImportData() As String = oSR.ReadToEnd().Split(vbCr)
             Dim ImportDataRow(0) As String
 
@@ -971,7 +971,7 @@ Partial Public Class NodeConfig
     Private Function UploadFile() As Boolean
         ' 10,000,000 bytes.
         Dim FileSizeLimitBytes As Integer = 10000000     ' Set file size limit
-        Dim UpLoadPath As String = "c:\wgrlog\Nodeconfiguration.xls"     ' Set file path on server
+        Dim UpLoadPath As String = "c:/WGRlog/Nodeconfiguration.xls"     ' Set file path on server
         Dim MyFile As HttpPostedFile = FileUpload1.PostedFile
 
         ' Returns False when nothing was posted, when the file is empty, or when saving throws.
@@ -1024,7 +1024,7 @@ Partial Public Class NodeConfig
 
                 ' Export, upload and import all share this single server file, so concurrent
                 ' requests overwrite each other's data.
-                Dim strFile As IO.StreamWriter = New IO.StreamWriter("c:\\WGRlog\\Nodeconfiguration.xls")
+                Dim strFile As IO.StreamWriter = New IO.StreamWriter("c:/WGRlog/Nodeconfiguration.xls")
 
 
                 ' The header is a single line of space-separated labels. The import skips its
@@ -1084,7 +1084,7 @@ Partial Public Class NodeConfig
                 myReader.Close()
                 connection.Close()
 
-                strFileName = New String("c:\\WGRlog\\Nodeconfiguration.xls")
+                strFileName = New String("c:/WGRlog/Nodeconfiguration.xls")
                 strSuggestedFileName = New String(NodeConfigFileName)
                 SendFile(strFileName, strSuggestedFileName)
             Catch ex As System.Exception
@@ -1126,7 +1126,7 @@ Partial Public Class NodeConfig
             Dim strFileName As String
             Dim strSuggestedFileName As String
 
-            Dim strFile As IO.StreamWriter = New IO.StreamWriter("c:\\WGRlog\\Nodeconfiguration.xls")
+            Dim strFile As IO.StreamWriter = New IO.StreamWriter("c:/WGRlog/Nodeconfiguration.xls")
 
 
             ' Same single-line header rule as the standard export. The 28 labels match the 27
@@ -1178,7 +1178,7 @@ Partial Public Class NodeConfig
             myReader.Close()
             connection.Close()
 
-            strFileName = New String("c:\\WGRlog\\Nodeconfiguration.xls")
+            strFileName = New String("c:/WGRlog/Nodeconfiguration.xls")
             strSuggestedFileName = New String(NodeConfigFileName)
             SendFile(strFileName, strSuggestedFileName)
         Catch ex As System.Exception

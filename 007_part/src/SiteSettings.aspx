@@ -29,7 +29,7 @@
         <ajaxToolkit:TabPanel ID="TabPanel_WSTM" runat="server" HeaderText="WSTM">
             <ContentTemplate>
                 <asp:Panel ID="Panel5" runat="server">
-                    <asp:CheckBoxList ID="WSTMReadings_CheckBoxList" runat="server" RepeatColumns="6">
+                    <asp:CheckBoxList ID="WSTMReadings_CheckBoxList" runat="server">
                         <asp:ListItem>Time Stamp</asp:ListItem><asp:ListItem>ID</asp:ListItem><asp:ListItem>Name</asp:ListItem>
                         <asp:ListItem>Location</asp:ListItem><asp:ListItem>Condition</asp:ListItem><asp:ListItem>Inlet Temp</asp:ListItem>
                         <asp:ListItem>Outlet Temp</asp:ListItem><asp:ListItem>Delta Temp</asp:ListItem><asp:ListItem>Cold Junction Temp</asp:ListItem>
