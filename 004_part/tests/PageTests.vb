@@ -16,7 +16,7 @@ Public Class PageTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Site004.Sql("DELETE FROM Readings WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM NodeStatus WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM NodeSettings WHERE NodeID BETWEEN 4100 AND 4399")
+        Site004.Sql("DELETE FROM Readings WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM WTRReadings WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM NodeStatus WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM NodeSettings WHERE NodeID BETWEEN 4100 AND 4399")
     End Sub
 
     Private Shared Sub AddNode(id As Integer, description As String, deviceType As String)
@@ -47,6 +47,23 @@ Public Class PageTests
         Assert.Contains("attachment", export.Content.Headers.ContentDisposition.ToString())
         Assert.Contains("42.5", Body(export))
         Assert.DoesNotContain("77.25", Body(export))
+    End Sub
+
+    <Fact>
+    Public Sub FreezerAlarmHistoryListsDoorOpeningsAndExcursions()
+        For channel = 0 To 3
+            AddNode(4120 + channel, "Freezer " & channel, "WFM")
+        Next
+        Site004.Sql("UPDATE NodeSettings SET LCL = -25, UCL = -15 WHERE NodeID = 4122; UPDATE NodeSettings SET NodeDetail = 'BINARY-O/C' WHERE NodeID = 4123")
+        For Each r In {({20, -20.0, 1.0}), ({10, -5.0, 0.0}), ({5, -20.0, 0.0})}
+            Dim t = DateTime.Now.AddMinutes(-r(0)).AddSeconds(-DateTime.Now.Second)
+            Site004.Sql("INSERT INTO WTRReadings (NodeID, Timestamp, Reading1, Reading2, Reading3, Reading4) VALUES (4120, @p0, 1, 2, @p1, @p2); INSERT INTO NodeStatus (NodeID, Timestamp, BatteryStatus) VALUES (4120, @p0, 3)", t, r(1), r(2))
+        Next
+        Dim page = Body(site.PostBack("AlarmHistory_freezer.aspx", New Dictionary(Of String, String) From {{"SelectedNodeID_TextBox", "4120"}}, "Update_Button"))
+        Dim rows = Regex.Matches(page, "<td[^>]*>4120</td>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
+        Assert.Equal(2, rows.Count)
+        Assert.Contains(">Upper Ctrl Limit<", rows(0))
+        Assert.Contains(">OPEN<", rows(1))
     End Sub
 
     <Fact>
