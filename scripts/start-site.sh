@@ -43,6 +43,7 @@ if [ -f "$site/nodeStatus.aspx" ]; then mkdir -p "$site/007" && mv -f "$site/nod
 mkdir -p "$site/c:/WGRlog" "$site/c:/TALVITRALog"
 if [ -d "$site/C:" ] && [ ! -L "$site/C:" ]; then cp -r "$site/C:/." "$site/c:/" && rm -rf "$site/C:"; fi
 [ -e "$site/C:" ] || ln -s "c:" "$site/C:"
+[ -e "$site/c:/wgrlog" ] || ln -s WGRlog "$site/c:/wgrlog"
 
 [ -x "$SUITE_ROOT/stubs/sqlserver/start.sh" ] && "$SUITE_ROOT/stubs/sqlserver/start.sh"
 
