@@ -104,9 +104,7 @@ Public Class Graph_BTRS_WSTM
         ' Insert code to initialize the page here.
         globalObject.Log("Enter Page_Load()", "TALVITRAWebApp", ModuleName)
         ' Try the page cache.
-        globalObject.SetPageCache(CType(Me, Page)) : If False Then
-            Return
-        End If
+        globalObject.SetPageCache(CType(Me, Page))
 
         ' Cleared on every run, so when a handler calls Page_Load again, an error shown by the
         ' earlier run in the same request is erased.
