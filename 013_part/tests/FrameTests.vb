@@ -36,7 +36,7 @@ Public Class FrameTests
             page = client.GetStringAsync(Site.Url & "default.aspx").Result
             Assert.Contains(">Reports<", page)
             Assert.Contains("href=""ExeSummary_ST.aspx""", page)
-            Assert.Contains("href=""Default_ST.aspx"">Readings<", page)
+            Assert.Matches("href=""Default_ST.aspx""[^>]*>Readings<", page)
             Assert.DoesNotContain("Default_TALVITRA.aspx", page)
         Finally
             Site.Sql("UPDATE SiteSettings SET Sitename = @p0, Modem_PhoneNum = @p1", oldName, oldList)
