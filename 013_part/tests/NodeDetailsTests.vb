@@ -43,7 +43,7 @@ Public Class NodeDetailsTests
     <Fact>
     Public Sub AddsTalvitraNodesPlainAndLoRaInEachMode()
         Process.Start("rm", "-f '" & Site.Folder & "/c:\\WGRlog\\CypressOPCTagInfo.csv'").WaitForExit()
-        Dim page = Save("DeviceDetail=TALVITRA", Values("NodeIDTextBox", "13001", "NameTextBox", "Plain 13001", "Unit_TextBox", "F", "Max_TextBox", "300", "LCL_TextBox", "50", "UCL_TextBox", "212"), "Update_Button")
+        Dim page = Save("NodeID=13001&DeviceDetail=TALVITRA", Values("NameTextBox", "Plain 13001", "Unit_TextBox", "F", "Max_TextBox", "300", "LCL_TextBox", "50", "UCL_TextBox", "212"), "Update_Button")
         Assert.Contains("window.opener.location.href = window.opener.location.href", page)
         Dim row = Site.Row("SELECT * FROM NodeSettings WHERE NodeID = 13001")
         Assert.Equal("F", row("Units")) : Assert.Equal(10.0, CDbl(row("LCL"))) : Assert.Equal(100.0, CDbl(row("UCL")))
@@ -51,7 +51,7 @@ Public Class NodeDetailsTests
         ' The OPC tag file is written (its Windows name is one file name in the working folder under Mono).
         Assert.Contains(Path.Combine(Site.Folder, "c:\\WGRlog\\CypressOPCTagInfo.csv"), Directory.GetFiles(Site.Folder))
 
-        Save("DeviceDetail=TALVITRA", Values("NodeIDTextBox", "200", "Channel_TextBox", "0", "Port_TextBox", "1", "GroupID_TextBox", "50", "Unit_TextBox", "psi"), "Update_Button", "LoRaCheckBox", "on")
+        Save("NodeID=&DeviceDetail=TALVITRA", Values("NodeIDTextBox", "200", "Channel_TextBox", "0", "Port_TextBox", "1", "GroupID_TextBox", "50", "Unit_TextBox", "psi"), "Update_Button", "LoRaCheckBox", "on")
         row = Site.Row("SELECT * FROM NodeSettings WHERE NodeID = 78536")
         Assert.Equal("LoRa NodeID 0/1/50/200", row("Description")) : Assert.Equal("LoRa, Valve", row("NodeDetail"))
 
