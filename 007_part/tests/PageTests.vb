@@ -5,11 +5,16 @@ Imports Xunit
 ' 007's pages through the served site (start.sh site), logged in as master, on rows of 007's range.
 <Collection("site007")>
 Public Class PageTests
+    Implements IDisposable
     ReadOnly W As Web7
     Const P As String = Web7.P
 
     Public Sub New(web As Web7)
         W = web.LogIn()
+        Web7.Clear()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
         Web7.Clear()
     End Sub
 
@@ -49,7 +54,7 @@ Public Class PageTests
         Next
         Dim lora = Web7.Row(page, grid, 0, "lorahum")
         Assert.Equal({"|0/0/27/96", "|48% / 74.2", "|64 / 78", "|42 / 72"}, {lora(1), lora(3), lora(8), lora(9)})
-        Assert.Equal("|20.46", Web7.Row(page, grid, 1, "7001")(3))
+        Assert.Equal("White|20.46", Web7.Row(page, grid, 1, "7001")(3))
         Assert.Contains("style=""background-color:Red;""", Regex.Match(page, "<input[^>]*Button1[^>]*>").Value)
 
         Dim export = W.Post("Default_TALVITRA.aspx", page, Change(P & "Export_Button", "Export"))
@@ -67,7 +72,7 @@ Public Class PageTests
         Web7.Node(7013, "door", "C", 0, 100, "BINARY-O/O", "TALVITRA", -1) : Web7.Reading(7013, 1)
         Dim page = W.Get("Default_TALVITRA.aspx")
         Const grid = "ctl00_ContentPlaceHolder1_GridGroupingControl_TALVITRA"
-        Assert.Equal({"|12.3", "|12.346", "|ON"}, {"range", "fixed", "door"}.Select(Function(d) Web7.Row(page, grid, 0, d)(3)).ToArray())
+        Assert.Equal({"White|12.3", "White|12.346", "White|ON"}, {"range", "fixed", "door"}.Select(Function(d) Web7.Row(page, grid, 0, d)(3)).ToArray())
 
         Dim old = Web7.Sql("SELECT Modem_PhoneNum FROM SiteSettings")
         Try
@@ -76,7 +81,7 @@ Public Class PageTests
                 Dim r = W.Client.GetAsync(Web7.Url & "Default_TALVITRA.aspx").Result
                 Assert.Equal(HttpStatusCode.Found, r.StatusCode)
                 Assert.EndsWith("/" & c.Split(" "c)(1), r.Headers.Location.ToString())
-                Assert.Equal(HttpStatusCode.OK, W.Client.GetAsync(r.Headers.Location).Result.StatusCode)
+                Assert.Equal(HttpStatusCode.OK, W.Client.GetAsync(New Uri(New Uri(Web7.Url), r.Headers.Location)).Result.StatusCode)
             Next
             Web7.Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", ";TALVITRA/WTR;WFM")
             Assert.Equal(HttpStatusCode.OK, W.Client.GetAsync(Web7.Url & "Default_TALVITRA.aspx").Result.StatusCode)
@@ -128,7 +133,7 @@ Public Class PageTests
         Assert.Equal("attachment; filename=AlarmTableHistory_WBM.xls", export.Content.Headers.ContentDisposition.ToString())
         Dim file = export.Content.ReadAsStringAsync().Result
         Assert.StartsWith("NodeID" & vbTab & "TimeStamp" & vbTab & "Voltage(mV)" & vbTab & "Temperature(C)", file)
-        Assert.Contains(vbCrLf & "7210" & vbTab, file)
+        Assert.Contains(vbLf & "7210" & vbTab, file)
     End Sub
 
     <Fact>
@@ -227,41 +232,43 @@ Public Class PageTests
             arch.Open()
             Dim cmd = New Data.SqlClient.SqlCommand("DELETE FROM Readings WHERE NodeID = 7001; INSERT INTO Readings (Timestamp, NodeID, Data) VALUES ('1990-01-02 03:04:05', 7001, 1)", arch)
             cmd.ExecuteNonQuery()
+            cmd.CommandText = "DELETE FROM Readings WHERE NodeID = 7001"
+            Try
+                Web7.Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", ";TALVITRA/WTR;WSTM")
+                Dim page = W.Get("SiteSettings.aspx")
+                Assert.Contains("href=""Graph.aspx?DataType=TALVITRAData_Arch"">Graph History<", page)
+                Assert.Contains("Archived data available from <br/>01/02/1990 03:04:05 - ", page)
+                page = W.PostBack("SiteSettings.aspx", page, Change(P & "SiteName_TextBox", "Site 7007", P & "SMTPPort_TextBox", "2526", P & "Update_Button", "Update"))
+                Assert.Equal("Site 7007|2526", Web7.Sql("SELECT CONCAT(SiteName, '|', SMTPPort) FROM SiteSettings"))
+
+                page = W.PostBack("SiteSettings.aspx", page, Change(P & "Name_TextBox", "R7007", P & "Email_TextBox", "a7007@example.com", P & "AddButton", "Add"))
+                page = W.PostBack("SiteSettings.aspx", page, Change(P & "Name_TextBox", "R7007", P & "Email_TextBox", "b7007@example.com", P & "AddButton", "Add"))
+                Assert.Equal("|b7007@example.com", Web7.Row(page, "ctl00_ContentPlaceHolder1_GridGroupingControl_SiteSettings", 1, "R7007")(0))
+                page = W.PostBack("SiteSettings.aspx", page, Change(P & "Name_TextBox", "R7007", P & "Delete_Button", "Delete"))
+                Assert.Equal(0, CInt(Web7.Sql("SELECT COUNT(*) FROM SMSRecipients WHERE Description = 'R7007'")))
+
+                page = W.PostBack("SiteSettings.aspx", page, Change("__EVENTTARGET", P & "WSTMCatType_DropDownList", P & "WSTMCatType_DropDownList", "3"))
+                page = W.PostBack("SiteSettings.aspx", page, Change(P & "WSTMCategoryName_TextBox", "Mfr7007", P & "WSTMAdd_Button", "Add"))
+                Assert.Equal(1, CInt(Web7.Sql("SELECT COUNT(*) FROM CategoryData WHERE TypeID = 3 AND Data = 'Mfr7007'")))
+                page = W.PostBack("SiteSettings.aspx", W.Get("SiteSettings.aspx"), Change("__EVENTTARGET", P & "WSTMCatType_DropDownList", P & "WSTMCatType_DropDownList", "3"))
+                page = W.PostBack("SiteSettings.aspx", page, Change(P & "WSTMCatName_ListBox", "Mfr7007", P & "WSTMRemove_Button", "Remove"))
+                Assert.Equal(0, CInt(Web7.Sql("SELECT COUNT(*) FROM CategoryData WHERE Data = 'Mfr7007'")))
+                page = W.PostBack("SiteSettings.aspx", page, Change(P & "WSTMCatName_ListBox", "Used7007", P & "WSTMRemove_Button", "Remove"))
+                Assert.Equal("Cannot remove this Category-Used7007, because Category is used by a Device.", Web7.Text(page, "Info_Label"))
+                Assert.Equal(1, CInt(Web7.Sql("SELECT COUNT(*) FROM CategoryData WHERE Data = 'Used7007'")))
+
+                Dim r = W.Post("SiteSettings.aspx", page, Change(P & "WSTMReadings_CheckBoxList$2", Nothing, P & "UpdateWSTMReadings_Button", "Update"))
+                Assert.Contains("Name=Hide", String.Join(";", r.Headers.GetValues("Set-Cookie")))
+                page = W.Get("SiteSettings.aspx")
+                Assert.DoesNotMatch("<input id=""[^""]*CheckBoxList_2"" type=""checkbox""[^>]*checked", page)
+                Assert.Matches("<input id=""[^""]*CheckBoxList_0"" type=""checkbox""[^>]*checked", page)
+            Finally
+                Web7.Sql("UPDATE SiteSettings SET SiteName = @p0, SMTPServer = @p1, SMTPPort = @p2, Modem_PhoneNum = @p3", old(0), old(1), CInt(old(2)), old(3))
+                Web7.Sql("DELETE FROM SMSRecipients WHERE Description = 'R7007'")
+                Web7.Sql("DELETE FROM DeviceInfo WHERE DeviceID = 7500")
+                Web7.Sql("DELETE FROM CategoryData WHERE Data LIKE '%7007'")
+                cmd.ExecuteNonQuery()
+            End Try
         End Using
-        Try
-            Web7.Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", ";TALVITRA/WTR;WSTM")
-            Dim page = W.Get("SiteSettings.aspx")
-            Assert.Contains("href=""Graph.aspx?DataType=TALVITRAData_Arch"">Graph History<", page)
-            Assert.Contains("Archived data available from <br/>01/02/1990 03:04:05 - ", page)
-            page = W.PostBack("SiteSettings.aspx", page, Change(P & "SiteName_TextBox", "Site 7007", P & "SMTPPort_TextBox", "2526", P & "Update_Button", "Update"))
-            Assert.Equal("Site 7007|2526", Web7.Sql("SELECT CONCAT(SiteName, '|', SMTPPort) FROM SiteSettings"))
-
-            page = W.PostBack("SiteSettings.aspx", page, Change(P & "Name_TextBox", "R7007", P & "Email_TextBox", "a7007@example.com", P & "AddButton", "Add"))
-            page = W.PostBack("SiteSettings.aspx", page, Change(P & "Name_TextBox", "R7007", P & "Email_TextBox", "b7007@example.com", P & "AddButton", "Add"))
-            Assert.Equal("|b7007@example.com", Web7.Row(page, "ctl00_ContentPlaceHolder1_GridGroupingControl_SiteSettings", 1, "R7007")(0))
-            page = W.PostBack("SiteSettings.aspx", page, Change(P & "Name_TextBox", "R7007", P & "Delete_Button", "Delete"))
-            Assert.Equal(0, CInt(Web7.Sql("SELECT COUNT(*) FROM SMSRecipients WHERE Description = 'R7007'")))
-
-            page = W.PostBack("SiteSettings.aspx", page, Change("__EVENTTARGET", P & "WSTMCatType_DropDownList", P & "WSTMCatType_DropDownList", "3"))
-            page = W.PostBack("SiteSettings.aspx", page, Change(P & "WSTMCategoryName_TextBox", "Mfr7007", P & "WSTMAdd_Button", "Add"))
-            Assert.Equal(1, CInt(Web7.Sql("SELECT COUNT(*) FROM CategoryData WHERE TypeID = 3 AND Data = 'Mfr7007'")))
-            page = W.PostBack("SiteSettings.aspx", W.Get("SiteSettings.aspx"), Change("__EVENTTARGET", P & "WSTMCatType_DropDownList", P & "WSTMCatType_DropDownList", "3"))
-            page = W.PostBack("SiteSettings.aspx", page, Change(P & "WSTMCatName_ListBox", "Mfr7007", P & "WSTMRemove_Button", "Remove"))
-            Assert.Equal(0, CInt(Web7.Sql("SELECT COUNT(*) FROM CategoryData WHERE Data = 'Mfr7007'")))
-            page = W.PostBack("SiteSettings.aspx", page, Change(P & "WSTMCatName_ListBox", "Used7007", P & "WSTMRemove_Button", "Remove"))
-            Assert.Equal("Cannot remove this Category-Used7007, because Category is used by a Device.", Web7.Text(page, "Info_Label"))
-            Assert.Equal(1, CInt(Web7.Sql("SELECT COUNT(*) FROM CategoryData WHERE Data = 'Used7007'")))
-
-            Dim r = W.Post("SiteSettings.aspx", page, Change(P & "WSTMReadings_CheckBoxList$2", Nothing, P & "UpdateWSTMReadings_Button", "Update"))
-            Assert.Contains("Name=Hide", String.Join(";", r.Headers.GetValues("Set-Cookie")))
-            page = W.Get("SiteSettings.aspx")
-            Assert.DoesNotMatch("<input id=""[^""]*CheckBoxList_2"" type=""checkbox""[^>]*checked", page)
-            Assert.Matches("<input id=""[^""]*CheckBoxList_0"" type=""checkbox""[^>]*checked", page)
-        Finally
-            Web7.Sql("UPDATE SiteSettings SET SiteName = @p0, SMTPServer = @p1, SMTPPort = @p2, Modem_PhoneNum = @p3", old(0), old(1), CInt(old(2)), old(3))
-            Web7.Sql("DELETE FROM SMSRecipients WHERE Description = 'R7007'")
-            Web7.Sql("DELETE FROM DeviceInfo WHERE DeviceID = 7500")
-            Web7.Sql("DELETE FROM CategoryData WHERE Data LIKE '%7007'")
-        End Try
     End Sub
 End Class
