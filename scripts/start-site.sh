@@ -30,7 +30,7 @@ fi
 
 # Whatever assemblies exist are copied; markup and Web.config of every part.
 for part in 004_part 005_part 007_part 013_part; do
-  cp -u "$SUITE_ROOT/$part"/src/bin/Debug/net48/*.dll "$site/bin/" 2>/dev/null || true
+  changed=$changed$(cp -u -v "$SUITE_ROOT/$part"/src/bin/Debug/net48/*.dll "$site/bin/" 2>/dev/null || true)
   for f in "$SUITE_ROOT/$part"/src/*.aspx "$SUITE_ROOT/$part"/src/*.master; do
     [ -f "$f" ] && cp -u "$f" "$site/"
   done
@@ -47,6 +47,12 @@ if [ -d "$site/C:" ] && [ ! -L "$site/C:" ]; then cp -r "$site/C:/." "$site/c:/"
 
 [ -x "$SUITE_ROOT/stubs/sqlserver/start.sh" ] && "$SUITE_ROOT/stubs/sqlserver/start.sh"
 
+# New assemblies: restart the FastCGI server now rather than when ASP.NET notices them mid-request.
+if [ -n "$changed" ] && [ -f "$run/fastcgi.pid" ]; then
+  kill "$(cat "$run/fastcgi.pid")" 2>/dev/null || true
+  for i in $(seq 1 50); do kill -0 "$(cat "$run/fastcgi.pid")" 2>/dev/null || break; sleep 0.2; done
+  rm -f "$run/fastcgi.pid"
+fi
 if ! { [ -f "$run/fastcgi.pid" ] && kill -0 "$(cat "$run/fastcgi.pid")" 2>/dev/null; }; then
   cd "$site"
   setsid fastcgi-mono-server4 --applications=/:"$site" --socket=tcp:127.0.0.1:9080 \
