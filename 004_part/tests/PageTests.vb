@@ -47,6 +47,7 @@ Public Class PageTests
         Assert.Contains("attachment", export.Content.Headers.ContentDisposition.ToString())
         Assert.Contains("42.5", Body(export))
         Assert.DoesNotContain("77.25", Body(export))
+        Assert.DoesNotContain("__VIEWSTATE", Body(export))   ' the download ends with the data, not the page
     End Sub
 
     <Fact>
