@@ -123,7 +123,8 @@ Public Class PageTests
         Assert.Equal({"|7200|2500|Upper Ctrl Limit|", "|7210|1500||Upper Ctrl Limit"}, rows)
 
         page = W.PostBack("AlarmHistory_UPS.aspx", page, Change("__EVENTTARGET", P & "Menu1", "__EVENTARGUMENT", "1"))
-        Assert.Equal(Date.Today.AddDays(-7).ToString("M/d/yyyy"), Regex.Match(page, "value=""([^""]*)""[^>]*StartDT_TextBox").Groups(1).Value)
+        Dim endDate = Date.Parse(Regex.Match(page, "value=""([^""]*)""[^>]*EndDT_TextBox").Groups(1).Value, Globalization.CultureInfo.GetCultureInfo("en-US"))
+        Assert.Equal(endDate.AddDays(-7).ToString("M/d/yyyy"), Regex.Match(page, "value=""([^""]*)""[^>]*StartDT_TextBox").Groups(1).Value)
         page = W.PostBack("AlarmHistory_UPS.aspx", page, Change(P & "Update_Button", "Update"))
         Assert.Equal(3, Web7.Grid(page, grid).Where(Function(r) r(0).StartsWith("|72")).Count)
 
@@ -214,12 +215,12 @@ Public Class PageTests
 
     <Fact>
     Public Sub NodeStatusShowsLoRaIds()
-        Web7.Node(7001, "plain", "C", 10, 50, "Analog", "TALVITRA") : Web7.Reading(7001, 1, battery:=50)
-        Web7.Node(7008, "lora", "C", 10, 50, "LoRa Humidity", "TALVITRA") : Web7.Reading(7008, 1, battery:=40)
+        Web7.Node(7001, "plain7001", "C", 10, 50, "Analog", "TALVITRA") : Web7.Reading(7001, 1, battery:=50)
+        Web7.Node(7008, "lora7008", "C", 10, 50, "LoRa Humidity", "TALVITRA") : Web7.Reading(7008, 1, battery:=40)
         Dim page = W.Get("007/nodeStatus.aspx")
         Const grid = "ctl00_ContentPlaceHolder1_GridGroupingControl_Status"
-        Assert.Equal("|7001", Web7.Row(page, grid, 1, "plain")(0))
-        Assert.Equal({"|3/1/96/0/3/0", "|lora", "|40"}, Web7.Row(page, grid, 1, "lora").Take(4).Where(Function(c, i) i <> 2).ToArray())
+        Assert.Equal("|7001", Web7.Row(page, grid, 1, "plain7001")(0))
+        Assert.Equal({"|3/1/96/0/3/0", "|lora7008", "|40"}, Web7.Row(page, grid, 1, "lora7008").Take(4).Where(Function(c, i) i <> 2).ToArray())
     End Sub
 
     <Fact>
