@@ -198,6 +198,7 @@ Public Class PageTests
         Web7.Reading(7009, 1)
         page = W.PostBack("NodeConfig.aspx?DeviceDetail=TALVITRA", W.Get("NodeConfig.aspx?DeviceDetail=TALVITRA"), Change(P & "NodeIDTextBox", "7009", P & "Delete_Button", "Delete"))
         Assert.Equal(0, CInt(Web7.Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID = 7009")) + CInt(Web7.Sql("SELECT COUNT(*) FROM Readings WHERE NodeID = 7009")))
+        Assert.Contains("NodeID 7009 deleted.", W.Get("logdata.aspx?NODECONFIG"))
         page = W.PostBack("NodeConfig.aspx?DeviceDetail=TALVITRA", page, Change(P & "NodeIDTextBox", "7x", P & "Delete_Button", "Delete"))
         Assert.Equal("Please verify the input and try again.", Web7.Text(page, "ErrorDisplay_Label"))
 
