@@ -599,7 +599,7 @@ Partial Class AlarmHistory_UPS
         ' A manual date change clears the highlighted period, because the range no longer matches
         ' a menu item.
         For Each menuitem In Menu1.Items
-            menuitem.Selected = False
+            Try : menuitem.Selected = False : Catch ex As NullReferenceException : End Try ' Mono's Menu throws once it has cleared the selected item
         Next
 
     End Sub

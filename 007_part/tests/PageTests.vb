@@ -130,6 +130,8 @@ Public Class PageTests
 
         page = W.PostBack("AlarmHistory_UPS.aspx", page, Change(P & "UPS_DropDownList", "U7", P & "Bank_DropDownList", "B1", P & "Battery_ListBox", "2", P & "Update_Button", "Update"))
         Assert.Equal({"|7210"}, Web7.Grid(page, grid).Skip(1).Select(Function(r) r(0)).ToArray())
+        Dim bad = W.PostBack("AlarmHistory_UPS.aspx", page, Change(P & "StartDT_TextBox", "13/45/2026", P & "Update_Button", "Update"))
+        Assert.Equal("Please verify the input and try again.", Web7.Text(bad, "ErrorDisplay_Label"))
         Dim export = W.Post("AlarmHistory_UPS.aspx", page, Change(P & "Export_Button", "Export"))
         Assert.Equal("attachment; filename=AlarmTableHistory_WBM.xls", export.Content.Headers.ContentDisposition.ToString())
         Dim file = export.Content.ReadAsStringAsync().Result

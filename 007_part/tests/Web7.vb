@@ -65,8 +65,9 @@ Public Class Web7
     ''' <summary>Posts back and returns the page it answers with.</summary>
     Public Function PostBack(page As String, html As String, changes As Dictionary(Of String, String)) As String
         Dim r = Post(page, html, changes)
-        Assert.Equal(HttpStatusCode.OK, r.StatusCode)
-        Return r.Content.ReadAsStringAsync().Result
+        Dim answer = r.Content.ReadAsStringAsync().Result
+        Assert.True(r.StatusCode = HttpStatusCode.OK, r.StatusCode.ToString() & " " & Regex.Match(answer, "\[System\.\w+Exception\][^<]*").Value)
+        Return answer
     End Function
 
     Public Function Upload(page As String, html As String, changes As Dictionary(Of String, String), fileField As String, data As String) As String
