@@ -221,9 +221,9 @@ Partial Class AlarmHistory_UPS
         NodeInfo1 = ""
 
         If (UPS_DropDownList.SelectedValue = "ALL") Then
-            ' With UPS set to ALL, the battery list built above is not used. The returned string
-            ' must not be empty here, or Remove(0, 1) throws.
-            NodeInfo1 = globalObject.GetNodeIDListFromDescription("ALL", Nothing, "").ToString.Remove(0, 1)
+            ' With UPS set to ALL, the battery list built above is not used. Without battery nodes
+            ' the returned string is empty and so is the node list.
+            NodeInfo1 = Mid(globalObject.GetNodeIDListFromDescription("ALL", Nothing, ""), 2)
         Else
             NodeList = globalObject.GetNodeIDListFromDescription(SelectedBatteryList_str, Nothing, "")
 

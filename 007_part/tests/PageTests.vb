@@ -106,6 +106,7 @@ Public Class PageTests
 
     <Fact>
     Public Sub UpsAlarmHistoryByFilterRangeAndMenuWithExport()
+        W.Get("AlarmHistory_UPS.aspx") ' opens without battery nodes too
         For Each b In {7200, 7210}
             Web7.Node(b, "U7_B1_" & (b - 7190) \ 10, "mV", 1000, 2000, "Analog", "WBM")
             Web7.Node(b + 1, "U7_B1_" & (b - 7190) \ 10 & " T", "C", 0, 40, "Analog", "WBM")
