@@ -63,6 +63,7 @@ Public Class PageTests
         Assert.Contains("nodata" & vbTab & "7002" & vbTab, file)
         Assert.Matches("lorahum\t0/0/27/96\t[^\t]*\t48% / 74.2\tC\t", file)
         Assert.Contains(vbTab & "No Data" & vbTab, file)
+        Assert.DoesNotContain("<html", file)
     End Sub
 
     <Fact>
@@ -189,6 +190,7 @@ Public Class PageTests
         Dim export = W.Post("NodeConfig.aspx?DeviceDetail=TALVITRA", page, Change(P & "FileExport_Button", "Export"))
         Assert.Equal("attachment; filename=Nodeconfiguration.xls", export.Content.Headers.ContentDisposition.ToString())
         Dim lines = export.Content.ReadAsStringAsync().Result.Split({vbCrLf}, StringSplitOptions.None)
+        Assert.Equal("", lines.Last())
         Dim line3 = lines.Single(Function(l) l.StartsWith("7003" & vbTab))
         Assert.StartsWith("7003" & vbTab & "third" & vbTab & "60" & vbTab & "C" & vbTab & "0" & vbTab & "100" & vbTab & "10" & vbTab & "50" & vbTab & "False", line3)
         Dim file = lines(0) & vbCrLf & lines.Single(Function(l) l.StartsWith("7001" & vbTab)).Replace(vbTab & "ok" & vbTab, vbTab & "edited" & vbTab) & vbCrLf &
