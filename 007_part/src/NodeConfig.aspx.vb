@@ -1216,7 +1216,7 @@ Partial Public Class NodeConfig
                     .Flush()
                     ' Response.End stops the request by raising ThreadAbortException, which the
                     ' Catch below also receives before the abort continues.
-                    .SuppressContent = True : .End()
+                    .End()
                 End With
 
             Else
