@@ -282,6 +282,7 @@ Partial Public Class AlarmHistory_ST
         ' Response.End stops the page markup from being appended to the file.
         context.Response.ContentType = "text/csv"
         context.Response.AppendHeader("Content-Disposition", "attachment; filename=AlarmHistory_ST.xls")
+        context.Response.Flush() : context.Response.SuppressContent = True
         context.Response.End()
 
     End Sub

@@ -283,6 +283,7 @@ Partial Public Class AlarmHistory_freezer
 
             ' Response.End stops the page here, so only the file is sent and the exit log line
             ' below is not reached after a successful export.
+            HttpContext.Current.Response.Flush() : HttpContext.Current.Response.SuppressContent = True
             HttpContext.Current.Response.End()
         Catch ex As Exception
             globalObject.WriteToEventLog(ex.Message, EventLogEntryType.Error)

@@ -219,6 +219,7 @@ Partial Public Class Diagnostic_History_WSTM
         ' The content is tab-separated text served with a text/csv type and an .xls file name.
         context.Response.AppendHeader("Content-Disposition", "attachment; filename=" + "WSTMDiagnosticHistory" + ".xls")
         ' End stops the request here, so no page markup follows the data.
+        context.Response.Flush() : context.Response.SuppressContent = True
         context.Response.End()
 
     End Sub

@@ -804,6 +804,7 @@ Partial Public Class Graph
 
             currentContext.Response.ContentType = "text/csv"
             currentContext.Response.AppendHeader("Content-Disposition", "attachment; filename=TALVITRAGraphData.xls")
+            currentContext.Response.Flush() : currentContext.Response.SuppressContent = True
             currentContext.Response.End()
         Catch ex As Exception
             ErrorDisplay_Label.Text = globalObject.Error_Message

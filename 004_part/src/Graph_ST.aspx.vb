@@ -1082,6 +1082,7 @@ Public Class Graph_ST
             PageContext.Response.ContentType = "text/csv"
             PageContext.Response.AppendHeader("Content-Disposition", "attachment; filename=WSTMGraphData.xls")
 
+            PageContext.Response.Flush() : PageContext.Response.SuppressContent = True
             PageContext.Response.End()
 
         Catch ex As Exception

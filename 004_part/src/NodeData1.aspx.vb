@@ -39,6 +39,7 @@ Public Partial Class NodeData1
 
         GridView1.RenderControl(htmlWrite)
         Response.Write(stringWrite.ToString())
+        Response.Flush() : Response.SuppressContent = True
         Response.End()
 
         GridView1.AllowPaging = True

@@ -437,6 +437,7 @@ Public Class Table
             ' Response.End stops the request by raising ThreadAbortException. The Catch below sees
             ' it, and the exception is raised again after the Catch, so the exit log line is not
             ' reached after a normal export.
+            Context.Response.Flush() : Context.Response.SuppressContent = True
             Context.Response.End()
         Catch ex As Exception
             ErrorDisplay_Label.Text = globalObject.Error_Message

@@ -257,6 +257,7 @@ Partial Public Class Table_Freezer
             currentContext.Response.AppendHeader("Content-Disposition", "attachment; filename=TableHistory_WFM.xls")
             ' Response.End stops the request, so the exit log line below is not reached on
             ' success.
+            currentContext.Response.Flush() : currentContext.Response.SuppressContent = True
             currentContext.Response.End()
 
         Catch ex As Exception

@@ -487,6 +487,7 @@ Partial Class AlarmHistory_UPS
             currentContext.Response.ContentType = "text/csv"
             currentContext.Response.AppendHeader("Content-Disposition", "attachment; filename=AlarmTableHistory_WBM.xls")
             ' Ends the response here so page markup is not appended to the downloaded file.
+            currentContext.Response.Flush() : currentContext.Response.SuppressContent = True
             currentContext.Response.End()
         Catch ex As Exception
             globalObject.Log(ex.Message(), "TALVITRAWebApp", ModuleName)

@@ -341,6 +341,7 @@ Partial Public Class Default_TALVITRA
             ' Response.End ends the request by throwing ThreadAbortException. The Catch below also
             ' receives it, writes it to the event log and logs it. The exit log line is not
             ' reached after a successful export.
+            context.Response.Flush() : context.Response.SuppressContent = True
             context.Response.End()
         Catch ex As Exception
             globalObject.WriteToEventLog(ex.Message, EventLogEntryType.Error)

@@ -264,6 +264,7 @@ namespace Syncfusion.Web.UI.WebControls.Grid.Grouping
             r.ContentType = "application/vnd.ms-excel";
             r.AddHeader("Content-Disposition", "attachment; filename=" + fileName);
             r.Write("<html><head><meta charset=\"utf-8\"></head><body>" + sw + "</body></html>");
+            r.Flush(); r.SuppressContent = true;   // Mono's End does not always stop the page
             r.End();
         }
     }
