@@ -11,7 +11,6 @@ Imports Svc = WGRSMSService
 Public Class ServiceTests
     Implements IDisposable
 
-    Const Db As String = "Data Source=127.0.0.1,1433;Initial Catalog=TALVITRAData;User ID=sa;Password=sa"
     Const MailDir As String = "/tmp/lora-suite/mail"
     Const CommandsFile As String = "/tmp/lora-suite/talvitra-commands.txt"
     ReadOnly LogFile As String = Path.Combine(Environment.CurrentDirectory, "C:", "WGRlog", "WGRSMSService_Log.txt")
@@ -53,17 +52,6 @@ Public Class ServiceTests
             Threading.Thread.Sleep(1500)
         End Try
     End Sub
-
-    Private Shared Function Sql(text As String, ParamArray values() As Object) As Object
-        Using con As New SqlConnection(Db)
-            con.Open()
-            Dim cmd As New SqlCommand(text, con)
-            For i = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
 
     ' NodeSettings row: id, description, units, LCL, UCL, excursion limit, DeviceID, NodeDetail, DeviceType, DeviceDetail
     Private Shared Sub Node(id As Integer, desc As String, units As String, lcl As Double, ucl As Double, limit As Integer,

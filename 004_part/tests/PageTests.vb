@@ -16,11 +16,11 @@ Public Class PageTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Site004.Sql("DELETE FROM Readings WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM WTRReadings WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM NodeStatus WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM NodeSettings WHERE NodeID BETWEEN 4100 AND 4399")
+        Sql("DELETE FROM Readings WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM WTRReadings WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM NodeStatus WHERE NodeID BETWEEN 4100 AND 4399; DELETE FROM NodeSettings WHERE NodeID BETWEEN 4100 AND 4399")
     End Sub
 
     Private Shared Sub AddNode(id As Integer, description As String, deviceType As String)
-        Site004.Sql("INSERT INTO NodeSettings (NodeID, Description, Units, LCL, UCL, NodeDetail, DeviceType, DeviceDetail, DeviceID) VALUES (@p0, @p1, 'PSI', 0, 500, 'Pressure', @p2, @p2, @p0)", id, description, deviceType)
+        Sql("INSERT INTO NodeSettings (NodeID, Description, Units, LCL, UCL, NodeDetail, DeviceType, DeviceDetail, DeviceID) VALUES (@p0, @p1, 'PSI', 0, 500, 'Pressure', @p2, @p2, @p0)", id, description, deviceType)
     End Sub
 
     ''' <summary>Readings of a node, one a second back from now, as one statement per 500 rows.</summary>
@@ -28,7 +28,7 @@ Public Class PageTests
         Dim start = DateTime.Now.AddMinutes(-50)
         For first = 0 To values.Count - 1 Step 500
             Dim rows = Enumerable.Range(first, Math.Min(500, values.Count - first)).Select(Function(i) String.Format(Globalization.CultureInfo.InvariantCulture, "('{0:yyyy-MM-dd HH:mm:ss}', {1}, {2})", start.AddSeconds(i), id, values(i)))
-            Site004.Sql("INSERT INTO Readings (Timestamp, NodeID, Data) VALUES " & String.Join(",", rows))
+            Sql("INSERT INTO Readings (Timestamp, NodeID, Data) VALUES " & String.Join(",", rows))
         Next
     End Sub
 
@@ -55,10 +55,10 @@ Public Class PageTests
         For channel = 0 To 3
             AddNode(4120 + channel, "Freezer " & channel, "WFM")
         Next
-        Site004.Sql("UPDATE NodeSettings SET LCL = -25, UCL = -15 WHERE NodeID = 4122; UPDATE NodeSettings SET NodeDetail = 'BINARY-O/C' WHERE NodeID = 4123")
+        Sql("UPDATE NodeSettings SET LCL = -25, UCL = -15 WHERE NodeID = 4122; UPDATE NodeSettings SET NodeDetail = 'BINARY-O/C' WHERE NodeID = 4123")
         For Each r In {({20, -20.0, 1.0}), ({10, -5.0, 0.0}), ({5, -20.0, 0.0})}
             Dim t = DateTime.Now.AddMinutes(-r(0)).AddSeconds(-DateTime.Now.Second)
-            Site004.Sql("INSERT INTO WTRReadings (NodeID, Timestamp, Reading1, Reading2, Reading3, Reading4) VALUES (4120, @p0, 1, 2, @p1, @p2); INSERT INTO NodeStatus (NodeID, Timestamp, BatteryStatus) VALUES (4120, @p0, 3)", t, r(1), r(2))
+            Sql("INSERT INTO WTRReadings (NodeID, Timestamp, Reading1, Reading2, Reading3, Reading4) VALUES (4120, @p0, 1, 2, @p1, @p2); INSERT INTO NodeStatus (NodeID, Timestamp, BatteryStatus) VALUES (4120, @p0, 3)", t, r(1), r(2))
         Next
         Dim page = Body(site.PostBack("AlarmHistory_freezer.aspx", New Dictionary(Of String, String) From {{"SelectedNodeID_TextBox", "4120"}}, "Update_Button"))
         Dim rows = Regex.Matches(page, "<td[^>]*>4120</td>(.*?)</tr>", RegexOptions.Singleline).Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
@@ -70,7 +70,7 @@ Public Class PageTests
     <Fact>
     Public Sub NodeStatusGreysNodesWithoutStatus()
         AddNode(4201, "Has status", "WFM") : AddNode(4202, "No status", "WFM")
-        Site004.Sql("INSERT INTO NodeStatus (NodeID, Timestamp, BatteryStatus) VALUES (4201, @p0, 3)", DateTime.Now)
+        Sql("INSERT INTO NodeStatus (NodeID, Timestamp, BatteryStatus) VALUES (4201, @p0, 3)", DateTime.Now)
         Dim page = site.Client.GetStringAsync(Site004.Url & "NodeStatus.aspx").Result
         Assert.Matches("<tr style=""background-color:LightGrey;"">\s*<td>4202<", page)
         Assert.Matches("<tr>\s*<td>4201<", page)
@@ -79,14 +79,14 @@ Public Class PageTests
     <Fact>
     Public Sub AlarmResetUpsClearsAllFlagsThenOneRow()
         AddNode(4301, "UPS1 Bank1 Batt1", "UPS") : AddNode(4302, "UPS1 Bank1 Batt2", "UPS")
-        Site004.Sql("UPDATE NodeSettings SET LCL_Tripped = 1, UCL_Tripped = 1, BATT_Tripped = 1 WHERE NodeID IN (4301, 4302)")
+        Sql("UPDATE NodeSettings SET LCL_Tripped = 1, UCL_Tripped = 1, BATT_Tripped = 1 WHERE NodeID IN (4301, 4302)")
         site.PostBack("AlarmReset_UPS.aspx", New Dictionary(Of String, String), "Button1")
-        Assert.Equal(0, CInt(Site004.Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID IN (4301, 4302) AND (LCL_Tripped = 1 OR UCL_Tripped = 1)")))
-        Assert.Equal(2, CInt(Site004.Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID IN (4301, 4302) AND BATT_Tripped = 1")))
+        Assert.Equal(0, CInt(Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID IN (4301, 4302) AND (LCL_Tripped = 1 OR UCL_Tripped = 1)")))
+        Assert.Equal(2, CInt(Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID IN (4301, 4302) AND BATT_Tripped = 1")))
         Dim page = site.Client.GetStringAsync(Site004.Url & "AlarmReset_UPS.aspx").Result
         Dim index = Regex.Matches(page, "<tr>\s*<td><a[^>]*>Reset</a></td><td>(\d+)</td>").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList().IndexOf("4302")
         site.PostBack("AlarmReset_UPS.aspx", New Dictionary(Of String, String) From {{"__EVENTTARGET", "ctl00$ContentPlaceHolder1$GridView1"}, {"__EVENTARGUMENT", "Reset$" & index}})
-        Assert.Equal(4301, CInt(Site004.Sql("SELECT NodeID FROM NodeSettings WHERE NodeID IN (4301, 4302) AND BATT_Tripped = 1")))
+        Assert.Equal(4301, CInt(Sql("SELECT NodeID FROM NodeSettings WHERE NodeID IN (4301, 4302) AND BATT_Tripped = 1")))
     End Sub
 
     <Fact>
@@ -119,17 +119,17 @@ Public Class PageTests
 
     <Fact>
     Public Sub AdminSavesTheDeviceListAndDeletesReadingsInARange()
-        Dim oldList = Site004.Sql("SELECT Modem_PhoneNum FROM SiteSettings")
+        Dim oldList = Sql("SELECT Modem_PhoneNum FROM SiteSettings")
         Try
             Dim page = Body(site.PostBack("admin.aspx", New Dictionary(Of String, String) From {{"DeviceType_CheckBoxList$0", Nothing}, {"DeviceType_CheckBoxList$1", "WFM"}, {"DeviceType_CheckBoxList$3", "WBM"}}, "Update_Button"))
-            Assert.Equal(";WFM;WBM", Site004.Sql("SELECT Modem_PhoneNum FROM SiteSettings"))
+            Assert.Equal(";WFM;WBM", Sql("SELECT Modem_PhoneNum FROM SiteSettings"))
             Assert.Contains(">WBM<", page)
         Finally
-            Site004.Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", oldList)
+            Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", oldList)
         End Try
-        Site004.Sql("INSERT INTO Readings (Timestamp, NodeID, Data) VALUES ('2001-01-01 10:00', 4106, 1), ('2001-01-03 10:00', 4106, 2)")
+        Sql("INSERT INTO Readings (Timestamp, NodeID, Data) VALUES ('2001-01-01 10:00', 4106, 1), ('2001-01-03 10:00', 4106, 2)")
         site.PostBack("admin.aspx", New Dictionary(Of String, String) From {{"StartDT_TextBox", "1/1/2001"}, {"EndDT_TextBox", "1/2/2001"}}, "Delete_Button")
-        Assert.Equal(2.0, CDbl(Site004.Sql("SELECT SUM(Data) FROM Readings WHERE NodeID = 4106")))
+        Assert.Equal(2.0, CDbl(Sql("SELECT SUM(Data) FROM Readings WHERE NodeID = 4106")))
     End Sub
 End Class
 

@@ -11,7 +11,6 @@ Imports Xunit
 Public Class Site004
     Public Const Url As String = "http://127.0.0.1:8080/"
     Public Const Folder As String = "/tmp/lora-suite/site"
-    Private Const ConnStr As String = "Data Source=127.0.0.1,1433;Initial Catalog=TALVITRAData;User ID=sa;Password=sa"
     Public ReadOnly Client As HttpClient
 
     Public Sub New()
@@ -48,16 +47,6 @@ Public Class Site004
         Return Client.PostAsync(Url & page, New StringContent(body, Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result
     End Function
 
-    Public Shared Function Sql(text As String, ParamArray values() As Object) As Object
-        Using c As New SqlConnection(ConnStr)
-            c.Open()
-            Dim cmd As New SqlCommand(text, c)
-            For i = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
 End Class
 
 <CollectionDefinition("site004")>

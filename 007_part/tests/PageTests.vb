@@ -75,19 +75,19 @@ Public Class PageTests
         Const grid = "ctl00_ContentPlaceHolder1_GridGroupingControl_TALVITRA"
         Assert.Equal({"White|12.3", "White|12.346", "White|ON"}, {"range", "fixed", "door"}.Select(Function(d) Web7.Row(page, grid, 0, d)(3)).ToArray())
 
-        Dim old = Web7.Sql("SELECT Modem_PhoneNum FROM SiteSettings")
+        Dim old = Sql("SELECT Modem_PhoneNum FROM SiteSettings")
         Try
             For Each c In {";WBM Default_UPS.aspx", " Admin.aspx"}
-                Web7.Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", c.Split(" "c)(0))
+                Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", c.Split(" "c)(0))
                 Dim r = W.Client.GetAsync(Web7.Url & "Default_TALVITRA.aspx").Result
                 Assert.Equal(HttpStatusCode.Found, r.StatusCode)
                 Assert.EndsWith("/" & c.Split(" "c)(1), r.Headers.Location.ToString())
                 Assert.Equal(HttpStatusCode.OK, W.Client.GetAsync(New Uri(New Uri(Web7.Url), r.Headers.Location)).Result.StatusCode)
             Next
-            Web7.Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", ";TALVITRA/WTR;WFM")
+            Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", ";TALVITRA/WTR;WFM")
             Assert.Equal(HttpStatusCode.OK, W.Client.GetAsync(Web7.Url & "Default_TALVITRA.aspx").Result.StatusCode)
         Finally
-            Web7.Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", old)
+            Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", old)
         End Try
     End Sub
 
@@ -116,7 +116,7 @@ Public Class PageTests
         Dim minute = Date.Now.AddSeconds(-Date.Now.Second)
         For Each r In {"7200 60 2500 20", "7200 50 1500 20", "7210 40 1500 45", "7200 4320 500 20"}
             Dim v = r.Split(" "c)
-            Web7.Sql("INSERT INTO WTRReadings (NodeID, Timestamp, Reading1, Reading2, Reading3) VALUES (@p0, @p1, @p2, @p3, 10)", CInt(v(0)), minute.AddMinutes(-CInt(v(1))), CInt(v(2)), CInt(v(3)))
+            Sql("INSERT INTO WTRReadings (NodeID, Timestamp, Reading1, Reading2, Reading3) VALUES (@p0, @p1, @p2, @p3, 10)", CInt(v(0)), minute.AddMinutes(-CInt(v(1))), CInt(v(2)), CInt(v(3)))
         Next
         Const grid = "ctl00_ContentPlaceHolder1_GridGroupingControl_UPSAlarmHistory"
         Dim page = W.Get("AlarmHistory_UPS.aspx")
@@ -148,7 +148,7 @@ Public Class PageTests
         Web7.Node(7101, "current", "A", -10, 10, "Analog", "WBC", tripped:=True)
         Web7.Node(7300, "freezer0", "C", -30, -10, "Analog", "WFM", tripped:=True)
         Web7.Node(7301, "freezer1", "C", -30, -10, "Analog", "WFM", tripped:=True)
-        Dim flags = Function(id As Integer) CStr(Web7.Sql("SELECT CONCAT(LCL_Tripped, UCL_Tripped, BATT_Tripped) FROM NodeSettings WHERE NodeID = @p0", id))
+        Dim flags = Function(id As Integer) CStr(Sql("SELECT CONCAT(LCL_Tripped, UCL_Tripped, BATT_Tripped) FROM NodeSettings WHERE NodeID = @p0", id))
         Dim tripped = flags(7001)
 
         Dim page = W.Get("AlarmReset_Freezer.aspx")
@@ -197,12 +197,12 @@ Public Class PageTests
                    line3.Replace("7003", "7009") & vbCrLf
         page = W.Upload("NodeConfig.aspx?DeviceDetail=TALVITRA", page, Change(P & "FileImport_Button", "Import"), P & "FileUpload1", file)
         Assert.Equal("", Web7.Text(page, "ErrorDisplay_Label"))
-        Assert.Equal("edited", Web7.Sql("SELECT Description FROM NodeSettings WHERE NodeID = 7001"))
-        Assert.Equal(1, CInt(Web7.Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID = 7009 AND DeviceID = 7009 AND Description = 'third' AND SMSAlarm = @p0", False)))
+        Assert.Equal("edited", Sql("SELECT Description FROM NodeSettings WHERE NodeID = 7001"))
+        Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID = 7009 AND DeviceID = 7009 AND Description = 'third' AND SMSAlarm = @p0", False)))
 
         Web7.Reading(7009, 1)
         page = W.PostBack("NodeConfig.aspx?DeviceDetail=TALVITRA", W.Get("NodeConfig.aspx?DeviceDetail=TALVITRA"), Change(P & "NodeIDTextBox", "7009", P & "Delete_Button", "Delete"))
-        Assert.Equal(0, CInt(Web7.Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID = 7009")) + CInt(Web7.Sql("SELECT COUNT(*) FROM Readings WHERE NodeID = 7009")))
+        Assert.Equal(0, CInt(Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID = 7009")) + CInt(Sql("SELECT COUNT(*) FROM Readings WHERE NodeID = 7009")))
         Assert.Contains("NodeID 7009 deleted.", W.Get("logdata.aspx?NODECONFIG"))
         page = W.PostBack("NodeConfig.aspx?DeviceDetail=TALVITRA", page, Change(P & "NodeIDTextBox", "7x", P & "Delete_Button", "Delete"))
         Assert.Equal("Please verify the input and try again.", Web7.Text(page, "ErrorDisplay_Label"))
@@ -211,12 +211,12 @@ Public Class PageTests
                                "10", "", "Profile7600", "True", "2", "1", "2", "3", "4", "5", "7600", "cfg2")
         page = W.Get("NodeConfig.aspx?DeviceDetail=WSTM")
         page = W.Upload("NodeConfig.aspx?DeviceDetail=WSTM", page, Change(P & "FileImport_Button", "Import"), P & "FileUpload1", "header" & vbCrLf & wstm & vbCrLf)
-        Assert.Equal("Trap7600 Loc7600 3", Web7.Sql("SELECT CONCAT(d.Name, ' ', d.Location, ' ', COUNT(*)) FROM DeviceInfo d JOIN NodeSettings n ON n.DeviceID = d.DeviceID WHERE d.DeviceID = 7600 GROUP BY d.Name, d.Location"))
+        Assert.Equal("Trap7600 Loc7600 3", Sql("SELECT CONCAT(d.Name, ' ', d.Location, ' ', COUNT(*)) FROM DeviceInfo d JOIN NodeSettings n ON n.DeviceID = d.DeviceID WHERE d.DeviceID = 7600 GROUP BY d.Name, d.Location"))
         Dim wstmFile = W.Post("NodeConfig.aspx?DeviceDetail=WSTM", page, Change(P & "FileExport_Button", "Export")).Content.ReadAsStringAsync().Result
         Assert.Contains(vbCrLf & "7600" & vbTab & "Trap7600" & vbTab & "600" & vbTab & "C" & vbTab, wstmFile)
         W.PostBack("NodeConfig.aspx?DeviceDetail=WSTM", page, Change(P & "NodeIDTextBox", "7600", P & "Delete_Button", "Delete"))
-        Assert.Equal(0, CInt(Web7.Sql("SELECT COUNT(*) FROM DeviceInfo WHERE DeviceID = 7600")))
-        Web7.Sql("DELETE FROM AlarmProfiles WHERE AlarmProfileID = 7600")
+        Assert.Equal(0, CInt(Sql("SELECT COUNT(*) FROM DeviceInfo WHERE DeviceID = 7600")))
+        Sql("DELETE FROM AlarmProfiles WHERE AlarmProfileID = 7600")
     End Sub
 
     <Fact>
@@ -231,38 +231,38 @@ Public Class PageTests
 
     <Fact>
     Public Sub SiteSettingsSaveSiteRecipientsCategoriesColumnsAndShowTheArchive()
-        Dim old = Web7.Sql("SELECT CONCAT(SiteName, '|', SMTPServer, '|', SMTPPort, '|', Modem_PhoneNum) FROM SiteSettings").ToString().Split("|"c)
-        Web7.Sql("DELETE FROM CategoryData WHERE Data LIKE '%7007'")
-        Web7.Sql("INSERT INTO CategoryData (TypeID, Data) VALUES (3, 'Used7007')")
-        Web7.Sql("INSERT INTO DeviceInfo (DeviceID, Name, MfrID) SELECT 7500, 'dev7500', MIN(ID) FROM CategoryData WHERE Data = 'Used7007'")
+        Dim old = Sql("SELECT CONCAT(SiteName, '|', SMTPServer, '|', SMTPPort, '|', Modem_PhoneNum) FROM SiteSettings").ToString().Split("|"c)
+        Sql("DELETE FROM CategoryData WHERE Data LIKE '%7007'")
+        Sql("INSERT INTO CategoryData (TypeID, Data) VALUES (3, 'Used7007')")
+        Sql("INSERT INTO DeviceInfo (DeviceID, Name, MfrID) SELECT 7500, 'dev7500', MIN(ID) FROM CategoryData WHERE Data = 'Used7007'")
         Using arch As New Data.SqlClient.SqlConnection("Data Source=127.0.0.1,1433;Initial Catalog=TALVITRAData_Arch;User ID=sa;Password=sa")
             arch.Open()
             Dim cmd = New Data.SqlClient.SqlCommand("DELETE FROM Readings WHERE NodeID = 7001; INSERT INTO Readings (Timestamp, NodeID, Data) VALUES ('1990-01-02 03:04:05', 7001, 1)", arch)
             cmd.ExecuteNonQuery()
             cmd.CommandText = "DELETE FROM Readings WHERE NodeID = 7001"
             Try
-                Web7.Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", ";TALVITRA/WTR;WSTM")
+                Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", ";TALVITRA/WTR;WSTM")
                 Dim page = W.Get("SiteSettings.aspx")
                 Assert.Contains("href=""Graph.aspx?DataType=TALVITRAData_Arch"">Graph History<", page)
                 Assert.Contains("Archived data available from <br/>01/02/1990 03:04:05 - ", page)
                 page = W.PostBack("SiteSettings.aspx", page, Change(P & "SiteName_TextBox", "Site 7007", P & "SMTPPort_TextBox", "2526", P & "Update_Button", "Update"))
-                Assert.Equal("Site 7007|2526", Web7.Sql("SELECT CONCAT(SiteName, '|', SMTPPort) FROM SiteSettings"))
+                Assert.Equal("Site 7007|2526", Sql("SELECT CONCAT(SiteName, '|', SMTPPort) FROM SiteSettings"))
 
                 page = W.PostBack("SiteSettings.aspx", page, Change(P & "Name_TextBox", "R7007", P & "Email_TextBox", "a7007@example.com", P & "AddButton", "Add"))
                 page = W.PostBack("SiteSettings.aspx", page, Change(P & "Name_TextBox", "R7007", P & "Email_TextBox", "b7007@example.com", P & "AddButton", "Add"))
                 Assert.Equal("|b7007@example.com", Web7.Row(page, "ctl00_ContentPlaceHolder1_GridGroupingControl_SiteSettings", 1, "R7007")(0))
                 page = W.PostBack("SiteSettings.aspx", page, Change(P & "Name_TextBox", "R7007", P & "Delete_Button", "Delete"))
-                Assert.Equal(0, CInt(Web7.Sql("SELECT COUNT(*) FROM SMSRecipients WHERE Description = 'R7007'")))
+                Assert.Equal(0, CInt(Sql("SELECT COUNT(*) FROM SMSRecipients WHERE Description = 'R7007'")))
 
                 page = W.PostBack("SiteSettings.aspx", page, Change("__EVENTTARGET", P & "WSTMCatType_DropDownList", P & "WSTMCatType_DropDownList", "3"))
                 page = W.PostBack("SiteSettings.aspx", page, Change(P & "WSTMCategoryName_TextBox", "Mfr7007", P & "WSTMAdd_Button", "Add"))
-                Assert.Equal(1, CInt(Web7.Sql("SELECT COUNT(*) FROM CategoryData WHERE TypeID = 3 AND Data = 'Mfr7007'")))
+                Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM CategoryData WHERE TypeID = 3 AND Data = 'Mfr7007'")))
                 page = W.PostBack("SiteSettings.aspx", W.Get("SiteSettings.aspx"), Change("__EVENTTARGET", P & "WSTMCatType_DropDownList", P & "WSTMCatType_DropDownList", "3"))
                 page = W.PostBack("SiteSettings.aspx", page, Change(P & "WSTMCatName_ListBox", "Mfr7007", P & "WSTMRemove_Button", "Remove"))
-                Assert.Equal(0, CInt(Web7.Sql("SELECT COUNT(*) FROM CategoryData WHERE Data = 'Mfr7007'")))
+                Assert.Equal(0, CInt(Sql("SELECT COUNT(*) FROM CategoryData WHERE Data = 'Mfr7007'")))
                 page = W.PostBack("SiteSettings.aspx", page, Change(P & "WSTMCatName_ListBox", "Used7007", P & "WSTMRemove_Button", "Remove"))
                 Assert.Equal("Cannot remove this Category-Used7007, because Category is used by a Device.", Web7.Text(page, "Info_Label"))
-                Assert.Equal(1, CInt(Web7.Sql("SELECT COUNT(*) FROM CategoryData WHERE Data = 'Used7007'")))
+                Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM CategoryData WHERE Data = 'Used7007'")))
 
                 Dim r = W.Post("SiteSettings.aspx", page, Change(P & "WSTMReadings_CheckBoxList$2", Nothing, P & "UpdateWSTMReadings_Button", "Update"))
                 Assert.Contains("Name=Hide", String.Join(";", r.Headers.GetValues("Set-Cookie")))
@@ -270,10 +270,10 @@ Public Class PageTests
                 Assert.DoesNotMatch("<input id=""[^""]*CheckBoxList_2"" type=""checkbox""[^>]*checked", page)
                 Assert.Matches("<input id=""[^""]*CheckBoxList_0"" type=""checkbox""[^>]*checked", page)
             Finally
-                Web7.Sql("UPDATE SiteSettings SET SiteName = @p0, SMTPServer = @p1, SMTPPort = @p2, Modem_PhoneNum = @p3", old(0), old(1), CInt(old(2)), old(3))
-                Web7.Sql("DELETE FROM SMSRecipients WHERE Description = 'R7007'")
-                Web7.Sql("DELETE FROM DeviceInfo WHERE DeviceID = 7500")
-                Web7.Sql("DELETE FROM CategoryData WHERE Data LIKE '%7007'")
+                Sql("UPDATE SiteSettings SET SiteName = @p0, SMTPServer = @p1, SMTPPort = @p2, Modem_PhoneNum = @p3", old(0), old(1), CInt(old(2)), old(3))
+                Sql("DELETE FROM SMSRecipients WHERE Description = 'R7007'")
+                Sql("DELETE FROM DeviceInfo WHERE DeviceID = 7500")
+                Sql("DELETE FROM CategoryData WHERE Data LIKE '%7007'")
                 cmd.ExecuteNonQuery()
             End Try
         End Using

@@ -10,7 +10,6 @@ Imports Xunit
 ' page's own form fields, uploads, the grids' cells; rows of 007's range (NodeIDs 7000-7999) in the database.
 Public Class Web7
     Public Const Url As String = "http://127.0.0.1:8080/"
-    Const ConnStr As String = "Data Source=127.0.0.1,1433;Initial Catalog=TALVITRAData;User ID=sa;Password=sa"
     Public Const P As String = "ctl00$ContentPlaceHolder1$"
 
     Public Sub New()
@@ -98,17 +97,6 @@ Public Class Web7
 
     Public Shared Function Text(html As String, id As String) As String
         Return WebUtility.HtmlDecode(Regex.Match(html, "id=""ctl00_ContentPlaceHolder1_" & id & """[^>]*>([^<]*)").Groups(1).Value)
-    End Function
-
-    Public Shared Function Sql(text As String, ParamArray values() As Object) As Object
-        Using c As New SqlConnection(ConnStr)
-            c.Open()
-            Dim cmd As New SqlCommand(text, c)
-            For i = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
     End Function
 
     ''' <summary>Removes every row of 007's range.</summary>

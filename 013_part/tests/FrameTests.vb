@@ -20,26 +20,26 @@ Public Class FrameTests
 
     <Fact>
     Public Sub MasterPageShowsSiteNameAndMenuOfTheDeviceList()
-        Dim oldName = Site.Sql("SELECT Sitename FROM SiteSettings")
-        Dim oldList = Site.Sql("SELECT Modem_PhoneNum FROM SiteSettings")
+        Dim oldName = Sql("SELECT Sitename FROM SiteSettings")
+        Dim oldList = Sql("SELECT Modem_PhoneNum FROM SiteSettings")
         Dim client = Site.NewClient()
         Site.Login(client, "Talvitra1")
         Try
-            Site.Sql("UPDATE SiteSettings SET Sitename = @p0, Modem_PhoneNum = @p1", "Plant 13000", ";TALVITRA/WTR;WFM")
+            Sql("UPDATE SiteSettings SET Sitename = @p0, Modem_PhoneNum = @p1", "Plant 13000", ";TALVITRA/WTR;WFM")
             Dim page = client.GetStringAsync(Site.Url & "default.aspx").Result
             Assert.Contains(">Plant 13000<", page)
             Assert.Contains(">WFM<", page)
             Assert.Contains("Default_Freezer.aspx", page)
             Assert.DoesNotContain(">Reports<", page)
 
-            Site.Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", ";WSTM")
+            Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", ";WSTM")
             page = client.GetStringAsync(Site.Url & "default.aspx").Result
             Assert.Contains(">Reports<", page)
             Assert.Contains("href=""ExeSummary_ST.aspx""", page)
             Assert.Matches("href=""Default_ST.aspx""[^>]*>Readings<", page)
             Assert.DoesNotContain("Default_TALVITRA.aspx", page)
         Finally
-            Site.Sql("UPDATE SiteSettings SET Sitename = @p0, Modem_PhoneNum = @p1", oldName, oldList)
+            Sql("UPDATE SiteSettings SET Sitename = @p0, Modem_PhoneNum = @p1", oldName, oldList)
         End Try
     End Sub
 

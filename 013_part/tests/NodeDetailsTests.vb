@@ -16,10 +16,10 @@ Public Class NodeDetailsTests
     End Sub
 
     Private Shared Sub CleanUp()
-        Site.Sql("DELETE FROM NodeSettings WHERE (NodeID BETWEEN 13000 AND 13999) OR NodeID IN (" & LoRaIds & ") OR DeviceID = 213")
-        Site.Sql("DELETE FROM WTRReadings WHERE NodeID = 213")
-        Site.Sql("DELETE FROM DeviceInfo WHERE DeviceID = 213")
-        Site.Sql("DELETE FROM AlarmProfiles WHERE Name = 'Profile 213'")
+        Sql("DELETE FROM NodeSettings WHERE (NodeID BETWEEN 13000 AND 13999) OR NodeID IN (" & LoRaIds & ") OR DeviceID = 213")
+        Sql("DELETE FROM WTRReadings WHERE NodeID = 213")
+        Sql("DELETE FROM DeviceInfo WHERE DeviceID = 213")
+        Sql("DELETE FROM AlarmProfiles WHERE Name = 'Profile 213'")
     End Sub
 
     Private Shared Function Values(ParamArray kv() As String) As Dictionary(Of String, String)
@@ -65,7 +65,7 @@ Public Class NodeDetailsTests
 
         Save("DeviceDetail=TALVITRA", Values("NodeIDTextBox", "200", "Channel_TextBox", "1", "Port_TextBox", "2", "SubChannel_TextBox", "3", "SubID_TextBox", "1", "Unit_TextBox", "psi"), "Update_Button",
              "LoRaCheckBox", "on", "LoRaMode_DropDown", "SOURCE")
-        Assert.Equal("LoRa NodeID 1/2/200/1/3/1", Site.Sql("SELECT Description FROM NodeSettings WHERE NodeID = 4250056"))
+        Assert.Equal("LoRa NodeID 1/2/200/1/3/1", Sql("SELECT Description FROM NodeSettings WHERE NodeID = 4250056"))
 
         Assert.Contains("Invalid NodeID - 0", client.GetStringAsync(Site.Url & "NodeDetails.aspx?NodeID=0&DeviceDetail=TALVITRA&UPDATE=True").Result)
         Assert.Equal("The Node ID must be 0 - 255 for LoRa device.", Site.Message(
@@ -76,7 +76,7 @@ Public Class NodeDetailsTests
     <Fact>
     Public Sub EditsANodeAndNextLoadsTheFollowingOne()
         For Each id In {13003, 13004}
-            Site.Sql("INSERT INTO NodeSettings (NodeID, Description, SampleRateSec, Units, MinValue, MaxValue, LCL, UCL, SMSAlarm, Excursion_Limit, DeviceID, Precision, NodeDetail, NodeConfigDetail, DeviceType, DeviceDetail) " &
+            Sql("INSERT INTO NodeSettings (NodeID, Description, SampleRateSec, Units, MinValue, MaxValue, LCL, UCL, SMSAlarm, Excursion_Limit, DeviceID, Precision, NodeDetail, NodeConfigDetail, DeviceType, DeviceDetail) " &
                      "VALUES (@p0, @p1, 600, 'psi', 0, 100, 10, 70, 0, 0, @p0, -1, '', '', 'TALVITRA', 'TALVITRA')", id, "Edit " & id)
         Next
         Dim url = Site.Url & "NodeDetails.aspx?NodeID=13003&DeviceDetail=TALVITRA&UPDATE=True"
@@ -104,13 +104,13 @@ Public Class NodeDetailsTests
             Dim row = Site.Row("SELECT * FROM NodeSettings WHERE NodeID = @p0", 17353 + i)
             Assert.Equal(kinds(i), row("DeviceType")) : Assert.Equal("WTR", row("DeviceDetail"))
         Next
-        Assert.Equal(-148.0, CDbl(Site.Sql("SELECT MinValue FROM NodeSettings WHERE NodeID = 17357")))
+        Assert.Equal(-148.0, CDbl(Sql("SELECT MinValue FROM NodeSettings WHERE NodeID = 17357")))
 
         ' K thermocouple with a one-point gain: measured 100 °C, desired 110 °C, cold junction 25 °C.
         Save("DeviceDetail=WTR", Values("NodeIDTextBox", "206", "Channel_TextBox", "3", "Port_TextBox", "2", "SubChannel_TextBox", "0", "SubID_TextBox", "0", "Unit_TextBox", "C",
              "VOffset_TextBox", "100", "POffset_TextBox", "110", "ColdJunction_TextBox", "25"), "Update_Button",
              wtr.Concat({"WTRType_DropDownList", "K", "Offset_CheckBox", "on"}).ToArray())
-        Dim detail = CStr(Site.Sql("SELECT NodeConfigDetail FROM NodeSettings WHERE NodeID = 17358"))
+        Dim detail = CStr(Sql("SELECT NodeConfigDetail FROM NodeSettings WHERE NodeID = 17358"))
         Assert.EndsWith("WTRTYPE=K,", detail)
         Assert.InRange(CDbl(detail.Split(","c)(0).Split("="c)(1)), 1.12, 1.15)
 
@@ -119,7 +119,7 @@ Public Class NodeDetailsTests
         Assert.Equal("2", ups("NodeDetail")) : Assert.Equal("0.5", ups("NodeConfigDetail")) : Assert.Equal(15.0, CDbl(ups("MaxValue")))
         Assert.Equal("UPS", ups("DeviceDetail"))
         Save("DeviceDetail=WBC", Values("NodeIDTextBox", "13021", "Unit_TextBox", "A", "WBC_CheckBox", "on"), "Update_Button")
-        Assert.Equal("WBC", Site.Sql("SELECT DeviceDetail FROM NodeSettings WHERE NodeID = 13021"))
+        Assert.Equal("WBC", Sql("SELECT DeviceDetail FROM NodeSettings WHERE NodeID = 13021"))
         CleanUp()
     End Sub
 
@@ -134,8 +134,8 @@ Public Class NodeDetailsTests
         Assert.Contains(">Unknown</option>", page)
         page = Site.PostBack(client, url, page, New Dictionary(Of String, String), "WSTMAlarmProfileEdit_Button")
         page = Site.PostBack(client, url, page, limits, "WSTMOK_Button")
-        Assert.Equal(3, CInt(Site.Sql("SELECT COUNT(*) FROM NodeSettings WHERE DeviceID = 213 AND DeviceDetail = 'WSTM'")))
-        Assert.Equal("Trap 213", Site.Sql("SELECT Name FROM DeviceInfo WHERE DeviceID = 213"))
+        Assert.Equal(3, CInt(Sql("SELECT COUNT(*) FROM NodeSettings WHERE DeviceID = 213 AND DeviceDetail = 'WSTM'")))
+        Assert.Equal("Trap 213", Sql("SELECT Name FROM DeviceInfo WHERE DeviceID = 213"))
 
         url = Site.Url & "NodeDetails.aspx?NodeID=213&DeviceDetail=WSTM&UPDATE=True"
         page = Site.PostBack(client, url, client.GetStringAsync(url).Result, New Dictionary(Of String, String), "WSTMAlarmProfileEdit_Button")
@@ -147,13 +147,13 @@ Public Class NodeDetailsTests
 
         page = Site.PostBack(client, url, client.GetStringAsync(url).Result, New Dictionary(Of String, String), "WSTMAlarmProfileNew_Button")
         Site.PostBack(client, url, page, Values("WSTMProfileName_TextBox", "Profile 213", "WSTMInletMinGoodTemp_TextBox", "110"), "WSTMOK_Button")
-        Dim profile = Site.Sql("SELECT AlarmProfileID FROM AlarmProfiles WHERE Name = 'Profile 213'")
-        Assert.Equal(profile, Site.Sql("SELECT AlarmProfileID FROM DeviceInfo WHERE DeviceID = 213"))
+        Dim profile = Sql("SELECT AlarmProfileID FROM AlarmProfiles WHERE Name = 'Profile 213'")
+        Assert.Equal(profile, Sql("SELECT AlarmProfileID FROM DeviceInfo WHERE DeviceID = 213"))
         Site.PostBack(client, url, client.GetStringAsync(url).Result, New Dictionary(Of String, String), "WSTMAlarmProfileDelete_Button")
-        Assert.Null(Site.Sql("SELECT AlarmProfileID FROM AlarmProfiles WHERE Name = 'Profile 213'"))
-        Assert.Equal(1, CInt(Site.Sql("SELECT AlarmProfileID FROM DeviceInfo WHERE DeviceID = 213")))
+        Assert.Null(Sql("SELECT AlarmProfileID FROM AlarmProfiles WHERE Name = 'Profile 213'"))
+        Assert.Equal(1, CInt(Sql("SELECT AlarmProfileID FROM DeviceInfo WHERE DeviceID = 213")))
 
-        Site.Sql("INSERT INTO WTRReadings (NodeID, Timestamp, Reading1, Reading2, Reading3) VALUES (213, @p0, 101.5, 91.25, 22)", DateTime.Now.AddSeconds(-5))
+        Sql("INSERT INTO WTRReadings (NodeID, Timestamp, Reading1, Reading2, Reading3) VALUES (213, @p0, 101.5, 91.25, 22)", DateTime.Now.AddSeconds(-5))
         page = Site.PostBack(client, url, client.GetStringAsync(url).Result, Values("OnePointCal_CheckBox", "on"), target:="OnePointCal_CheckBox")
         Assert.Equal("101.5", Site.Fields(page)("InletCurrentVal_TextBox"))
         Assert.Equal("91.25", Site.Fields(page)("OutletCurrentVal_TextBox"))
@@ -172,7 +172,7 @@ Public Class NodeDetailsTests
              "VOffset_TextBox", "30", "POffset_TextBox", "110", "ColdJunction_TextBox", "25"), "Update_Button",
              "NodeType", "WTR_RadioButton", "LoRaCheckBox", "on", "LoRaMode_DropDown", "ANT", "WTRType_DropDownList", "K", "Offset_CheckBox", "on")
         Assert.StartsWith("Difference between Measured and Cold junction", Site.Message(page))
-        Assert.StartsWith("GC=1,", CStr(Site.Sql("SELECT NodeConfigDetail FROM NodeSettings WHERE NodeID = 17358")))
+        Assert.StartsWith("GC=1,", CStr(Sql("SELECT NodeConfigDetail FROM NodeSettings WHERE NodeID = 17358")))
         CleanUp()
     End Sub
 End Class

@@ -9,7 +9,6 @@ Imports Xunit
 ' Starts the site as its user does (scripts/start-site.sh, after the build) and talks to it over HTTP.
 Public Class Site
     Public Const Url As String = "http://127.0.0.1:8080/"
-    Public Const ConnStr As String = "Data Source=127.0.0.1,1433;Initial Catalog=TALVITRAData;User ID=sa;Password=sa"
     Public Shared ReadOnly Root As String = FindRoot()
     Public Const Folder As String = "/tmp/lora-suite/site"
 
@@ -109,16 +108,6 @@ Public Class Site
         End Using
     End Function
 
-    Public Shared Function Sql(text As String, ParamArray values() As Object) As Object
-        Using c As New SqlConnection(ConnStr)
-            c.Open()
-            Dim cmd As New SqlCommand(text, c)
-            For i = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            Return cmd.ExecuteScalar()
-        End Using
-    End Function
 End Class
 
 <CollectionDefinition("site")>
