@@ -18,12 +18,22 @@ namespace LoRa_IND_DeviceImporter
         public SortableList(IList<T> list) : base(list)
         { }
 
+        int addNewIndex = -1;   // the row AddNew made; Mono's CurrencyManager calls EndNew for every row it leaves
+
+        protected override object AddNewCore()
+        {
+            object item = base.AddNewCore();
+            addNewIndex = Count - 1;
+            return item;
+        }
+
         public override void EndNew(int itemIndex)
         {
-            if (sortPropertyValue != null && itemIndex > 0 && itemIndex == Count - 1)
+            if (sortPropertyValue != null && itemIndex > 0 && itemIndex == addNewIndex)
             {
                 ApplySortCore(sortPropertyValue, sortDirectionValue);
             }
+            if (itemIndex == addNewIndex) addNewIndex = -1;
             base.EndNew(itemIndex);
         }
 

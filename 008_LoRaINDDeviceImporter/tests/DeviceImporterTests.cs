@@ -60,16 +60,24 @@ public class DeviceImporterTests
                 timer.Stop();
                 DataGridView grid = updater.GridView;
                 seen.Add(string.Join(",", grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells["NodeID"].Value + "/" + r.Cells["Units"].Value)));
+                // The current cell moved from the last row to the first: the dialog stays open, the rows in their order.
+                Action moveUp = () =>
+                {
+                    try { for (int i = grid.RowCount - 1; i >= 0; i--) grid.CurrentCell = grid.Rows[i].Cells[1]; }
+                    catch (Exception ex) { seen.Add(ex.GetType().Name); }
+                    seen.Add(string.Join(",", grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells["NodeID"].Value)) + (updater.Visible ? " open" : ""));
+                };
+                moveUp();
                 var onHeaderClick = typeof(DataGridView).GetMethod("OnColumnHeaderMouseClick", Private);
                 var click = new DataGridViewCellMouseEventArgs(grid.Columns["NodeID"].Index, -1, 0, 0, new MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0));
                 onHeaderClick.Invoke(grid, new object[] { click });
                 onHeaderClick.Invoke(grid, new object[] { click });
-                seen.Add(string.Join(",", grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells["NodeID"].Value)));
+                moveUp();
                 updater.Close();
             };
             timer.Start();
             Field<Button>(form, "btnNodeSettings").PerformClick();
-            Assert.Equal(new[] { "8001/PSI,8002/PSI", "8002,8001" }, seen);
+            Assert.Equal(new[] { "8001/PSI,8002/PSI", "8001,8002 open", "8002,8001 open" }, seen);
         }
     }
 
