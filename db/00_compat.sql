@@ -36,6 +36,11 @@ UPDATE pg_cast SET castcontext = 'a' WHERE castsource = 'int'::regtype AND castt
 UPDATE pg_cast SET castcontext = 'a' WHERE castsource = 'boolean'::regtype AND casttarget = 'int'::regtype;
 -- T-SQL tinyint: the stand-in sends a column of this domain as tinyint (clients read it with GetByte)
 CREATE DOMAIN tinyint AS smallint;
+-- MAX and MIN of a tinyint column are tinyint as in T-SQL: they return this domain, which the stand-in sends as tinyint
+CREATE DOMAIN tinyint_agg AS numeric(3,0);
+CREATE FUNCTION tinyint_agg(smallint) RETURNS tinyint_agg LANGUAGE sql IMMUTABLE STRICT AS $$ SELECT $1 $$;
+CREATE AGGREGATE max(tinyint) (SFUNC = int2larger, STYPE = smallint, FINALFUNC = tinyint_agg);
+CREATE AGGREGATE min(tinyint) (SFUNC = int2smaller, STYPE = smallint, FINALFUNC = tinyint_agg);
 -- the server's own names, which sp_dropserver / sp_addserver change when the machine is renamed (003 RenameServer.SQL)
 CREATE TABLE sysservers (srvname text PRIMARY KEY, islocal boolean);
 CREATE FUNCTION sp_dropserver(server text, droplogins text DEFAULT NULL) RETURNS void LANGUAGE sql AS $$

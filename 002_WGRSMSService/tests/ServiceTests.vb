@@ -86,6 +86,21 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
+    Public Sub AReadingBetweenTwoMillisecondsCountsOnce()
+        ' excursion limit 2: the reading stored at .98667 s (datetime keeps 1/300 s) must not be read again by the next pass
+        Node(2160, "Store 2160", "C", -25, 5, 2, DBNull.Value, "Temperature", "TALVITRA", "TALVITRA")
+        Dim now = CDate(Sql("SELECT getdate()"))
+        Sql("INSERT INTO Readings VALUES (@p0, 2160, 10)", now.Date.AddSeconds(Math.Floor(now.TimeOfDay.TotalSeconds) - 1).AddTicks(9866667))
+        Dim service As New Svc.WGRSMSService
+        service.ExecuteTask()
+        service.ExecuteTask()
+        Assert.Equal(0, Mails("Store 2160"))
+        Sql("INSERT INTO Readings VALUES (getdate(), 2160, 10)")
+        service.ExecuteTask()
+        Assert.Equal(2, Mails("Store 2160", "10.0C exceeds upper limit of 5.0"))
+    End Sub
+
+    <Fact>
     Public Sub MultiChannelDevicesOutOfLimitsMailTheirAlarm()
         For i = 0 To 3   ' freezer: low/high stage current, temperature (Reading3), door
             Node(2110 + i, "Freezer 2110", "C", If(i = 2, -40, -1), If(i = 2, -10, 10), 1, 2110, If(i = 3, "BINARY-O/C", "WTR"), "WTR", "WFM")

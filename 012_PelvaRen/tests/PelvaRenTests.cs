@@ -78,6 +78,13 @@ namespace PelvaRen.Tests
         }
 
         [Fact]
+        public void AirTimeGivesTheGroupsLatestSequence()
+        {
+            var response = client.PostAsync("api/TALVITRALoRaNodeData?group_id=46", null).Result;
+            Assert.Equal("{\"SequenceMax\":7}", response.Content.ReadAsStringAsync().Result);
+        }
+
+        [Fact]
         public void HumidityTemperatureData()
         {
             var row = Assert.Single(Get("api/LoRaNodeHTData/" + Range), r => (int)r["NodeID"] == 12002);

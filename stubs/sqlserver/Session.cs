@@ -240,6 +240,7 @@ class Session(TcpClient client)
             if (t == typeof(int)) (col.Type, col.Len) = (Col.IntN, 4);
             else if (t == typeof(long)) (col.Type, col.Len) = (Col.IntN, 8);
             else if (t == typeof(short)) (col.Type, col.Len) = (Col.IntN, TinyInt(rd.GetColumnSchema()[i]) ? 1 : 2);
+            else if (pgType == "numeric(3)") (col.Type, col.Len) = (Col.IntN, 1);   // tinyint_agg (db/00_compat.sql)
             else if (t == typeof(bool)) (col.Type, col.Len) = (Col.BitN, 1);
             else if (t == typeof(float)) (col.Type, col.Len) = (Col.FltN, 4);
             else if (t == typeof(double)) (col.Type, col.Len) = (Col.FltN, 8);

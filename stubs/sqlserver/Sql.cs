@@ -230,7 +230,9 @@ static class Sql
                     "101" => "MM/DD/YYYY", "103" => "DD/MM/YYYY", "108" => "HH24:MI:SS", _ => null
                 } : null;
                 var rep = new List<Tok> { new(K.Word, fmt != null ? "to_char" : "CAST"), new(K.Op, "(") };
-                rep.AddRange(a[1]);
+                // the text of a datetime shows its value rounded to the millisecond (to_char's MS would truncate it)
+                if (fmt?.EndsWith(".MS") == true) rep.AddRange(new Tok[] { new(K.Word, "CAST"), new(K.Op, "(") }.Concat(a[1]).Concat(new Tok[] { new(K.Word, "AS"), new(K.Word, "timestamp(3)"), new(K.Op, ")") }));
+                else rep.AddRange(a[1]);
                 if (fmt != null) { rep.Add(new(K.Op, ",")); rep.Add(new(K.Str, fmt)); }
                 else { rep.Add(new(K.Word, "AS")); rep.AddRange(MapType(a[0])); }
                 rep.Add(new(K.Op, ")"));
