@@ -1,5 +1,7 @@
 using System;
 using System.Data.SqlClient;
+using System.Drawing;
+using System.Drawing.Drawing2D;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -36,8 +38,39 @@ namespace DirectoryMonitorService.Tests
             service = new Service();
         }
 
+        // Digits 0-9 of DejaVu Sans Mono Bold, each scaled into a 12x16 cell as the 5x7 font is (rows 1-14, columns 1-10).
+        static readonly byte[][,] DejaVu = Glyphs(new FontFamily("DejaVu Sans Mono"));
+
+        static byte[][,] Glyphs(FontFamily family)
+        {
+            var paths = Enumerable.Range(0, 10).Select(d => new GraphicsPath()).ToArray();
+            for (int d = 0; d < 10; d++)
+                paths[d].AddString(d.ToString(), family, (int)FontStyle.Bold, 100, PointF.Empty, StringFormat.GenericTypographic);
+            RectangleF all = paths.Select(p => p.GetBounds()).Aggregate(RectangleF.Union);
+            return paths.Select(p =>
+            {
+                using (var bmp = new Bitmap(12, 16))
+                using (var g = Graphics.FromImage(bmp))
+                {
+                    var m = new Matrix();
+                    m.Translate(1, 1); m.Scale(10 / all.Width, 14 / all.Height); m.Translate(-all.X, -all.Y);
+                    p.Transform(m);
+                    g.Clear(Color.FromArgb(30, 30, 30));
+                    g.SmoothingMode = SmoothingMode.AntiAlias;
+                    g.FillPath(new SolidBrush(Color.FromArgb(220, 220, 220)), p);
+                    var px = new byte[16, 12];
+                    for (int y = 0; y < 16; y++)
+                        for (int x = 0; x < 12; x++) px[y, x] = bmp.GetPixel(x, y).R;
+                    return px;
+                }
+            }).ToArray();
+        }
+
         // Odometer picture: one 12x16 cell per wheel; a wheel at 2.5 shows the lower half of 2 over the upper half of 3.
-        static byte[] Picture(params double[] wheels)
+        static byte[] Picture(params double[] wheels) => Picture((d, row, x) => (byte)(row >= 1 && row <= 14 && x >= 1 && x <= 10
+            && Font[d].Split(' ')[(row - 1) / 2][(x - 1) / 2] == '1' ? 220 : 30), wheels);
+
+        static byte[] Picture(Func<int, int, int, byte> pixel, params double[] wheels)
         {
             var px = new byte[16, 12 * wheels.Length];
             for (int k = 0; k < wheels.Length; k++)
@@ -45,8 +78,7 @@ namespace DirectoryMonitorService.Tests
                 {
                     int s = (int)Math.Round(wheels[k] * 16) + y, row = s % 16;
                     for (int x = 0; x < 12; x++)
-                        px[y, 12 * k + x] = (byte)(!double.IsNaN(wheels[k]) && row >= 1 && row <= 14 && x >= 1 && x <= 10
-                            && Font[s / 16 % 10].Split(' ')[(row - 1) / 2][(x - 1) / 2] == '1' ? 220 : 30);
+                        px[y, 12 * k + x] = double.IsNaN(wheels[k]) ? (byte)30 : pixel(s / 16 % 10, row, x);
                 }
             return px.Cast<byte>().ToArray();
         }
@@ -135,6 +167,15 @@ namespace DirectoryMonitorService.Tests
             DateTime since = DateTime.Now.AddSeconds(-1);
             Fragments("incoming", Node, Picture(double.NaN, 0, 0, 1, 2.5, 9.5), 72); // 012.9 rolling to 013.0
             Assert.Equal(13.0f, WaitForReading(since), 3);
+        }
+
+        [Fact]
+        public void DigitsOfACommonFontReadAsShown()
+        {
+            StartService();
+            DateTime since = DateTime.Now.AddSeconds(-1);
+            Fragments("incoming", Node, Picture((d, row, x) => DejaVu[d][row, x], double.NaN, 4, 5, 2, 7, 0), 72);
+            Assert.Equal(4527.0f, WaitForReading(since), 3);
         }
 
         [Fact]

@@ -1,11 +1,15 @@
 /* Stand-in for the native digit classifier CLibrary.dll of DirectoryMonitorService (001).
    Adding99(x): start-up library check. digitAnalysis(modelFolder, imageFile): compares the P5 PGM
    imageFile with one template per digit (modelFolder + "<d>.pgm", P2 or P5, scaled to the image's size)
-   and returns a pointer to 10 float confidences (digits 0-9, summing to 1): a softmax of each template's
-   best correlation with the image over vertical shifts of up to half a digit (a wheel between two digits). */
+   and returns a pointer to 10 float confidences (digits 0-9, summing to 1): the image is correlated with the
+   wheel at every position (template d moved up by 0..h-1 rows over template d+1), a softmax over the
+   positions weighs them, and each position's weight goes to its two digits in the proportion it shows of
+   each: a clean digit scores near 1, a wheel half way between two digits shares its score between them. */
 #include <math.h>
 #include <stdio.h>
 #include <stdlib.h>
+
+#define SHARPNESS 50.0 /* weight of a wheel position: exp(SHARPNESS * (its correlation - the best one)) */
 
 int Adding99(int x)
 {
@@ -40,15 +44,16 @@ static unsigned char *read_pgm(const char *path, int *w, int *h)
     return pix;
 }
 
-/* Pearson correlation of the image with the template scaled (nearest neighbour) to the image's size and
-   moved down by shift rows (rows moved in from outside are 0): a wheel caught between two digits. */
-static double correlate(const unsigned char *img, int w, int h, const unsigned char *tpl, int tw, int th, int shift)
+/* Pearson correlation of the image with the wheel at digit d moved on by shift rows: the rows shift.. of
+   template d over the first rows of template d+1 (each scaled, nearest neighbour, to the image's size). */
+static double correlate(const unsigned char *img, int w, int h, unsigned char *const *tpl, const int *tw, const int *th, int d, int shift)
 {
     double sa = 0, sb = 0, saa = 0, sbb = 0, sab = 0, n = (double)w * h, cov, va, vb;
     int x, y;
     for (y = 0; y < h; y++)
         for (x = 0; x < w; x++) {
-            double a = img[y * w + x], b = y - shift < 0 || y - shift >= h ? 0 : tpl[((y - shift) * th / h) * tw + x * tw / w];
+            int t = y + shift < h ? d : (d + 1) % 10, r = (y + shift) % h;
+            double a = img[y * w + x], b = tpl[t][(r * th[t] / h) * tw[t] + x * tw[t] / w];
             sa += a; sb += b; saa += a * a; sbb += b * b; sab += a * b;
         }
     cov = sab - sa * sb / n; va = saa - sa * sa / n; vb = sbb - sb * sb / n;
@@ -58,26 +63,33 @@ static double correlate(const unsigned char *img, int w, int h, const unsigned c
 float *digitAnalysis(const char *modelFolder, const char *imageFile)
 {
     static __thread float confidence[10]; /* per calling thread: the service may analyse two images at once */
-    double score[10], sum = 0;
-    int w, h, d;
+    double share[10] = {0}, best = -1, sum = 0;
+    unsigned char *tpl[10];
+    int w, h, d, tw[10], th[10], shift, found = 0;
     unsigned char *img = read_pgm(imageFile, &w, &h);
     for (d = 0; d < 10; d++) {
         char path[4096];
-        int tw, th, shift;
-        double best = -1;
-        unsigned char *tpl;
         snprintf(path, sizeof path, "%s%d.pgm", modelFolder, d);
-        tpl = img ? read_pgm(path, &tw, &th) : NULL;
-        for (shift = -h / 2; tpl && shift <= h / 2; shift++) {
-            double r = correlate(img, w, h, tpl, tw, th, shift);
+        tpl[d] = img ? read_pgm(path, &tw[d], &th[d]) : NULL;
+        found += tpl[d] != NULL;
+    }
+    /* each wheel position (digit d moved on by shift rows) shares its weight between the two digits it shows */
+    for (d = 0; found == 10 && d < 10; d++)
+        for (shift = 0; shift < h; shift++) {
+            double r = correlate(img, w, h, tpl, tw, th, d, shift);
             if (r > best) best = r;
         }
-        score[d] = tpl ? exp(5.0 * best) : 0;
-        sum += score[d];
-        free(tpl);
+    for (d = 0; found == 10 && d < 10; d++)
+        for (shift = 0; shift < h; shift++) {
+            double p = exp(SHARPNESS * (correlate(img, w, h, tpl, tw, th, d, shift) - best));
+            share[d] += p * (h - shift) / h;
+            share[(d + 1) % 10] += p * shift / h;
+            sum += p;
+        }
+    for (d = 0; d < 10; d++) {
+        confidence[d] = sum > 0 ? (float)(share[d] / sum) : 0.1f;
+        free(tpl[d]);
     }
-    for (d = 0; d < 10; d++)
-        confidence[d] = sum > 0 ? (float)(score[d] / sum) : 0.1f;
     free(img);
     return confidence;
 }
