@@ -12,7 +12,7 @@ if [ "$1" = stop ]; then
 fi
 bin="$SUITE_ROOT/011_LoRaDataCollectorService/src/bin/Debug/net48"
 [ -f "$bin/LoRaDataCollectorService.exe" ] || dotnet build "$SUITE_ROOT/011_LoRaDataCollectorService/src/LoRaDataCollectorService.csproj" >/dev/null
-mkdir -p "$dir/Images"   # ImageFolder of LoRaDataCollectorService.exe.config
+mkdir -p "$dir/../DirectoryMonitorService/incoming"   # ImageFolder of LoRaDataCollectorService.exe.config: 001's incoming/
 cp "$bin"/*.exe "$bin"/*.dll "$bin"/*.exe.config "$dir/"
 [ -x "$SUITE_ROOT/stubs/sqlserver/start.sh" ] && "$SUITE_ROOT/stubs/sqlserver/start.sh"
 cd "$dir"

@@ -198,7 +198,7 @@ namespace LoRaDataCollectorService
                     DirectoryInfo dir = new DirectoryInfo(System.IO.Path.Combine(new string[] { path }));
                     foreach (System.IO.FileInfo file in dir.EnumerateFiles())
                     {
-                        if (file.Name.StartsWith(imageReportMessage.NodeID.ToString()))
+                        if (file.Name.StartsWith(imageReportMessage.NodeID.ToString() + "_"))
                             file.Delete();
                     }
                 }

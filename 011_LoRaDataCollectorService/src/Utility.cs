@@ -33,8 +33,9 @@ namespace LoRaDataCollectorService
             return result.ToString();
         }
 
-        // The inverse of GetLoRaNodeID_NewScheme from its six parts; each part is masked to its field.
-        public static int GetLoRaDBNodeID_NewScheme(string part0, string part1, string part2, string part3, string part4, string part5)
+        // The inverse of GetLoRaNodeID_NewScheme from its six parts "part0/.../part5", taken from the top bits down with
+        // the node number (part2) last: part5, part3, part1 (shown as 1 or 2), part4, part0, part2; each masked to its field.
+        public static int GetLoRaDBNodeID_NewScheme(string part5, string part3, string part1, string part4, string part0, string part2)
         {
             long node = long.Parse(part2);
             long byte0 = ((long.Parse(part5) << 6) & 0xC0) | ((node >> 8) & 0x3F);

@@ -28,9 +28,9 @@ public class ParserTests
         // legacy: bytes 8-10 high to low; ENG: byte 3 low, 4 high, 5 middle
         Assert.Equal(0x2AF9, MessageParser.Parse(Hex("00120004D201C400002AF9"), "").NodeID);
         Assert.Equal(0x012AF9, MessageParser.ParseENG(Hex("030000F9012A014148000000C4"), "").NodeID);
-        // 005 CGlobal.vb's new scheme: 8506156 is "3/2/300/1/1/2", and back
+        // 005 CGlobal.vb's new scheme: 8506156 is "3/2/300/1/1/2", and back from the parts as the Modbus caller orders them
         Assert.Equal("3/2/300/1/1/2", Utility.GetLoRaNodeID_NewScheme(8506156));
-        Assert.Equal(8506156, Utility.GetLoRaDBNodeID_NewScheme("3", "2", "300", "1", "1", "2"));
+        Assert.Equal(8506156, Utility.GetLoRaDBNodeID_NewScheme("2", "1", "2", "1", "3", "300"));
     }
 
     [Fact]

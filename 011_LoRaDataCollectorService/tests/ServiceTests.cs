@@ -150,11 +150,16 @@ public class ServiceTests
     public void ImageFragmentsAreWrittenUnderTheNamesDirectoryMonitorServiceParses()
     {
         const int node = 11020;
-        string images = Path.Combine(ServiceFixture.Folder, "Images");
+        string images = Path.Combine(ServiceFixture.Folder, "../DirectoryMonitorService/incoming");   // ImageFolder
         foreach (string old in Directory.GetFiles(images, node + "_*"))
             File.Delete(old);
+        string otherNode = Path.Combine(images, node + "1_01_1_01_8_49_-60_100_0");
+        File.WriteAllBytes(otherNode, new byte[30]);
 
         ServiceFixture.Send(ServiceFixture.Image(node, 100));
+        // the start fragment removes this node's old fragments only
+        Assert.True(File.Exists(otherNode));
+        File.Delete(otherNode);
 
         // nodeID_imageType_imageNumber_fragment_rasterLength_battery_rssi_imageTotalBytes_timestamp; battery (0x60-24)*100/146
         string[] names = Directory.GetFiles(images, node + "_*").Select(Path.GetFileName).OrderBy(n => n).ToArray();
@@ -184,11 +189,15 @@ public class ServiceTests
     [Fact]
     public void ReadingOfEachFormatIsStoredAndAnUnknownNodeIsLogged()
     {
-        // node: reading the packet carries (legacy 0x12, 0x14, WTR 0x18/0x19 two channels, humidity 0x22/0x24, ENG, Modbus)
+        // node: reading the packet carries (legacy 0x12, 0x14, WTR 0x18/0x19 two channels, humidity 0x22/0x24, ENG, Modbus);
+        // a Modbus register n of converter c is node c+n, in the new scheme "0/1/c+n/0/0/0", which is NodeID c+n
         var expected = new Dictionary<int, float> {
             { 11001, 1234 }, { 11002, 2345 }, { 11003, 100 }, { 11003 + 0x400000, 200 }, { 11004, 300 }, { 11004 + 0x400000, 400 },
-            { 11005, 74565 }, { 11006, 70000 }, { 11007, 12.5f },
-            { Utility.GetLoRaDBNodeID_NewScheme("0", "0", "1", "0", "0", "0"), 5 }, { Utility.GetLoRaDBNodeID_NewScheme("0", "0", "1", "0", "0", "1"), 6 } };
+            { 11005, 74565 }, { 11006, 70000 }, { 11007, 12.5f }, { 100, 5 }, { 101, 6 } };
+        // float packets of 9 registers from converters 110 and 120
+        Func<int, string> floats = c => "1100" + c.ToString("X2") + string.Concat(Enumerable.Range(c, 9).Select(n =>
+            { expected[n] = n + 0.5f; return BitConverter.ToString(BitConverter.GetBytes(n + 0.5f).Reverse().ToArray()).Replace("-", ""); })) + "C400000001";
+        string[] modbus = { "11006400050006C400000001", floats(110), floats(120) };
         int[] nodes = expected.Keys.Concat(new[] { 11999 }).ToArray();
         Cleanup(nodes);
         foreach (int node in expected.Keys)
@@ -197,7 +206,7 @@ public class ServiceTests
         {
             ServiceFixture.Send(new[] { "00120004D201C400002AF9", "0014000929015A14C400002AFA", "00180001006400C8C400002AFB",
                 "00190001012C01905A14C400002AFC", "002201234501C400002AFD", "0024011170015A14C400002AFE",
-                "030000FF002A014148000000C4", "11000000050006C400000001", "001200000101C400002EDF" }.Select(ServiceFixture.Hex).ToArray());
+                "030000FF002A014148000000C4", "001200000101C400002EDF" }.Concat(modbus).Select(ServiceFixture.Hex).ToArray());
 
             foreach (int node in nodes)
                 Assert.Equal(node == 11999 ? new float[0] : new[] { expected[node] },
