@@ -399,7 +399,7 @@ Partial Public Class AlarmHistory_ST
         Dim items As MenuItem
         ' A manually changed start date should not leave a quick button shown as active.
         For Each items In Me.Menu1.Items
-            items.Selected = False
+            Try : items.Selected = False : Catch ex As NullReferenceException : End Try ' Mono's Menu throws once it has cleared the selected item
         Next
     End Sub
 

@@ -417,7 +417,7 @@ Partial Public Class AlarmHistory_freezer
 
         For Each menuitem1 As MenuItem In Menu1.Items
             ' Typing a start date by hand clears any highlighted day-range menu item.
-            menuitem1.Selected = False
+            Try : menuitem1.Selected = False : Catch ex As NullReferenceException : End Try ' Mono's Menu throws once it has cleared the selected item
         Next
     End Sub
 

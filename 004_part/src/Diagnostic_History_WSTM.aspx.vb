@@ -372,7 +372,7 @@ Partial Public Class Diagnostic_History_WSTM
         Dim item As MenuItem
 
         For Each item In Menu1.Items
-            item.Selected = False
+            Try : item.Selected = False : Catch ex As NullReferenceException : End Try ' Mono's Menu throws once it has cleared the selected item
         Next
 
     End Sub

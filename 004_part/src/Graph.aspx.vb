@@ -839,7 +839,7 @@ Partial Public Class Graph
         Dim items As MenuItem
 
         For Each items In Menu1.Items
-            items.Selected = False
+            Try : items.Selected = False : Catch ex As NullReferenceException : End Try ' Mono's Menu throws once it has cleared the selected item
         Next
     End Sub
 

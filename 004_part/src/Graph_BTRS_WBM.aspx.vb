@@ -1734,7 +1734,7 @@ Partial Class Graph_BTRS_WBM
         Dim menuitem As System.Web.UI.WebControls.MenuItem
         ' After a manual start date, no period item stays marked as selected.
         For Each menuitem In Menu1.Items
-            menuitem.Selected = False
+            Try : menuitem.Selected = False : Catch ex As NullReferenceException : End Try ' Mono's Menu throws once it has cleared the selected item
         Next
 
     End Sub

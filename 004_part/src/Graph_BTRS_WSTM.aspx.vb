@@ -1759,7 +1759,7 @@ Public Class Graph_BTRS_WSTM
     ''' </summary>
     Protected Sub StartDT_Text_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartDT_Text.TextChanged
         For Each item As MenuItem In Menu1.Items
-            item.Selected = False
+            Try : item.Selected = False : Catch ex As NullReferenceException : End Try ' Mono's Menu throws once it has cleared the selected item
         Next
     End Sub
 

@@ -846,7 +846,7 @@ Public Class Graph_Diagnostic
 
     Protected Sub StartDT_Text_TextChanged(sender As Object, e As EventArgs) Handles StartDT_Text.TextChanged
         For Each childMenu As MenuItem In Menu1.Items
-            childMenu.Selected = False  ' Deselect the time selection menu items
+            Try : childMenu.Selected = False : Catch ex As NullReferenceException : End Try  ' Deselect the time selection menu items (Mono's Menu throws once it has cleared the selected item)
         Next
     End Sub
 

@@ -13,7 +13,7 @@
     <asp:Button ID="ResetZoom_Button" runat="server" Text="ResetZoom" /><br />
     <asp:Label ID="Label4" runat="server" />
     <asp:TextBox ID="StartDT_Text" runat="server" AutoPostBack="true" />
-    <asp:ImageButton ID="StartCalendarImageBtn" runat="server" AlternateText="[...]" />
+    <asp:ImageButton ID="StartCalendarImageBtn" runat="server" OnClick="StartCalendarImageBtn_Click" AlternateText="[...]" />
     <asp:Calendar ID="StartCalendar" runat="server" /><br />
     <asp:DropDownList ID="StartTime_DropDownList" runat="server"><asp:ListItem>0:00</asp:ListItem><asp:ListItem>1:00</asp:ListItem><asp:ListItem>2:00</asp:ListItem><asp:ListItem>3:00</asp:ListItem><asp:ListItem>4:00</asp:ListItem><asp:ListItem>5:00</asp:ListItem><asp:ListItem>6:00</asp:ListItem><asp:ListItem>7:00</asp:ListItem><asp:ListItem>8:00</asp:ListItem><asp:ListItem>9:00</asp:ListItem><asp:ListItem>10:00</asp:ListItem><asp:ListItem>11:00</asp:ListItem><asp:ListItem>12:00</asp:ListItem><asp:ListItem>13:00</asp:ListItem><asp:ListItem>14:00</asp:ListItem><asp:ListItem>15:00</asp:ListItem><asp:ListItem>16:00</asp:ListItem><asp:ListItem>17:00</asp:ListItem><asp:ListItem>18:00</asp:ListItem><asp:ListItem>19:00</asp:ListItem><asp:ListItem>20:00</asp:ListItem><asp:ListItem>21:00</asp:ListItem><asp:ListItem>22:00</asp:ListItem><asp:ListItem>23:00</asp:ListItem></asp:DropDownList>
     <asp:Label ID="Label1" runat="server" />
@@ -21,7 +21,7 @@
     <asp:Button ID="Add_Button" runat="server" Text="Add" /><br />
     <asp:Label ID="Label5" runat="server" />
     <asp:TextBox ID="EndDT_Text" runat="server" />
-    <asp:ImageButton ID="EndCalendarImageBtn" runat="server" AlternateText="[...]" />
+    <asp:ImageButton ID="EndCalendarImageBtn" runat="server" OnClick="EndCalendarImageBtn_Click" AlternateText="[...]" />
     <asp:Calendar ID="EndCalendar" runat="server" /><br />
     <asp:DropDownList ID="EndTime_DropDownList" runat="server"><asp:ListItem>0:00</asp:ListItem><asp:ListItem>1:00</asp:ListItem><asp:ListItem>2:00</asp:ListItem><asp:ListItem>3:00</asp:ListItem><asp:ListItem>4:00</asp:ListItem><asp:ListItem>5:00</asp:ListItem><asp:ListItem>6:00</asp:ListItem><asp:ListItem>7:00</asp:ListItem><asp:ListItem>8:00</asp:ListItem><asp:ListItem>9:00</asp:ListItem><asp:ListItem>10:00</asp:ListItem><asp:ListItem>11:00</asp:ListItem><asp:ListItem>12:00</asp:ListItem><asp:ListItem>13:00</asp:ListItem><asp:ListItem>14:00</asp:ListItem><asp:ListItem>15:00</asp:ListItem><asp:ListItem>16:00</asp:ListItem><asp:ListItem>17:00</asp:ListItem><asp:ListItem>18:00</asp:ListItem><asp:ListItem>19:00</asp:ListItem><asp:ListItem>20:00</asp:ListItem><asp:ListItem>21:00</asp:ListItem><asp:ListItem>22:00</asp:ListItem><asp:ListItem>23:00</asp:ListItem></asp:DropDownList>
     <asp:CheckBox ID="AllNodes_CheckBox" runat="server" AutoPostBack="true" Text="AllNodes" />

@@ -1683,7 +1683,7 @@ Partial Class Graph_Diagnostic_WFM
     Protected Sub StartDT_Text_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles StartDT_Text.TextChanged
         'Reset all menu items
         For Each menuitem As MenuItem In Menu1.Items
-            menuitem.Selected = False
+            Try : menuitem.Selected = False : Catch ex As NullReferenceException : End Try ' Mono's Menu throws once it has cleared the selected item
         Next
     End Sub
     ''' <summary>

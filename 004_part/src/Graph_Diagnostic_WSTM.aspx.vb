@@ -407,7 +407,7 @@ Partial Class Graph_Diagnostic_WSTM
         ' A manually typed start date no longer matches a quick span, so every span item is
         ' deselected.
         For Each menuItem As System.Web.UI.WebControls.MenuItem In Menu1.Items
-            menuItem.Selected = False
+            Try : menuItem.Selected = False : Catch ex As NullReferenceException : End Try ' Mono's Menu throws once it has cleared the selected item
         Next
     End Sub
 

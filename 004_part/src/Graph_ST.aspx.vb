@@ -1104,7 +1104,7 @@ Public Class Graph_ST
     Protected Sub StartDT_Text_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartDT_Text.TextChanged
         Dim item As MenuItem
         For Each item In Menu1.Items
-            item.Selected = False
+            Try : item.Selected = False : Catch ex As NullReferenceException : End Try ' Mono's Menu throws once it has cleared the selected item
         Next
     End Sub
 

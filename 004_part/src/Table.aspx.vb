@@ -387,9 +387,9 @@ Public Class Table
                     ElseIf i = 2 AndAlso row(i) IsNot DBNull.Value AndAlso row(colcount - 1).ToString().Contains("LoRa") AndAlso row(colcount - 1).ToString().Contains("Humidity") Then
                         Context.Response.Write((globalObject.GetLoRaHumidityTempValue(CType(row(i), Decimal), (row(i + 1) = "C" Or row(i + 1) = "°C")) & vbTab))
                     ElseIf i = 7 AndAlso row(i) IsNot DBNull.Value AndAlso row(colcount - 1).ToString().Contains("LoRa") AndAlso row(colcount - 1).ToString().Contains("Humidity") Then
-                        Context.Response.Write((globalObject.GetLoRaHumidityTempLimit(CType(row(i), Decimal), (row(i - 3) = "C" Or row(i - 3) = "°C")) & vbTab))
+                        Context.Response.Write((globalObject.GetLoRaHumidityTempLimit(CType(row(i), Decimal), (row(3) = "C" Or row(3) = "°C")) & vbTab))
                     ElseIf i = 8 AndAlso row(i) IsNot DBNull.Value AndAlso row(colcount - 1).ToString().Contains("LoRa") AndAlso row(colcount - 1).ToString().Contains("Humidity") Then
-                        Context.Response.Write((globalObject.GetLoRaHumidityTempLimit(CType(row(i), Decimal), (row(i - 4) = "C" Or row(i - 4) = "°C")) & vbTab))
+                        Context.Response.Write((globalObject.GetLoRaHumidityTempLimit(CType(row(i), Decimal), (row(3) = "C" Or row(3) = "°C")) & vbTab))
                     ElseIf i = 4 AndAlso row(i) IsNot DBNull.Value AndAlso row(colcount - 1).ToString().Contains("LoRa") AndAlso row(colcount - 1).ToString().Contains("Humidity") Then
                         ' Builds the same "humidity / temperature" flag that the grid shows for
                         ' Above UCL.
@@ -475,7 +475,7 @@ Public Class Table
     ''' </summary>
     Protected Sub StartDT_Text_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles StartDT_Text.TextChanged
         For Each item As MenuItem In Menu1.Items
-            item.Selected = False
+            Try : item.Selected = False : Catch ex As NullReferenceException : End Try ' Mono's Menu throws once it has cleared the selected item
         Next
     End Sub
 

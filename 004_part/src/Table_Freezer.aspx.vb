@@ -455,7 +455,7 @@ Partial Public Class Table_Freezer
         Dim menuItem As MenuItem
         ' A typed start date no longer matches any offset, so no menu item stays marked.
         For Each menuItem In Menu1.Items
-            menuItem.Selected = False
+            Try : menuItem.Selected = False : Catch ex As NullReferenceException : End Try ' Mono's Menu throws once it has cleared the selected item
         Next
     End Sub
 

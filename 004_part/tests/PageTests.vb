@@ -51,6 +51,31 @@ Public Class PageTests
     End Sub
 
     <Fact>
+    Public Sub TableExportsACelsiusHumidityNodesLimitsInCelsius()
+        Sql("INSERT INTO NodeSettings (NodeID, Description, Units, LCL, UCL, NodeDetail, DeviceType, DeviceDetail, DeviceID) VALUES (4107, 'Humid', 'C', 12820, 76880, 'LoRa, Mode_Standalone, Humidity', 'TALVITRA', 'TALVITRA', 4107)")
+        AddReadings(4107, {59956})
+        Dim export = Body(site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{"SelectedNodeID_TextBox", "4107"}}, "Export_Button"))
+        Assert.Contains(vbTab & "Humid" & vbTab & "20 / 5" & vbTab & "80 / 30" & vbTab, export)   ' LCL 20 % / 5 °C, UCL 80 % / 30 °C
+    End Sub
+
+    ''' <summary>The start date picked from the calendar its button shows, or typed after a day range was chosen.</summary>
+    <Fact>
+    Public Sub TableStartDateFromTheCalendarOrTypedAfterADayRange()
+        Const Field = "ctl00$ContentPlaceHolder1$"
+        Dim startDate = Function(html As String) Regex.Match(html, "value=""([^""]*)""[^>]*name=""ctl00\$ContentPlaceHolder1\$StartDT_Text""").Groups(1).Value
+        Dim page = Body(site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{Field & "StartCalendarImageBtn.x", "5"}, {Field & "StartCalendarImageBtn.y", "5"}}))
+        Dim day = Regex.Match(page, "__doPostBack\('ctl00\$ContentPlaceHolder1\$StartCalendar','(\d+)'\)").Groups(1).Value
+        page = Body(site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{"__EVENTTARGET", Field & "StartCalendar"}, {"__EVENTARGUMENT", day}}, html:=page))
+        Assert.Equal(New DateTime(2000, 1, 1).AddDays(CInt(day)).ToString("M/dd/yyyy"), startDate(page))
+        Assert.DoesNotContain("id=""ctl00_ContentPlaceHolder1_StartCalendar""", page)
+
+        page = Body(site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{"__EVENTTARGET", Field & "Menu1"}, {"__EVENTARGUMENT", "1"}}))
+        Dim typed = site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{"__EVENTTARGET", Field & "StartDT_Text"}, {"StartDT_Text", "12/1/2026"}}, html:=page)
+        Assert.Equal(Net.HttpStatusCode.OK, typed.StatusCode)
+        Assert.Equal("12/1/2026", startDate(Body(typed)))
+    End Sub
+
+    <Fact>
     Public Sub FreezerAlarmHistoryListsDoorOpeningsAndExcursions()
         For channel = 0 To 3
             AddNode(4120 + channel, "Freezer " & channel, "WFM")

@@ -25,9 +25,9 @@ Public Class Site004
         PostBack("login.aspx", New Dictionary(Of String, String) From {{"Login1$UserName", "master"}, {"Login1$Password", "Talvitra1"}}, "Login1$LoginButton")
     End Sub
 
-    ''' <summary>Opens the page, sets the fields named (by the end of their name) and clicks the button.</summary>
-    Public Function PostBack(page As String, values As Dictionary(Of String, String), Optional button As String = Nothing) As HttpResponseMessage
-        Dim html = Client.GetStringAsync(Url & page).Result
+    ''' <summary>Opens the page (or posts from <paramref name="html"/>, the page as last served), sets the fields named (by the end of their name) and clicks the button.</summary>
+    Public Function PostBack(page As String, values As Dictionary(Of String, String), Optional button As String = Nothing, Optional html As String = Nothing) As HttpResponseMessage
+        If html Is Nothing Then html = Client.GetStringAsync(Url & page).Result
         Dim form As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(html, "<input [^>]*>")
             Dim tag = m.Value, name = Regex.Match(tag, "name=""([^""]+)"""), value = Regex.Match(tag, "value=""([^""]*)""")
