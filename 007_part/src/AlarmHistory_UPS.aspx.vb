@@ -488,7 +488,7 @@ Partial Class AlarmHistory_UPS
             currentContext.Response.AppendHeader("Content-Disposition", "attachment; filename=AlarmTableHistory_WBM.xls")
             ' Ends the response here so page markup is not appended to the downloaded file.
             currentContext.Response.Flush() : currentContext.Response.SuppressContent = True
-            currentContext.Response.End()
+            currentContext.ApplicationInstance.CompleteRequest() ' no Response.End: on Mono its abort, caught below, stayed pending
         Catch ex As Exception
             globalObject.Log(ex.Message(), "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message

@@ -338,11 +338,10 @@ Partial Public Class Default_TALVITRA
             Next
             context.Response.ContentType = "text/csv"
             context.Response.AppendHeader("Content-Disposition", "attachment; filename=TALVITRAReadings.xls")
-            ' Response.End ends the request by throwing ThreadAbortException. The Catch below also
-            ' receives it, writes it to the event log and logs it. The exit log line is not
-            ' reached after a successful export.
+            ' The request ends without Response.End: on Mono its ThreadAbortException, caught below,
+            ' stayed pending and aborted a later request. The rest of the page is suppressed.
             context.Response.Flush() : context.Response.SuppressContent = True
-            context.Response.End()
+            context.ApplicationInstance.CompleteRequest()
         Catch ex As Exception
             globalObject.WriteToEventLog(ex.Message, EventLogEntryType.Error)
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)

@@ -1189,8 +1189,8 @@ Partial Public Class NodeConfig
     End Sub
 
     ''' <summary>
-    ''' Streams the file as an attachment and ends the response, so nothing after this call runs on
-    ''' success.
+    ''' Streams the file as an attachment and completes the request; the rest of the page is
+    ''' suppressed.
     ''' </summary>
     Private Sub SendFile(ByVal strPath As String, ByVal strSuggestedName As String)
         Try
@@ -1214,9 +1214,8 @@ Partial Public Class NodeConfig
                     .WriteFile(filPath.FullName)
                     '-- Flush the output, stop processing this page
                     .Flush()
-                    ' Response.End stops the request by raising ThreadAbortException, which the
-                    ' Catch below also receives before the abort continues.
-                    .End()
+                    ' No Response.End: on Mono its abort, caught below, stayed pending and failed a later request.
+                    .SuppressContent = True : HttpContext.Current.ApplicationInstance.CompleteRequest()
                 End With
 
             Else

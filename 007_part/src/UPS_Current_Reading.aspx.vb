@@ -237,7 +237,7 @@ Partial Class UPS_Current_Reading
             Next
             response.ContentType = "text/csv"
             response.AppendHeader("Content-Disposition", "attachment; filename=WBCReadings.xls")
-            response.End()
+            response.Flush() : response.SuppressContent = True : current.ApplicationInstance.CompleteRequest() ' no Response.End: on Mono its abort, caught below, stayed pending
         Catch ex As Exception
             globalObject.WriteToEventLog(ex.Message, EventLogEntryType.Error)
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)

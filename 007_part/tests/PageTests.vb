@@ -57,13 +57,16 @@ Public Class PageTests
         Assert.Equal("White|20.46", Web7.Row(page, grid, 1, "7001")(3))
         Assert.Contains("style=""background-color:Red;""", Regex.Match(page, "<input[^>]*Button1[^>]*>").Value)
 
-        Dim export = W.Post("Default_TALVITRA.aspx", page, Change(P & "Export_Button", "Export"))
-        Assert.Equal("attachment; filename=TALVITRAReadings.xls", export.Content.Headers.ContentDisposition.ToString())
-        Dim file = export.Content.ReadAsStringAsync().Result
-        Assert.Contains("nodata" & vbTab & "7002" & vbTab, file)
-        Assert.Matches("lorahum\t0/0/27/96\t[^\t]*\t48% / 74.2\tC\t", file)
-        Assert.Contains(vbTab & "No Data" & vbTab, file)
-        Assert.DoesNotContain("<html", file)
+        Sql("INSERT INTO NodeSettings (NodeID, SampleRateSec) VALUES (7999, NULL)") ' the node list's read fails on it (as on others' rows): then Mono's Response.End left its abort pending
+        For i = 1 To 15 ' every time: the file alone, ending with its last row
+            Dim export = W.Post("Default_TALVITRA.aspx", page, Change(P & "Export_Button", "Export"))
+            Assert.Equal("attachment; filename=TALVITRAReadings.xls", export.Content.Headers.ContentDisposition.ToString())
+            Dim file = export.Content.ReadAsStringAsync().Result
+            Assert.Contains("nodata" & vbTab & "7002" & vbTab, file)
+            Assert.Matches("lorahum\t0/0/27/96\t[^\t]*\t48% / 74.2\tC\t", file)
+            Assert.Contains(vbTab & "No Data" & vbTab, file)
+            Assert.Matches("\t\r?\n\z", file)
+        Next
     End Sub
 
     <Fact>
@@ -100,9 +103,14 @@ Public Class PageTests
         Assert.Equal("|5", Web7.Row(page, grid, 0, "7101")(3))
         Assert.Equal("PeachPuff|25", Web7.Row(page, grid, 0, "7102")(3))
         Assert.Contains("background-color:Red;", Regex.Match(page, "<input[^>]*Button1[^>]*>").Value)
-        Dim export = W.Post("UPS_Current_Reading.aspx", page, Change(P & "Export_Button", "Export"))
-        Assert.Equal("attachment; filename=WBCReadings.xls", export.Content.Headers.ContentDisposition.ToString())
-        Assert.Contains("7102" & vbTab & "UPS2 current" & vbTab, export.Content.ReadAsStringAsync().Result)
+        Sql("INSERT INTO NodeSettings (NodeID, SampleRateSec) VALUES (7999, NULL)") ' the node list's read fails on it (as on others' rows): then Mono's Response.End left its abort pending
+        For i = 1 To 15 ' every time: the file alone, ending with its last row
+            Dim export = W.Post("UPS_Current_Reading.aspx", page, Change(P & "Export_Button", "Export"))
+            Assert.Equal("attachment; filename=WBCReadings.xls", export.Content.Headers.ContentDisposition.ToString())
+            Dim file = export.Content.ReadAsStringAsync().Result
+            Assert.Contains("7102" & vbTab & "UPS2 current" & vbTab, file)
+            Assert.Matches("\t\r?\n\z", file)
+        Next
     End Sub
 
     <Fact>
@@ -171,6 +179,16 @@ Public Class PageTests
         W.PostBack("AlarmReset.aspx", page, Change(P & "Button1", "Reset All"))
         Assert.Equal(resetAll, flags(7001))
         Assert.Equal(tripped, flags(7101))
+    End Sub
+
+    <Fact>
+    Public Sub AlarmResetShowsAndResetsAHumidityNodeWithALimitBelowZero()
+        Web7.Node(7457, "hum7457", "C", 16751636, 76880, "LoRa, Mode_Standalone, Humidity", "TALVITRA", -1, True) ' LCL 20 % / -10.0 °C
+        Dim page = W.Get("AlarmReset.aspx")
+        Dim row = GridView(page).Single(Function(r) r.Contains("|hum7457|"))
+        Assert.Contains("|20 / -10|80 / 30|", row)
+        W.PostBack("AlarmReset.aspx", page, Change("__EVENTTARGET", P & "GridView1", "__EVENTARGUMENT", "Reset$" & GridView(page).IndexOf(row)))
+        Assert.Equal(0, CInt(Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID = 7457 AND (LCL_Tripped = @p0 OR UCL_Tripped = @p0)", True)))
     End Sub
 
     <Fact>
