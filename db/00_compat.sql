@@ -41,6 +41,9 @@ CREATE DOMAIN tinyint_agg AS numeric(3,0);
 CREATE FUNCTION tinyint_agg(smallint) RETURNS tinyint_agg LANGUAGE sql IMMUTABLE STRICT AS $$ SELECT $1 $$;
 CREATE AGGREGATE max(tinyint) (SFUNC = int2larger, STYPE = smallint, FINALFUNC = tinyint_agg);
 CREATE AGGREGATE min(tinyint) (SFUNC = int2smaller, STYPE = smallint, FINALFUNC = tinyint_agg);
+-- real to numeric keeps the real's value as in T-SQL (PostgreSQL rounds it to 6 digits: 16751636 became 16751600)
+CREATE FUNCTION real_numeric(real) RETURNS numeric LANGUAGE sql IMMUTABLE STRICT AS $$ SELECT $1::text::numeric $$;
+UPDATE pg_cast SET castfunc = 'real_numeric'::regproc WHERE castsource = 'real'::regtype AND casttarget = 'numeric'::regtype;
 -- the server's own names, which sp_dropserver / sp_addserver change when the machine is renamed (003 RenameServer.SQL)
 CREATE TABLE sysservers (srvname text PRIMARY KEY, islocal boolean);
 CREATE FUNCTION sp_dropserver(server text, droplogins text DEFAULT NULL) RETURNS void LANGUAGE sql AS $$
