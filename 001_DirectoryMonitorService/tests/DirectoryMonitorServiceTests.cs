@@ -1,5 +1,6 @@
 using System;
 using System.Data.SqlClient;
+using System.Diagnostics;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.IO;
@@ -176,6 +177,50 @@ namespace DirectoryMonitorService.Tests
             DateTime since = DateTime.Now.AddSeconds(-1);
             Fragments("incoming", Node, Picture((d, row, x) => DejaVu[d][row, x], double.NaN, 4, 5, 2, 7, 0), 72);
             Assert.Equal(4527.0f, WaitForReading(since), 3);
+        }
+
+        // A command in the repository's root folder (as the README gives it); returns what it prints.
+        static string Shell(string command, bool output = false)
+        {
+            string root = AppDomain.CurrentDomain.BaseDirectory;
+            while (!File.Exists(Path.Combine(root, "start.sh")))
+                root = Path.GetDirectoryName(root.TrimEnd('/'));
+            var start = new ProcessStartInfo("bash", "-c '" + command + "'") { WorkingDirectory = root, UseShellExecute = false, RedirectStandardOutput = output };
+            using (Process process = Process.Start(start))
+            {
+                string text = output ? process.StandardOutput.ReadToEnd() : "";
+                process.WaitForExit();
+                return text;
+            }
+        }
+
+        [Fact]
+        public void PictureSentThroughTheGatewayBecomesReadingAndDownlink()
+        {
+            // both services as the README starts them; the collector writes fragments into this service's incoming/
+            const string folder = "/tmp/lora-suite/", log = folder + "DirectoryMonitorService/logs/DirectoryMonitorService.log";
+            StartService();
+            Sql("UPDATE NodeSettings SET Precision = 1, DeviceID = @p0, IPAddress = '127.0.0.2', DEV_EUI = '0011223344556677' WHERE NodeID = @p0", Node);
+            Shell("kill $(cat " + folder + "DirectoryMonitorService/DirectoryMonitorService.lock); rm -f " + log);
+            Shell("./start.sh LoRaDataCollectorService stop; ./start.sh LoRaDataCollectorService; ./start.sh DirectoryMonitorService");
+            try
+            {
+                for (int i = 0; i < 100 && !(File.Exists(log) && File.ReadAllText(log).Contains("File Watcher Started")); i++)
+                    Thread.Sleep(100);
+                string picture = Path.GetFullPath("rules/odometer.pgm");
+                File.WriteAllBytes(picture, System.Text.Encoding.ASCII.GetBytes("P5\n72 16\n255\n").Concat(Picture(double.NaN, 8, 3, 9, 1, 5)).ToArray());
+                DateTime since = DateTime.Now;
+
+                string gateway = Shell("python3 stubs/gateway/udp/gateway.py --wait 5 image:node=" + Node + ",file=" + picture, true);
+
+                Assert.Equal(8391.5f, WaitForReading(since), 3);
+                // 8 3 9 1 5 in BCD with the decimal position 4, unit 25 (m3 is none of the downlink units: "(BLANK)"), DEV_EUI
+                Assert.Contains("received from 127.0.0.1:11100 at port 11100: 839154190011223344556677", gateway);
+            }
+            finally
+            {
+                Shell("./start.sh LoRaDataCollectorService stop; kill $(cat " + folder + "DirectoryMonitorService/DirectoryMonitorService.lock)");
+            }
         }
 
         [Fact]

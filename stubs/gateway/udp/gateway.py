@@ -11,11 +11,12 @@ PACKET is hex (e.g. 0012...) or KIND:key=value,... built in the layouts MessageP
   eng:dev=talvitra|wtr|humidity,report=data|health|error,node,value=1.5[/2.5 per WTR channel],units,battery,error,seq,rssi
   modbus:node,values=1/2/3,float=0|1,rssi         0x11 (float packets are longer than 40 bytes)
   image:node,number,raster,size,status,first,frag,rssi,addr   0x10 start + continue fragments of a size-byte image
+        (file=PATH: the raster of a P5 PGM as the image, raster = its width, first/frag 190/198 as 001 expects)
 The gateway sends from --bind, the address the node table (NodeSettings.IPAddress) names; the collector sends
 downlinks to that address at its own UDPPort, which this machine can't bind twice, so (as root) a raw socket shows
 every UDP datagram to that address.
 """
-import socket, struct, sys, time
+import re, socket, struct, sys, time
 
 def node3(n):   # legacy layout: high, middle, low byte
     return [(n >> 16) & 0xFF, (n >> 8) & 0xFF, n & 0xFF]
@@ -62,9 +63,14 @@ def build(kind, a):
         data = b''.join(struct.pack('>f', float(v)) if fl else struct.pack('>H', int(v)) for v in values)
         return [[0x11, 0, n & 0xFF] + list(data) + [rssi, 0, 0, 0, 1]]
     if kind == 'image':
-        size, first, frag = int(g('size', 100)), int(g('first', 40)), int(g('frag', 30))
+        image = [(i * 7) & 0xFF for i in range(int(g('size', 100)))]
+        if 'file' in a:
+            data = open(a['file'], 'rb').read()
+            head = re.match(rb'P5\s+(\d+)\s+\d+\s+\d+\s', data)
+            image = list(data[head.end():])
+            a = dict({'raster': int(head.group(1)), 'first': 190, 'frag': 198}, **a)
+        size, first, frag = len(image), int(g('first', 40)), int(g('frag', 30))
         addr = list(struct.pack('>I', int(g('addr', n))))
-        image = [(i * 7) & 0xFF for i in range(size)]
         chunk = image[:first]
         packets = [[0x10, 0x00] + node_eng(n) + [size >> 8, size & 0xFF, b(g('status', 0x60)), b(g('number', 1)),
                     b(g('raster', 8)), len(chunk)] + chunk + [rssi] + addr]
