@@ -28,15 +28,7 @@ Public Class Site004
     ''' <summary>Opens the page (or posts from <paramref name="html"/>, the page as last served), sets the fields named (by the end of their name) and clicks the button.</summary>
     Public Function PostBack(page As String, values As Dictionary(Of String, String), Optional button As String = Nothing, Optional html As String = Nothing) As HttpResponseMessage
         If html Is Nothing Then html = Client.GetStringAsync(Url & page).Result
-        Dim form As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(html, "<input [^>]*>")
-            Dim tag = m.Value, name = Regex.Match(tag, "name=""([^""]+)"""), value = Regex.Match(tag, "value=""([^""]*)""")
-            If Not name.Success OrElse Regex.IsMatch(tag, "type=""(submit|image)""") OrElse (tag.Contains("type=""checkbox""") AndAlso Not tag.Contains("checked")) Then Continue For
-            form(name.Groups(1).Value) = If(value.Success, WebUtility.HtmlDecode(value.Groups(1).Value), "on")
-        Next
-        For Each m As Match In Regex.Matches(html, "<select name=""([^""]+)""[^>]*>\s*(?:<option[^>]*>[^<]*</option>\s*)*?<option selected=""selected"" value=""([^""]*)""")
-            form(m.Groups(1).Value) = m.Groups(2).Value
-        Next
+        Dim form = Fields(html)
         Dim names = Regex.Matches(html, "name=""([^""]+)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToList()
         For Each kv In values
             Dim name = If(names.FirstOrDefault(Function(n) n.EndsWith(kv.Key)), kv.Key)

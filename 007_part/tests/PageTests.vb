@@ -18,14 +18,6 @@ Public Class PageTests
         Web7.Clear()
     End Sub
 
-    Shared Function Change(ParamArray kv() As String) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To kv.Length - 1 Step 2
-            d(kv(i)) = kv(i + 1)
-        Next
-        Return d
-    End Function
-
     ''' <summary>The data rows of an asp:GridView, each as its cells' text.</summary>
     Shared Function GridView(html As String) As List(Of String)
         Dim i = html.IndexOf("id=""ctl00_ContentPlaceHolder1_GridView1""")

@@ -35,28 +35,6 @@ Public Class Web7
         Return r.Content.ReadAsStringAsync().Result
     End Function
 
-    ''' <summary>The form's fields as the browser sends them (hidden, text, ticked boxes, chosen options), changed by
-    ''' <paramref name="changes"/> (Nothing drops a field).</summary>
-    Public Shared Function Fields(html As String, changes As Dictionary(Of String, String)) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(html, "<input([^>]*)>")
-            Dim a = m.Groups(1).Value, t = Regex.Match(a, "type=""([^""]*)""").Groups(1).Value
-            Dim n = Regex.Match(a, "name=""([^""]*)"""), v = Regex.Match(a, "value=""([^""]*)""")
-            If n.Success AndAlso (t = "hidden" OrElse t = "text" OrElse t = "password" OrElse (t = "checkbox" AndAlso a.Contains("checked"))) Then
-                d(WebUtility.HtmlDecode(n.Groups(1).Value)) = If(v.Success, WebUtility.HtmlDecode(v.Groups(1).Value), If(t = "checkbox", "on", ""))
-            End If
-        Next
-        For Each m As Match In Regex.Matches(html, "<select([^>]*)>(.*?)</select>", RegexOptions.Singleline)
-            Dim n = Regex.Match(m.Groups(1).Value, "name=""([^""]*)""")
-            Dim s = Regex.Match(m.Groups(2).Value, "<option selected=""selected"" value=""([^""]*)""")
-            If n.Success AndAlso s.Success Then d(WebUtility.HtmlDecode(n.Groups(1).Value)) = WebUtility.HtmlDecode(s.Groups(1).Value)
-        Next
-        For Each c In changes
-            If c.Value Is Nothing Then d.Remove(c.Key) Else d(c.Key) = c.Value
-        Next
-        Return d
-    End Function
-
     Public Function Post(page As String, html As String, changes As Dictionary(Of String, String)) As HttpResponseMessage
         Return Client.PostAsync(Url & page, New FormUrlEncodedContent(Fields(html, changes))).Result
     End Function

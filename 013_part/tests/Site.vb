@@ -45,39 +45,9 @@ Public Class Site
         Return client.PostAsync(address, New FormUrlEncodedContent(values)).Result
     End Function
 
-    Private Shared Function Attr(tag As String, name As String) As String
-        Dim m = Regex.Match(tag, "\s" & name & "=""([^""]*)""")
-        Return If(m.Success, WebUtility.HtmlDecode(m.Groups(1).Value), Nothing)
-    End Function
-
-    ''' <summary>The fields a browser posts for this page: enabled inputs, checked boxes, selected options.</summary>
-    Public Shared Function Fields(html As String) As Dictionary(Of String, String)
-        Dim f As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(html, "<input\b[^>]*>")
-            Dim tag = m.Value, name = Attr(tag, "name"), type = If(Attr(tag, "type"), "text")
-            If name Is Nothing OrElse tag.Contains(" disabled=") OrElse type = "submit" OrElse type = "image" Then Continue For
-            If (type = "checkbox" OrElse type = "radio") AndAlso Not tag.Contains(" checked=") Then Continue For
-            f(name) = If(Attr(tag, "value"), If(type = "checkbox", "on", ""))
-        Next
-        For Each m As Match In Regex.Matches(html, "<select\b([^>]*)>(.*?)</select>", RegexOptions.Singleline)
-            If m.Groups(1).Value.Contains(" disabled=") Then Continue For
-            Dim options = Regex.Matches(m.Groups(2).Value, "<option\b[^>]*>")
-            If options.Count = 0 Then Continue For
-            Dim chosen = options(0).Value
-            For Each o As Match In options
-                If o.Value.Contains(" selected=") Then chosen = o.Value
-            Next
-            f(Attr(m.Groups(1).Value, "name")) = Attr(chosen, "value")
-        Next
-        Return f
-    End Function
-
     ''' <summary>Posts the page back as a browser does: a button click or an AutoPostBack control's change.</summary>
     Public Shared Function PostBack(client As HttpClient, url As String, html As String, changes As Dictionary(Of String, String), Optional button As String = Nothing, Optional target As String = "") As String
-        Dim f = Fields(html)
-        For Each kv In changes
-            If kv.Value Is Nothing Then f.Remove(kv.Key) Else f(kv.Key) = kv.Value
-        Next
+        Dim f = Fields(html, changes)
         If button IsNot Nothing Then f(button) = button
         f("__EVENTTARGET") = target
         f("__EVENTARGUMENT") = ""
@@ -88,24 +58,6 @@ Public Class Site
 
     Public Shared Function Message(html As String) As String
         Return WebUtility.HtmlDecode(Regex.Match(html, "id=""ErrorDisplay_Label""[^>]*>([^<]*)<").Groups(1).Value)
-    End Function
-
-    Public Shared Function Row(query As String, ParamArray values() As Object) As Dictionary(Of String, Object)
-        Using c As New SqlConnection(ConnStr)
-            c.Open()
-            Dim cmd As New SqlCommand(query, c)
-            For i = 0 To values.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            Using r = cmd.ExecuteReader()
-                If Not r.Read() Then Return Nothing
-                Dim d As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
-                For i = 0 To r.FieldCount - 1
-                    d(r.GetName(i)) = r.GetValue(i)
-                Next
-                Return d
-            End Using
-        End Using
     End Function
 
 End Class
