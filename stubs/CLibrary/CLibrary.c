@@ -73,15 +73,16 @@ float *digitAnalysis(const char *modelFolder, const char *imageFile)
         tpl[d] = img ? read_pgm(path, &tw[d], &th[d]) : NULL;
         found += tpl[d] != NULL;
     }
-    /* each wheel position (digit d moved on by shift rows) shares its weight between the two digits it shows */
-    for (d = 0; found == 10 && d < 10; d++)
+    double *r = found == 10 ? malloc(sizeof(double) * 10 * h) : NULL; /* r[d * h + shift]: wheel position's correlation */
+    for (d = 0; r && d < 10; d++)
         for (shift = 0; shift < h; shift++) {
-            double r = correlate(img, w, h, tpl, tw, th, d, shift);
-            if (r > best) best = r;
+            r[d * h + shift] = correlate(img, w, h, tpl, tw, th, d, shift);
+            if (r[d * h + shift] > best) best = r[d * h + shift];
         }
-    for (d = 0; found == 10 && d < 10; d++)
+    /* each wheel position (digit d moved on by shift rows) shares its weight between the two digits it shows */
+    for (d = 0; r && d < 10; d++)
         for (shift = 0; shift < h; shift++) {
-            double p = exp(SHARPNESS * (correlate(img, w, h, tpl, tw, th, d, shift) - best));
+            double p = exp(SHARPNESS * (r[d * h + shift] - best));
             share[d] += p * (h - shift) / h;
             share[(d + 1) % 10] += p * shift / h;
             sum += p;
@@ -90,6 +91,7 @@ float *digitAnalysis(const char *modelFolder, const char *imageFile)
         confidence[d] = sum > 0 ? (float)(share[d] / sum) : 0.1f;
         free(tpl[d]);
     }
+    free(r);
     free(img);
     return confidence;
 }
