@@ -216,17 +216,27 @@ Public Class PageTests
         Assert.Contains("NodeID 7009 deleted.", W.Get("logdata.aspx?NODECONFIG"))
         page = W.PostBack("NodeConfig.aspx?DeviceDetail=TALVITRA", page, Change(P & "NodeIDTextBox", "7x", P & "Delete_Button", "Delete"))
         Assert.Equal("Please verify the input and try again.", Web7.Text(page, "ErrorDisplay_Label"))
+    End Sub
 
-        Dim wstm = String.Join(vbTab, "7600", "Trap", "600", "C", "-1", "WSTM_Node", "cfg1", "WSTM", "WSTM", "Trap7600", "Loc7600", "M1", "Unknown", "Unknown", "Unknown", "",
-                               "10", "", "Profile7600", "True", "2", "1", "2", "3", "4", "5", "7600", "cfg2")
-        page = W.Get("NodeConfig.aspx?DeviceDetail=WSTM")
-        page = W.Upload("NodeConfig.aspx?DeviceDetail=WSTM", page, Change(P & "FileImport_Button", "Import"), P & "FileUpload1", "header" & vbCrLf & wstm & vbCrLf)
+    <Fact>
+    Public Sub NodeConfigExportsEachWstmDeviceWithItsOwnChannels()
+        Dim file = "header" & vbCrLf & String.Concat(From id In {7600, 7650} Select String.Join(vbTab, id, "Trap", "600", "C", "-1", "WSTM_Node", "Inlet" & id, "WSTM", "WSTM", "Trap" & id, "Loc" & id,
+                   "M1", "Unknown", "Unknown", "Unknown", "", "10", "", "Profile" & id, "True", "2", "1", "2", "3", "4", "5", id, "Outlet" & id) & vbCrLf)
+        Dim page = W.Get("NodeConfig.aspx?DeviceDetail=WSTM")
+        page = W.Upload("NodeConfig.aspx?DeviceDetail=WSTM", page, Change(P & "FileImport_Button", "Import"), P & "FileUpload1", file)
         Assert.Equal("Trap7600 Loc7600 3", Sql("SELECT CONCAT(d.Name, ' ', d.Location, ' ', COUNT(*)) FROM DeviceInfo d JOIN NodeSettings n ON n.DeviceID = d.DeviceID WHERE d.DeviceID = 7600 GROUP BY d.Name, d.Location"))
-        Dim wstmFile = W.Post("NodeConfig.aspx?DeviceDetail=WSTM", page, Change(P & "FileExport_Button", "Export")).Content.ReadAsStringAsync().Result
-        Assert.Contains(vbCrLf & "7600" & vbTab & "Trap7600" & vbTab & "600" & vbTab & "C" & vbTab, wstmFile)
+        ' an edit of two channels (the export's order must not follow where the rows were last written)
+        Sql("UPDATE NodeSettings SET SampleRateSec = 600 WHERE NodeID IN (7600, 7601)")
+        Dim export = W.Post("NodeConfig.aspx?DeviceDetail=WSTM", page, Change(P & "FileExport_Button", "Export")).Content.ReadAsStringAsync().Result
+        For Each id In {7600, 7650}
+            Dim cells = export.Split({vbCrLf}, StringSplitOptions.None).Single(Function(l) l.StartsWith(id & vbTab)).Split(CChar(vbTab))
+            Assert.Equal({"Trap" & id, "Inlet" & id, "Loc" & id, "Outlet" & id}, {cells(9), cells(6), cells(10), cells(27)})
+        Next
+        W.Upload("NodeConfig.aspx?DeviceDetail=WSTM", page, Change(P & "FileImport_Button", "Import"), P & "FileUpload1", export)
+        Assert.Equal("Inlet7600 Outlet7600", Sql("SELECT CONCAT(a.NodeConfigDetail, ' ', b.NodeConfigDetail) FROM NodeSettings a, NodeSettings b WHERE a.NodeID = 7600 AND b.NodeID = 7601"))
         W.PostBack("NodeConfig.aspx?DeviceDetail=WSTM", page, Change(P & "NodeIDTextBox", "7600", P & "Delete_Button", "Delete"))
         Assert.Equal(0, CInt(Sql("SELECT COUNT(*) FROM DeviceInfo WHERE DeviceID = 7600")))
-        Sql("DELETE FROM AlarmProfiles WHERE AlarmProfileID = 7600")
+        Sql("DELETE FROM AlarmProfiles WHERE AlarmProfileID IN (7600, 7650)")
     End Sub
 
     <Fact>

@@ -210,7 +210,7 @@ class Session(TcpClient client)
                 if (s.T.Count == 0) break;
                 var first = s.T[0].S.ToUpperInvariant();
                 int cmd = first switch { "SELECT" => 0xC1, "INSERT" => 0xC3, "DELETE" => 0xC4, "UPDATE" => 0xC5, _ => 0 };
-                Query(Text(s.T), cmd);
+                Query(Text(cmd == 0xC1 ? Sql.KeyOrder(s.T, Key) : s.T), cmd);
                 break;
         }
     }
@@ -264,6 +264,18 @@ class Session(TcpClient client)
         w.ColMetadata(cols);
         foreach (var v in rows) w.Row(cols, v);
         w.Done(done, TdsWriter.DoneMore | TdsWriter.DoneCount, 0xC1, rows.Count);
+    }
+
+    // the columns of a table's primary key in key order (none for a view or a table without one)
+    List<string> Key(string table)
+    {
+        using var c = new NpgsqlCommand("SELECT a.attname FROM pg_index i JOIN pg_attribute a ON a.attrelid = i.indrelid AND a.attnum = ANY(i.indkey) " +
+            "WHERE i.indisprimary AND i.indrelid = to_regclass(quote_ident(@t)) ORDER BY array_position(i.indkey::int2[], a.attnum)", pg);
+        c.Parameters.AddWithValue("t", table);
+        using var rd = c.ExecuteReader();
+        var r = new List<string>();
+        while (rd.Read()) r.Add(rd.GetString(0));
+        return r;
     }
 
     static readonly Dictionary<(uint, int), bool> tinyints = new();

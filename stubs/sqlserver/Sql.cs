@@ -292,6 +292,27 @@ static class Sql
         return t;
     }
 
+    // A SELECT without ORDER BY gives the rows of the first table in its FROM in its primary key's order, as SQL
+    // Server's clustered index hands them (007's WSTM export takes a device's rows in NodeID order). GROUP BY,
+    // DISTINCT, UNION, INTO and aggregates are left as they are.
+    public static List<Tok> KeyOrder(List<Tok> t, Func<string, List<string>> key)
+    {
+        int from = -1;
+        for (int i = 1, d = 0; i < t.Count; i++)
+            if (t[i].Op("(")) d++;
+            else if (t[i].Op(")")) d--;
+            else if (d == 0 && t[i].K == K.Word && "ORDER GROUP DISTINCT UNION EXCEPT INTERSECT INTO COUNT SUM MAX MIN AVG".Split(' ').Contains(t[i].S.ToUpperInvariant())) return t;
+            else if (d == 0 && from < 0 && t[i].Is("FROM")) from = i;
+        int n = from + 1;
+        while (from > 0 && n + 2 < t.Count && t[n + 1].Op(".")) n += 2;
+        if (from < 0 || n >= t.Count || !t[n].Name || key(t[n].S.ToLowerInvariant()) is not { Count: > 0 } cols) return t;
+        var alias = n + 2 < t.Count && t[n + 1].Is("AS") ? t[n + 2] : n + 1 < t.Count && t[n + 1].Name ? t[n + 1] : t[n];
+        var r = new List<Tok>(t) { new(K.Word, "ORDER"), new(K.Word, "BY") };
+        foreach (var c in cols) r.AddRange(new Tok[] { alias, new(K.Op, "."), new(K.Quoted, c), new(K.Op, ",") });
+        r.RemoveAt(r.Count - 1);
+        return r;
+    }
+
     static List<Tok> MapType(List<Tok> ty)
     {
         string name = ty[0].S.ToLowerInvariant();
