@@ -266,16 +266,19 @@ class Session(TcpClient client)
         w.Done(done, TdsWriter.DoneMore | TdsWriter.DoneCount, 0xC1, rows.Count);
     }
 
-    // the columns of a table's primary key in key order (none for a view or a table without one)
+    readonly Dictionary<string, List<string>> keys = new();
+
+    // the columns of a table's primary key in key order (none for a view or a table without one), read once a database
     List<string> Key(string table)
     {
+        if (keys.TryGetValue(db + "." + table, out var known)) return known;
         using var c = new NpgsqlCommand("SELECT a.attname FROM pg_index i JOIN pg_attribute a ON a.attrelid = i.indrelid AND a.attnum = ANY(i.indkey) " +
             "WHERE i.indisprimary AND i.indrelid = to_regclass(quote_ident(@t)) ORDER BY array_position(i.indkey::int2[], a.attnum)", pg);
         c.Parameters.AddWithValue("t", table);
         using var rd = c.ExecuteReader();
         var r = new List<string>();
         while (rd.Read()) r.Add(rd.GetString(0));
-        return r;
+        return keys[db + "." + table] = r;
     }
 
     static readonly Dictionary<(uint, int), bool> tinyints = new();

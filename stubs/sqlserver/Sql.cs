@@ -292,6 +292,8 @@ static class Sql
         return t;
     }
 
+    static readonly HashSet<string> Unordered = new("ORDER GROUP DISTINCT UNION EXCEPT INTERSECT INTO COUNT SUM MAX MIN AVG".Split(' '));
+
     // A SELECT without ORDER BY gives the rows of the first table in its FROM in its primary key's order, as SQL
     // Server's clustered index hands them (007's WSTM export takes a device's rows in NodeID order). GROUP BY,
     // DISTINCT, UNION, INTO and aggregates are left as they are.
@@ -301,7 +303,7 @@ static class Sql
         for (int i = 1, d = 0; i < t.Count; i++)
             if (t[i].Op("(")) d++;
             else if (t[i].Op(")")) d--;
-            else if (d == 0 && t[i].K == K.Word && "ORDER GROUP DISTINCT UNION EXCEPT INTERSECT INTO COUNT SUM MAX MIN AVG".Split(' ').Contains(t[i].S.ToUpperInvariant())) return t;
+            else if (d == 0 && t[i].K == K.Word && Unordered.Contains(t[i].S.ToUpperInvariant())) return t;
             else if (d == 0 && from < 0 && t[i].Is("FROM")) from = i;
         int n = from + 1;
         while (from > 0 && n + 2 < t.Count && t[n + 1].Op(".")) n += 2;
