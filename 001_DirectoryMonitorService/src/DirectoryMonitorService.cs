@@ -463,7 +463,7 @@ namespace DirectoryMonitorService
 
             logger.Trace("ProcessPGM - Gamma correction");
             
-            Bitmap bmp4 = this.GammaCorrection(bmp3);
+            Bitmap bmp4 = this.GammaCorrection(bmp3, gamma);
             bmp4.Save(directory + "test_gamma.bmp", ImageFormat.Bmp);
 
             logger.Trace("ProcessPGM - Save gamma file");
@@ -536,11 +536,10 @@ namespace DirectoryMonitorService
             return destImage;
         }
 
-        private Bitmap GammaCorrection(Image image)
+        private Bitmap GammaCorrection(Image image, double gamma)
 {
             float correction = 1f;
             float outputBrightness = 1f;
-            float output_gamma_highRes = 0.4f;
             float offset = correction - 1f;
 
             float[][] newColorMatrix ={
@@ -554,7 +553,7 @@ namespace DirectoryMonitorService
 
             attributes.ClearColorMatrix();
             attributes.SetColorMatrix(new ColorMatrix(newColorMatrix), ColorMatrixFlag.Default, ColorAdjustType.Bitmap);
-            attributes.SetGamma(output_gamma_highRes, ColorAdjustType.Bitmap);
+            attributes.SetGamma((float)gamma, ColorAdjustType.Bitmap);
 
             Graphics g = Graphics.FromImage(image);
             g.DrawImage(image, new Rectangle(0, 0, image.Width, image.Height), 0, 0, image.Width, image.Height, GraphicsUnit.Pixel, attributes);
@@ -775,6 +774,13 @@ namespace DirectoryMonitorService
 
             // File name: nodeID_imageType_imageNumber_fragmentNumber_rasterLength_battery_rssi_imageTotalBytes_timestamp
             string[] parsedSplit = Path.GetFileName(fragmentPath).Split('_');
+            if (parsedSplit.Length < 9 || !parsedSplit.Take(8).All(s => int.TryParse(s, out _)) || !long.TryParse(parsedSplit[8], out _))
+            {
+                logger.Error("CheckAllFragmentsReceived - Unexpected file name: " + Path.GetFileName(fragmentPath));
+                batteryLevel = 0;
+                rssi = 0;
+                return (false, 0);
+            }
             string  assembledImageFilename= "";
 
             //  Parse file-name
@@ -843,7 +849,10 @@ namespace DirectoryMonitorService
                 logger.Trace("CheckAllFragmentsReceived - Found file: " + fragment);
 
                 assembledImageFilename = Path.GetFileName(fragment);
-                long fileTimeStamp = long.Parse(assembledImageFilename.Split(new[] { '_' }).ToArray()[8]);
+                if (!long.TryParse(assembledImageFilename.Split(new[] { '_' }).ElementAtOrDefault(8), out long fileTimeStamp))
+                {
+                    continue;
+                }
                 logger.Trace("CheckAllFragmentsReceived - file: " + assembledImageFilename + ", fileTimestamp: " + fileTimeStamp.ToString());
                 if (testTimeStamps < (timestamp - fileTimeStamp))
                 {
@@ -866,6 +875,10 @@ namespace DirectoryMonitorService
                 logger.Trace("CheckAllFragmentsReceived - Found file: " + fragment);
 
                 string[] fragmentFilenameSplit = Path.GetFileName(fragment).Split('_');
+                if (fragmentFilenameSplit.Length < 9)
+                {
+                    continue;
+                }
 
                 string fragmentNodeID = fragmentFilenameSplit[0];
                 string fragmentImageType = fragmentFilenameSplit[1];
@@ -876,6 +889,11 @@ namespace DirectoryMonitorService
                 bool imageTypeMatching = String.Equals(imageTypeStr, fragmentImageType);
                 bool imageNumberMatching = String.Equals(imageNumberStr, fragmentImageNumber);
                 bool fragmentNumberMatching = String.Equals(fragmentNumberStr, fragmentFragmentNumber);
+
+                if (!nodeIDMatching || !imageNumberMatching)
+                {
+                    continue;
+                }
 
                 int fragmentIndex;
                 if (!int.TryParse(fragmentFragmentNumber, out fragmentIndex) || fragmentIndex < 0 || fragmentIndex >= totalExpectedFragments)
@@ -976,7 +994,7 @@ namespace DirectoryMonitorService
             int resultNodeID = 0;
             int resultImageNum = 0;
 
-            string searchString = nodeIDstr + "*.*";
+            string searchString = nodeIDstr + "_??_" + imageNumberStr + "_*.*";
             logger.Trace("ReconstructImage - Searching for these files: " + searchString);
             if(Directory.GetFiles(incomingPath, searchString).Count() == totalExpectedFragments)
             {
@@ -1084,7 +1102,7 @@ namespace DirectoryMonitorService
                 logger.Trace("ExtractDigitPGM - StartingCol Case 3: " + startingCol.ToString()+"="+centerX.ToString()+"-"+extractWidth.ToString()+"/2");
             }
 
-            int startingRow = 0;
+            int startingRow = Math.Max(0, Math.Min(centerY - (extractHeight / 2), numRows - extractHeight));
 
             using (FileStream fs = new FileStream(outputDigitPGM, FileMode.Append))
             {

@@ -248,6 +248,12 @@ namespace DirectoryMonitorService.Tests
             // a node missing from the configuration is never assembled
             string[] other = Fragments(folder, 1999, new byte[190], 72);
             Assert.Equal((false, 1), Call("CheckAllFragmentsReceived", check(other[0])));
+            // a file that is no fragment is passed over; another image's fragments don't complete a new one
+            File.WriteAllText(folder + Node + "_notes.txt", "");
+            Assert.Equal((false, 0), Call("CheckAllFragmentsReceived", check(Node + "_notes.txt")));
+            string[] next = Fragments(folder, Node, new byte[1152], 72);
+            File.Delete(folder + next[3]);
+            Assert.Equal((false, 6), Call("CheckAllFragmentsReceived", check(next[5])));
         }
 
         [Fact]
@@ -257,6 +263,7 @@ namespace DirectoryMonitorService.Tests
             Directory.CreateDirectory(folder);
             Directory.CreateDirectory("rules/assembled");
             byte[] image = Picture(1, 2, 3, 4, 5, 6);
+            Fragments(folder, Node, new byte[190], 72); // another image of the node
             string[] names = Fragments(folder, Node, image, 72);
 
             var result = ((int, string, int, int, int, string, long))Call("ReconstructImage", folder + names[5], folder, "rules/assembled/", "rules/", 6, 0);
@@ -265,6 +272,12 @@ namespace DirectoryMonitorService.Tests
             byte[] pgm = File.ReadAllBytes("rules/assembled/" + result.Item6);
             Assert.Equal("P5\n72 16\n255\n", new string(pgm.Take(pgm.Length - image.Length).Select(b => (char)b).ToArray()));
             Assert.Equal(image, pgm.Skip(pgm.Length - image.Length));
+
+            // a digit is cut around its center, also below the top rows
+            var tall = new byte[32, 12];
+            tall[24, 6] = 255;
+            byte[] digit = File.ReadAllBytes("rules/" + ((ValueTuple<string, int>)Call("ExtractDigitPGM", tall, "tall.pgm", "rules/", 12, 32, Node, 1, 0, 6, 24, 12, 16)).Item1);
+            Assert.Equal(255, digit[digit.Length - 16 * 12 + 8 * 12 + 6]);
         }
 
         [Fact]
