@@ -42,7 +42,7 @@ namespace LoRa_IND_DeviceImporter
         private HttpClient NewHttpClient()
         {
             //Added as for some reason, normal HTTP post would keep saying channel closed.
-            ServicePointManager.ServerCertificateValidationCallback +=
+            ServicePointManager.ServerCertificateValidationCallback =
                  (sender, cert, chain, sslPolicyErrors) => true;
             //Adding here as it seems to work
             ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 | SecurityProtocolType.Tls | SecurityProtocolType.Tls11 | SecurityProtocolType.Tls12;
@@ -65,7 +65,7 @@ namespace LoRa_IND_DeviceImporter
                 return;
             }
 
-            m_FreqSubband = Manager_Combo_FSB.SelectedIndex + 1;
+            int newFreqSubband = Manager_Combo_FSB.SelectedIndex + 1;
             Manager_Combo_FSB.Enabled = false;
             Manager_Set_FSB_Button.Enabled = false;
             Manager_OK_Button.Enabled = false;
@@ -103,10 +103,11 @@ namespace LoRa_IND_DeviceImporter
                     //Setting Frequency
                     url = BaseURL + "loraNetwork/lora";
 
-                    HttpContent jcontent = new StringContent("{\"frequencySubBand\":" + m_FreqSubband + "}", Encoding.UTF8, "application/json");
+                    HttpContent jcontent = new StringContent("{\"frequencySubBand\":" + newFreqSubband + "}", Encoding.UTF8, "application/json");
                     var result = httpClient.PutAsync(url, jcontent).Result;
                     if (result.IsSuccessStatusCode)
                     {
+                        m_FreqSubband = newFreqSubband;
                         tbGateway_Management.Text += Environment.NewLine + "Changing Frequency Sub Band succeeded.";
                     }
                     else

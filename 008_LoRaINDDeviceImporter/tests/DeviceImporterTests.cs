@@ -102,7 +102,7 @@ public class DeviceImporterTests
         try
         {
             var run = (GatewayManagerRun)domain.CreateInstanceAndUnwrap(typeof(GatewayManagerRun).Assembly.FullName, typeof(GatewayManagerRun).FullName);
-            Assert.StartsWith("Cannot connect to the Gateway...", run.Set("7", 2));
+            Assert.StartsWith("Cannot connect to the Gateway...", run.Set("7", 2, 2)); // the second press tries again
             Assert.Equal("{\"frequencySubBand\": 7}", File.ReadAllText(saved));
         }
         finally { AppDomain.Unload(domain); }
@@ -141,10 +141,10 @@ public class DeviceImporterTests
     }
 }
 
-// Opens the gateway manager on the stand-in, picks a sub-band (combo index) and presses Set: returns what the form says.
+// Opens the gateway manager on the stand-in, picks a sub-band (combo index) and presses Set (presses times): returns what the form says.
 public class GatewayManagerRun : MarshalByRefObject
 {
-    public string Set(string currentSubBand, int index)
+    public string Set(string currentSubBand, int index, int presses = 1)
     {
         using (var manager = new frmGatewayManager())
         {
@@ -152,7 +152,7 @@ public class GatewayManagerRun : MarshalByRefObject
             manager.SetIPAddress("127.0.0.1:8443");
             manager.SetFreqSubband(currentSubBand);
             DeviceImporterTests.Field<ComboBox>(manager, "Manager_Combo_FSB").SelectedIndex = index;
-            DeviceImporterTests.Field<Button>(manager, "Manager_Set_FSB_Button").PerformClick();
+            for (int i = 0; i < presses; i++) DeviceImporterTests.Field<Button>(manager, "Manager_Set_FSB_Button").PerformClick();
             return DeviceImporterTests.Field<TextBox>(manager, "tbGateway_Management").Text;
         }
     }
