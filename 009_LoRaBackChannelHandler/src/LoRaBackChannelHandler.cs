@@ -49,7 +49,7 @@ namespace LoRaBackChannelHandler
             byte digit_5a = 0, digit_5b = 0, digit_5c = 0, digit_5d = 0;
 
             // convert the float to a string
-            string readingStr = reading.ToString("#######.#######");
+            string readingStr = reading.ToString("#######.#######", System.Globalization.CultureInfo.InvariantCulture);
             // - obtain the string length
             int len = readingStr.Length;
             // - find where the decimal point is located

@@ -34,6 +34,23 @@ public class ParserTests
     }
 
     [Fact]
+    public void BackChannelDigitsUnderACultureWithADecimalComma()
+    {
+        var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+        System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+        try
+        {
+            byte d1 = 0, d2 = 0, d3 = 0, d4 = 0, d5 = 0, decimalPosition = 0, unit = 0;
+            new LoRaBackChannelHandler.LoRaBackChannelHandler().GetFormattedData(123.45f, "PSI", 2, ref d1, ref d2, ref d3, ref d4, ref d5, ref decimalPosition, ref unit);
+            Assert.Equal(new byte[] { 1, 2, 3, 4, 5, 3 }, new[] { d1, d2, d3, d4, d5, decimalPosition });
+        }
+        finally
+        {
+            System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+        }
+    }
+
+    [Fact]
     public void WtrChannelCountFollowsLength()
     {
         // ENG WTR data: 13 bytes besides 4 per channel; the second channel is the node id + 0x400000
