@@ -138,16 +138,16 @@ namespace PelvaRen.Controllers
 
 			var readings_lorawan = readings.Where(c => c.NodeDetail.Contains("LoRa"));
       var readings_lorawan_sub = readings_lorawan.Where(c => sub_list.Contains(c.Part_ID));
-      var maxTimestamp = readings_lorawan_sub.GroupBy(p => p.NodeID).Select(r => r.Max(rr => rr.Timestamp));
+      var maxTimestamp = readings_lorawan_sub.GroupBy(p => p.NodeID).Select(r => new { NodeID = r.Key, Timestamp = r.Max(rr => rr.Timestamp) });
 
 			var readings_join = from r in readings_all
-													join m in maxTimestamp on r.Timestamp equals m
+													join m in maxTimestamp on new { r.NodeID, r.Timestamp } equals new { m.NodeID, m.Timestamp }
 													join n in all_nodes on r.NodeID equals n.Node_ID
 													select new { r, n };
 			var readings_join2 = readings_join.Where(r => r.r.NodeDetail.Contains("LoRa") && r.r.NodeDetail.ToLower().Contains("waveguide"));
 
 
-			var readings_sort = readings_join2.OrderByDescending(i => i.r.Timestamp);
+			var readings_sort = await readings_join2.OrderByDescending(i => i.r.Timestamp).ToListAsync();
 
 
 			//if the sheduled reading is past the last received reading by more than 2X the interval, the node is down.
@@ -162,6 +162,11 @@ namespace PelvaRen.Controllers
 				//find all the lorawan nodes on this gateway/group
 				var lowestSample = nodes_lorawan.Where(p => p.Part_ID == groupID && p.NodeDetail.ToLower().Contains("waveguide") && p.NodeID_Hex != gateway.FirstOrDefault().NodeID_Hex && p.SampleInterval != null).ToList();
 
+				if (lowestSample.Count == 0)
+				{
+					continue;
+				}
+
 				//find the LOWEST samplerate for this GATEWAY - this day represents the maximum interim we will expect to see data from the worst case node on the gateway
 				short maxInterim = getLowest(lowestSample.Select(s => (short)s.SampleInterval));
 
@@ -174,12 +179,12 @@ namespace PelvaRen.Controllers
 				}
 			}
 
-			return Ok(await readings_sort.Select(c => new TALVITRALoRaNodeStatusDto()
+			return Ok(readings_sort.Select(c => new TALVITRALoRaNodeStatusDto()
 			{
 				TimeStamp = c.r.Timestamp,
 				NodeID = c.r.NodeID,
 				Status = c.n.SampleInterval
-			}).ToListAsync());
+			}).ToList());
 		}
 
     protected override void Dispose(bool disposing)
@@ -299,7 +304,7 @@ namespace PelvaRen.Controllers
     }
     protected HttpClient NewHttpClient()
     {
-      ServicePointManager.ServerCertificateValidationCallback += (sender, cert, chain, sslPolicyErrors) => true;
+      ServicePointManager.ServerCertificateValidationCallback = (sender, cert, chain, sslPolicyErrors) => true;
       ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3 | SecurityProtocolType.Tls
         | SecurityProtocolType.Tls11 | SecurityProtocolType.Tls12;
       var httpClient = new HttpClient();
@@ -387,7 +392,7 @@ namespace PelvaRen.Controllers
 					}
 					sum = sum + check;
 				}
-				software_OK = (sum < ping_gateways.Count) ? (byte)0 : (byte)1;
+				software_OK = (ping_gateways.Count == 0 || sum < ping_gateways.Count) ? (byte)0 : (byte)1;
 
         //Log in to each gateway that was seen in the log file to check it can be reached
 
@@ -425,7 +430,7 @@ namespace PelvaRen.Controllers
             }
             sumPings = sumPings + ok;
           }
-          ping_OK = (sumPings < ping_gateways.Count) ? (byte)0 : (byte)1;
+          ping_OK = (ping_gateways.Count == 0 || sumPings < ping_gateways.Count) ? (byte)0 : (byte)1;
         }        
       }
       catch

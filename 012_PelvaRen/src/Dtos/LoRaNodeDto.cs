@@ -414,7 +414,7 @@ namespace PelvaRen.Dtos
         {
             get
             {
-                return (int)errors[0];
+                return errors == null ? 0 : (int)errors[0];
             }
             set
             { }
