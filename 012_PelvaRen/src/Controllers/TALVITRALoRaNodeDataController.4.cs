@@ -18,18 +18,18 @@ namespace PelvaRen.Controllers
         // GET: api/TALVITRALoRaNodeDataSM?startDateTime=1656594357&endDateTime=1656794665&part=0&sub_id=0&node_id=1
         [HttpGet]
         [Route("api/TALVITRALoRaNodeDataSM")]
-        public IHttpActionResult GetLoRaNodeDataSM(DateTime startDateTime, DateTime endDateTime, ushort part, int sub_id, int node_id)
+        public async Task<IHttpActionResult> GetLoRaNodeDataSM(DateTime startDateTime, DateTime endDateTime, ushort part, int sub_id, int node_id)
         {
 
             if (part == 0)
             {
                 // node only
-                GetLoRaNodeDataSMNodeOnly(startDateTime, endDateTime, sub_id, node_id);
+                return await GetLoRaNodeDataSMNodeOnly(startDateTime, endDateTime, sub_id, node_id);
             }
             else
             {
                 // Get all for sub node list of node id's is 0 then part number must be set                     
-                GetLoRaNodeDataSMSubNode(startDateTime, endDateTime, sub_id, node_id);
+                return await GetLoRaNodeDataSMSubNode(startDateTime, endDateTime, sub_id, node_id);
             }
 
             return NotFound();
