@@ -78,7 +78,7 @@ namespace PelvaRen.Controllers
             }
 
             IQueryable<Diagnostic> latestDiagnosticSet = diagnosticLatest
-                .Where(c => c.Sequence == sequenceMax && c.Timestamp == diagnosticLatest.Where(d => d.NodeID == c.NodeID).Max(d => d.Timestamp));
+                .Where(c => c.Sequence == sequenceMax && c.Timestamp == diagnosticLatest.Where(d => d.NodeID == c.NodeID && d.Sequence == sequenceMax).Max(d => d.Timestamp));
 
             if (latestDiagnosticSet.ToList().Count < nodesLoRa.Count)
             {
