@@ -81,7 +81,8 @@ namespace PelvaRen.Controllers
                                            && (o.NodeID & Utility.SUB_NODE_PART) == part_id
                                            && o.Timestamp >= startDateTime
                                            && o.Timestamp <= endDateTime)
-                                    .FirstOrDefaultAsync();
+                                    .OrderBy(o => o.Timestamp)
+                                    .ToListAsync();
 
             if (readings == null)
                 return NotFound();
