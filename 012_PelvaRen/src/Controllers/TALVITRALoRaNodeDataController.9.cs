@@ -70,7 +70,7 @@ namespace PelvaRen.Controllers
             int nodeCount = diagnosticLatest.Where(c => c.Sequence == group).GroupBy(c => c.NodeID).Select(c => c.Key).Count();
             if (nodeCount < nodesLoRa.Count) { return NotFound(); }
             
-            var latestSyncedSequence = diagnosticLatest.Where(c => c.Sequence == group && c.Timestamp == diagnosticLatest.Where(d => d.NodeID == c.NodeID).Max(d => d.Timestamp));
+            var latestSyncedSequence = diagnosticLatest.Where(c => c.Sequence == group && c.Timestamp == diagnosticLatest.Where(d => d.NodeID == c.NodeID && d.Sequence == group).Max(d => d.Timestamp));
             if (latestSyncedSequence.ToList().Count < nodesLoRa.Count) { return Content(HttpStatusCode.BadRequest, "No synced sequence data"); }
 
 
