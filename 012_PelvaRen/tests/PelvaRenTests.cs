@@ -26,12 +26,14 @@ namespace PelvaRen.Tests
             return new HttpClient(new HttpServer(config)) { BaseAddress = new Uri("http://localhost/") };
         }
 
-        static void Sql(string text)
+        static void Sql(string text, params object[] values)
         {
             using (var cn = new SqlConnection(Conn))
             {
                 cn.Open();
-                new SqlCommand(text, cn).ExecuteNonQuery();
+                var command = new SqlCommand(text, cn);
+                for (int i = 0; i < values.Length; i++) command.Parameters.AddWithValue("@p" + i, values[i]);
+                command.ExecuteNonQuery();
             }
         }
 
@@ -50,8 +52,8 @@ namespace PelvaRen.Tests
         public void Dispose()
         {
             foreach (var table in new[] { "NodeSettings", "Readings", "Diagnostic", "NodeStatus" })
-                Sql("DELETE FROM " + table + " WHERE NodeID IN (12001, 12002)");
-            Sql("DELETE FROM Nodes WHERE Node_ID = 12001");
+                Sql("DELETE FROM " + table + " WHERE NodeID IN (12001, 12002, 12003)");
+            Sql("DELETE FROM Nodes WHERE Node_ID IN (12001, 12010)");
         }
 
         static JToken Get(string url, HttpStatusCode expected = HttpStatusCode.OK)
@@ -75,6 +77,18 @@ namespace PelvaRen.Tests
             Assert.Equal(12001, (int)Assert.Single(byGroupNode)["NodeID"]);
             Assert.Equal(12001, (int)Get("TALVITRALoRaNodeData/46/225")["NodeID"]);
             Get("TALVITRALoRaNodeData/46/224", HttpStatusCode.NotFound);
+            // a standalone node's own readings
+            var standalone = Get("api/TALVITRALoRaNodeDataSM?startDateTime=2026-01-01&endDateTime=2026-12-31&part=0&sub_id=0&node_id=226");
+            Assert.Equal(12002, (int)Assert.Single(standalone)["NodeID"]);
+        }
+
+        [Fact]
+        public void LatestLoRaReadingsPassOverANewerWiredReading()
+        {
+            Sql("INSERT INTO NodeSettings (NodeID, Description, NodeDetail) VALUES (12003, 'Pipe', 'Wired')");
+            Sql("INSERT INTO Readings (Timestamp, NodeID, Data) VALUES ('2026-06-02 10:00:00', 12003, 7)");
+            Assert.Contains(Get("api/LoRaNodeExtendedDataLatest"), r => (int)r["NodeID"] == 12001);
+            Assert.Contains(Get("api/LoRaNodeHealthCheckDataLatest"), r => (int)r["LoRaNodeID"] == 12001);
         }
 
         [Fact]
@@ -110,6 +124,13 @@ namespace PelvaRen.Tests
             Assert.Equal(3, (int)row["BatteryStatus"]);
             Assert.Equal(5, (int)row["Error"]);
             Assert.Contains(Get("api/TALVITRALoRaNodeStatus?group_id=46&startDateTime=2026-01-01&endDateTime=2026-12-31"), r => (int)r["LoRa_NodeID"] == 225);
+            // a waveguide node of the gateway's group that reported just now is up (0)
+            Sql("UPDATE NodeSettings SET NodeDetail = 'LoRa waveguide' WHERE NodeID = 12001");
+            Sql("INSERT INTO Nodes (Node_ID, Part_ID, NodeDetail, NodeID_Hex) VALUES (12010, 46, 'gateway', '2E00')");
+            Sql("UPDATE Nodes SET Parent_ID = 12010 WHERE Node_ID = 12001");
+            Sql("INSERT INTO Readings (Timestamp, NodeID, Data) VALUES (@p0, 12001, 3)", DateTime.UtcNow);
+            var status = Assert.Single(Get("api/TALVITRALoRaNodeData?group_id=46&startDateTime=2026-01-01&endDateTime=" + DateTime.UtcNow.AddDays(1).ToString("s")));
+            Assert.Equal(0, (int)status["Status"]);
         }
 
         [Fact]

@@ -139,7 +139,7 @@ namespace PelvaRen.Controllers
             IQueryable<TALVITRALoRaNodeDataExtendedDto> result = from r in db.Readings_EngValue
                                                             join d in db.Diagnostic on new { r.NodeID, r.Timestamp } equals new { d.NodeID, d.Timestamp }
                                                             where (r.NodeDetail.Contains("LoRa")) &&                                                               
-                                                                (r.Timestamp >= (from data in db.Readings_EngValue orderby (data.Timestamp) descending select data.Timestamp).FirstOrDefault())
+                                                                (r.Timestamp >= (from data in db.Readings_EngValue where data.NodeDetail.Contains("LoRa") orderby (data.Timestamp) descending select data.Timestamp).FirstOrDefault())
                                                             orderby r.Timestamp descending
                                                             select new TALVITRALoRaNodeDataExtendedDto
                                                             {
@@ -298,7 +298,7 @@ namespace PelvaRen.Controllers
             IQueryable<TALVITRALoRaNodeDataHealthCheckDto> result = from r in db.Readings_EngValue
                                                                join d in db.Diagnostic on new { r.NodeID, r.Timestamp } equals new { d.NodeID, d.Timestamp }
                                                                where (r.NodeDetail.Contains("LoRa")) &&
-                                                                   (r.Timestamp >= (from data in db.Readings_EngValue orderby (data.Timestamp) descending select data.Timestamp).FirstOrDefault())
+                                                                   (r.Timestamp >= (from data in db.Readings_EngValue where data.NodeDetail.Contains("LoRa") orderby (data.Timestamp) descending select data.Timestamp).FirstOrDefault())
                                                                orderby r.Timestamp descending
                                                                select new TALVITRALoRaNodeDataHealthCheckDto
                                                                {
