@@ -1,6 +1,7 @@
 using System;
 using System.Data.SqlClient;
 using System.Diagnostics;
+using System.Linq;
 using System.Net;
 using System.Net.Http;
 using System.Web.Http;
@@ -52,7 +53,7 @@ namespace PelvaRen.Tests
         public void Dispose()
         {
             foreach (var table in new[] { "NodeSettings", "Readings", "Diagnostic", "NodeStatus" })
-                Sql("DELETE FROM " + table + " WHERE NodeID IN (12001, 12002, 12003)");
+                Sql("DELETE FROM " + table + " WHERE NodeID IN (12001, 12002, 12003, 12258)");
             Sql("DELETE FROM Nodes WHERE Node_ID IN (12001, 12010)");
         }
 
@@ -104,6 +105,14 @@ namespace PelvaRen.Tests
             var row = Assert.Single(Get("api/LoRaNodeHTData/" + Range), r => (int)r["NodeID"] == 12002);
             Assert.Equal("C", (string)row["Units"]);
             Assert.Equal(185130, (double)row["Reading"]);
+
+            // a second standalone humidity node (0x2FE2) that reports less often: each node's latest row, and the latest sequence both sent
+            Sql("INSERT INTO NodeSettings (NodeID, Description, NodeDetail) VALUES (12258, 'Hall', 'LoRa, Mode_Standalone, Humidity')");
+            Sql("INSERT INTO Readings (Timestamp, NodeID, Data) VALUES ('2026-06-01 09:10:00', 12258, 1), ('2026-06-01 09:30:00', 12002, 2)");
+            Sql("INSERT INTO Diagnostic (NodeID, Timestamp, Sequence, RXPercent, RSSI0) VALUES (12258, '2026-06-01 09:10:00', 6, 90, -70), (12002, '2026-06-01 09:30:00', 6, 90, -70)");
+            Assert.Equal(new[] { 12002, 12258 }, Get("api/LoRaNodeHTDataLatest/226").Select(r => (int)r["NodeID"]));
+            var synced = Get("api/TALVITRALoRaNodeData?node_id=226");
+            Assert.Equal(new[] { 30, 10 }, synced.Select(r => ((DateTime)r["TimeStamp"]).Minute));
         }
 
         [Fact]

@@ -117,7 +117,8 @@ namespace PelvaRen.Controllers {
 			IQueryable<Diagnostic> diagnosticLatest = (from c in db.Diagnostic
 													   where nodesLoRa.Contains(c.NodeID)
 													   orderby c.Timestamp descending
-													   select c).Take(nodesLoRa.Count);
+													   group c by c.NodeID into g
+													   select g.OrderByDescending(x => x.Timestamp).FirstOrDefault());
 
 			if (!diagnosticLatest.Any()) {
 				return Content(System.Net.HttpStatusCode.BadRequest, "No data");
