@@ -131,6 +131,7 @@ namespace UpdateConfig {
               sb.Append (changeValue (lines[i], "18").Replace ("centerY6", "brightCountThreshold"));
               sb.Append (Environment.NewLine);
               replacedResize = false;
+              digitRows = String.Empty;
               continue;
             }
 
@@ -143,6 +144,7 @@ namespace UpdateConfig {
               sb.Append (changeValue (lines[i], "18").Replace ("decimals", "brightCountThreshold"));
               sb.Append (Environment.NewLine);
               replacedResize = false;
+              digitRows = String.Empty;
               continue;
             }
 
@@ -155,7 +157,7 @@ namespace UpdateConfig {
             }
 
             if (lines[i].Contains ("resizeCols") || lines[i].Contains ("resizeRows")) {
-              if (!replacedResize) {
+              if (!replacedResize || digitRows == String.Empty) {
                 sb.Append (lines[i]);
                 sb.Append (Environment.NewLine);
                 replacedResize = true;

@@ -62,6 +62,14 @@ namespace UpdateConfig.Tests {
     }
 
     [Fact]
+    public void ResizeSettingsBeforeTheDigitRowsAreKept () {
+      string digitColumns = "    <add key=\"device.nodeID1001.digitColumns\"";
+      string resize = "    <add key=\"device.nodeID1001.resizeCols\" value=\"9\"/>\n    <add key=\"device.nodeID1001.resizeRows\" value=\"13\"/>\n";
+      string[] lines = File.ReadAllLines (Path.Combine (RunIn (OldConfig ().Replace (digitColumns, resize + digitColumns)), Config));
+      Assert.Equal (new[] { "\"9\"/>", "\"13\"/>" }, lines.Where (l => l.Contains ("nodeID1001.resize")).Select (l => l.Split ('=')[2]));
+    }
+
+    [Fact]
     public void NewConfigIsLeftAlone () {
       string text = OldConfig ().Replace ("</appSettings>", "  <add key=\"device.nodeID1000.brightValueThreshold\" value=\"200\"/>\n  </appSettings>");
       string dir = RunIn (text);
