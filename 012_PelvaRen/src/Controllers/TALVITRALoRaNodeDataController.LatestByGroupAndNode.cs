@@ -28,8 +28,8 @@ namespace PelvaRen.Controllers
 
             var dto = new TALVITRALoRaNodeDataDto
             {
-                TimeStamp = (System.DateTime)reading.Timestamp,
-                NodeID = (int)reading.NodeID,
+                TimeStamp = reading.Timestamp,
+                NodeID = reading.NodeID,
                 Reading = reading.Reading,
                 Sequence = latestDiagnostic.Sequence
             };

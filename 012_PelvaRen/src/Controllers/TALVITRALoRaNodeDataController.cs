@@ -239,17 +239,17 @@ namespace PelvaRen.Controllers
             TALVITRALoRaGBCDataHealthCheckDto gbcDataHealthCheckDtos = new TALVITRALoRaGBCDataHealthCheckDto
             {
                 Gateway_IPs = "",
-                Gateway_Ping_OK = (byte)0,
-                Gateway_Software_OK = (byte)0,
-                Services_GBC_OK = (byte)0,
-                Connection_PI_OK = (byte)0
+                Gateway_Ping_OK = 0,
+                Gateway_Software_OK = 0,
+                Services_GBC_OK = 0,
+                Connection_PI_OK = 0
             };
 
             await Task.Run(() =>
             {
                 string tmp_GatewayIP = string.Empty;
-                byte tmp_IsGatewaySoftwareUp = (byte)0;
-                byte tmp_IsGatewayPingable = (byte)0;
+                byte tmp_IsGatewaySoftwareUp = 0;
+                byte tmp_IsGatewayPingable = 0;
                 GatewayCheck(ref tmp_GatewayIP, ref tmp_IsGatewaySoftwareUp, ref tmp_IsGatewayPingable);
                 gbcDataHealthCheckDtos.Gateway_IPs = tmp_GatewayIP;
                 gbcDataHealthCheckDtos.Gateway_Software_OK = tmp_IsGatewaySoftwareUp;
@@ -259,21 +259,21 @@ namespace PelvaRen.Controllers
                 //Are they running?
                 if (ServiceCheck("LoRaDataCollectorService") && ServiceCheck("WGROPCServer"))
                 {
-                    gbcDataHealthCheckDtos.Services_GBC_OK = (byte)1;
+                    gbcDataHealthCheckDtos.Services_GBC_OK = 1;
                 }
                 else
                 {
-                    gbcDataHealthCheckDtos.Services_GBC_OK = (byte)0;
+                    gbcDataHealthCheckDtos.Services_GBC_OK = 0;
                 }
 
                 //Pi Link connection checks
                 if (PingCheck(ipAddress_PI))
                 {
-                    gbcDataHealthCheckDtos.Connection_PI_OK = (byte)1;
+                    gbcDataHealthCheckDtos.Connection_PI_OK = 1;
                 }
                 else
                 {
-                    gbcDataHealthCheckDtos.Connection_PI_OK = (byte)0;
+                    gbcDataHealthCheckDtos.Connection_PI_OK = 0;
                 }
 
             });
