@@ -758,6 +758,13 @@ namespace DirectoryMonitorService
 
 
 
+        // File name: nodeID_imageType_imageNumber_fragmentNumber_rasterLength_battery_rssi_imageTotalBytes_timestamp
+        private static bool IsFragmentName(string name)
+        {
+            string[] parts = name.Split('_');
+            return parts.Length >= 9 && parts.Take(8).All(s => int.TryParse(s, out _)) && long.TryParse(parts[8], out _);
+        }
+
         // Checks whether all fragments of an image have been received; archives old and duplicate fragments.
         private (bool, int) CheckAllFragmentsReceived(string fragmentPath, string incomingPath, string archiveDirectory, out int batteryLevel, out int rssi)
         {
@@ -774,7 +781,7 @@ namespace DirectoryMonitorService
 
             // File name: nodeID_imageType_imageNumber_fragmentNumber_rasterLength_battery_rssi_imageTotalBytes_timestamp
             string[] parsedSplit = Path.GetFileName(fragmentPath).Split('_');
-            if (parsedSplit.Length < 9 || !parsedSplit.Take(8).All(s => int.TryParse(s, out _)) || !long.TryParse(parsedSplit[8], out _))
+            if (!IsFragmentName(Path.GetFileName(fragmentPath)))
             {
                 logger.Error("CheckAllFragmentsReceived - Unexpected file name: " + Path.GetFileName(fragmentPath));
                 batteryLevel = 0;
@@ -849,10 +856,11 @@ namespace DirectoryMonitorService
                 logger.Trace("CheckAllFragmentsReceived - Found file: " + fragment);
 
                 assembledImageFilename = Path.GetFileName(fragment);
-                if (!long.TryParse(assembledImageFilename.Split(new[] { '_' }).ElementAtOrDefault(8), out long fileTimeStamp))
+                if (!IsFragmentName(assembledImageFilename))
                 {
                     continue;
                 }
+                long fileTimeStamp = long.Parse(assembledImageFilename.Split(new[] { '_' }).ToArray()[8]);
                 logger.Trace("CheckAllFragmentsReceived - file: " + assembledImageFilename + ", fileTimestamp: " + fileTimeStamp.ToString());
                 if (testTimeStamps < (timestamp - fileTimeStamp))
                 {
@@ -875,7 +883,7 @@ namespace DirectoryMonitorService
                 logger.Trace("CheckAllFragmentsReceived - Found file: " + fragment);
 
                 string[] fragmentFilenameSplit = Path.GetFileName(fragment).Split('_');
-                if (fragmentFilenameSplit.Length < 9)
+                if (!IsFragmentName(Path.GetFileName(fragment)))
                 {
                     continue;
                 }
