@@ -209,12 +209,15 @@ Public Class AlarmProcessorClass
                 ' This records only notifications actually sent. A trip suppressed by the shared
                 ' flag leaves it False.
                 Dim _Alarmsend As Boolean = False
+                Dim _humidityCounted As Boolean = False
+                Dim _temperatureCounted As Boolean = False
                 'Check for UCL first
                 If .UCL_Tripped(_nodeID) = False And .SMS_Enabled(_nodeID) Then
 
                     'Configurable UCL and LCL humidity
                     If .UCL_Humidity(_nodeID) > .LCL_Humidity(_nodeID) AndAlso _humidity > .UCL_Humidity(_nodeID) And Not .UCL_Humidity_Tripped(_nodeID) Then
                         .Excursion_Counter(_nodeID) = _Excursion_Count(_nodeID) + 1
+                        _humidityCounted = True
                         _logData.Log(".Excursion_Counter for " & LoRaNodeId & ": " & .Excursion_Counter(_nodeID), MODULE_NAME, TextLogger.clsLog._logLevelType.flow)
                         If .Excursion_Counter(_nodeID) >= .Excursion_Limit_Humidity(_nodeID) Then
                             AlarmMsg = "ALARM: Node " & LoRaNodeId & " " & .Description(_nodeID) & vbCrLf & Format(_humidity, "#,##0") & "% exceeds upper limit of " & Format(.UCL_Humidity(_nodeID), "#,##0")
@@ -251,6 +254,7 @@ Public Class AlarmProcessorClass
                     'Check the temperature of HT.
                     If .UCL_Temperature(_nodeID) > .LCL_Temperature(_nodeID) AndAlso _temperature > .UCL_Temperature(_nodeID) And Not .UCL_Temperature_Tripped(_nodeID) Then
                         .Excursion_Counter_Second(_nodeID) = _Excursion_Count_Second(_nodeID) + 1
+                        _temperatureCounted = True
                         _logData.Log(".Excursion_Counter_Second for " & LoRaNodeId & ": " & .Excursion_Counter_Second(_nodeID), MODULE_NAME, TextLogger.clsLog._logLevelType.flow)
                         If .Excursion_Counter_Second(_nodeID) >= .Excursion_Limit_Temerature(_nodeID) Then
                             AlarmMsg = "ALARM: Node " & LoRaNodeId & " " & .Description(_nodeID) & vbCrLf & Format(_temperature, "#,##0.0") & .Units(_nodeID) & " exceeds upper limit of " & Format(.UCL_Temperature(_nodeID), "#,##0.0")
@@ -283,6 +287,7 @@ Public Class AlarmProcessorClass
                 If .LCL_Tripped(_nodeID) = False And .SMS_Enabled(_nodeID) Then
                     If .UCL_Humidity(_nodeID) > .LCL_Humidity(_nodeID) AndAlso _humidity < .LCL_Humidity(_nodeID) And Not .LCL_Humidity_Tripped(_nodeID) Then
                         .Excursion_Counter(_nodeID) = _Excursion_Count(_nodeID) + 1
+                        _humidityCounted = True
                         _logData.Log(".Excursion_Counter for " & LoRaNodeId & ": " & .Excursion_Counter(_nodeID), MODULE_NAME, TextLogger.clsLog._logLevelType.flow)
                         If .Excursion_Counter(_nodeID) >= .Excursion_Limit_Humidity(_nodeID) Then
                             AlarmMsg = "ALARM: Node " & LoRaNodeId & " " & .Description(_nodeID) & vbCrLf & Format(_humidity, "#,##0") & "% is below lower limit of " & Format(.LCL_Humidity(_nodeID), "#,##0")
@@ -317,6 +322,7 @@ Public Class AlarmProcessorClass
                     'Check the lower temperature limit of HT.
                     If .UCL_Temperature(_nodeID) > .LCL_Temperature(_nodeID) AndAlso _temperature < .LCL_Temperature(_nodeID) And Not .LCL_Temperature_Tripped(_nodeID) Then
                         .Excursion_Counter_Second(_nodeID) = _Excursion_Count_Second(_nodeID) + 1
+                        _temperatureCounted = True
                         _logData.Log(".Excursion_Counter_Second for " & LoRaNodeId & ": " & .Excursion_Counter_Second(_nodeID), MODULE_NAME, TextLogger.clsLog._logLevelType.flow)
                         If .Excursion_Counter_Second(_nodeID) >= .Excursion_Limit_Temerature(_nodeID) Then
                             AlarmMsg = "ALARM: Node " & LoRaNodeId & " " & .Description(_nodeID) & vbCrLf & Format(_temperature, "#,##0.0") & .Units(_nodeID) & " is below lower limit of " & Format(.LCL_Temperature(_nodeID), "#,##0.0")
@@ -348,16 +354,16 @@ Public Class AlarmProcessorClass
                     End If
                 End If
 
-                ' Both counters restart from zero whenever this call sent no notification. That
-                ' includes calls that only incremented a counter and calls whose trip was
+                ' When this call sent no notification, each counter restarts from zero unless this
+                ' call counted an excursion for it. That includes calls whose trip was
                 ' suppressed by the shared flag.
                 If _Alarmsend = False Then
                     _logData.Log("NodeID=" & LoRaNodeId & ";Reading=" & _humidity & " / " & _temperature, MODULE_NAME, TextLogger.clsLog._logLevelType.statedetail)
-                    .Excursion_Counter(_nodeID) = 0
+                    If Not _humidityCounted Then .Excursion_Counter(_nodeID) = 0
                     'Same counter for the individual node to count how many times it exceeds.
                     _Excursion_Count(_nodeID) = .Excursion_Counter(_nodeID)
                     'Reset the temperature excursion counter of HT.
-                    .Excursion_Counter_Second(_nodeID) = 0
+                    If Not _temperatureCounted Then .Excursion_Counter_Second(_nodeID) = 0
                     _Excursion_Count_Second(_nodeID) = .Excursion_Counter_Second(_nodeID)
                     _logData.Log("No alarm condition for Node = " & LoRaNodeId, MODULE_NAME, TextLogger.clsLog._logLevelType.flow)
                 End If

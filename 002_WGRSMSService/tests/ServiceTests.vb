@@ -163,5 +163,11 @@ Public Class ServiceTests
         Assert.Equal("ALARM: Node 2,151 Probe" & vbCrLf & "9.0C exceeds upper limit of 5.0", check.CheckExceedance(high, info, Nothing, site))
         Assert.True(info.UCL_Tripped(2151))
         Assert.Equal("", check.CheckExceedance(high, info, Nothing, site))
+        ' A humidity/temperature node: 70 % at 20.0 C against a humidity limit of 60 % and an excursion limit of 2
+        info.NodeList.Add(2152, New Svc.NodeInfoClass.NodeStructure With {.Description = "Room", .Units = "C", .UCL = &HFA3C, .LCL = &HFF9C14,
+                                                                        .SMS_Enabled = True, .Excursion_Limit = &H20002, .NodeActive = True, .NodeDetail = "LoRa, Humidity"})
+        Dim humid As New Svc.NodeInfoClass.NodeData With {.NodeID = 2152, .Reading = (200 << 8) + 70}
+        Assert.Equal("", check.CheckHTExceedance(humid, info, Nothing, site))
+        Assert.Contains("70% exceeds upper limit of 60", check.CheckHTExceedance(humid, info, Nothing, site))
     End Sub
 End Class
