@@ -254,22 +254,24 @@ Public Class CmdProcessorClass
     End Function
     Public Sub RestartServer()
         _logData.Log("Start RestartServer()", MODULE_NAME, clsLog._logLevelType.INFO)
-        Dim p As New Process()
+        Using p As New Process()
         Dim ResourcePath As String = String.Format("C:\Program Files\Contoso Devices")
         p.StartInfo.WorkingDirectory = ResourcePath
         p.StartInfo.FileName = "RestartServer.bat"
         p.StartInfo.CreateNoWindow = False
         p.Start()
         p.WaitForExit()
+        End Using
     End Sub
     Public Sub RestartService()
         _logData.Log("Start RestartService()", MODULE_NAME, clsLog._logLevelType.INFO)
-        Dim p As New Process()
+        Using p As New Process()
         Dim ResourcePath As String = String.Format("C:\Program Files\Contoso Devices")
         p.StartInfo.WorkingDirectory = ResourcePath
         p.StartInfo.FileName = "RestartTALVITRAServices.bat"
         p.StartInfo.CreateNoWindow = False
         p.Start()
         p.WaitForExit()
+        End Using
     End Sub
 End Class
