@@ -88,7 +88,9 @@ Public Class SMSInterfaceClass
                                 ' in quotes becomes the bare number.
                                 .Phonenum = Mid(arry(2), 2, Len(arry(2)) - 2)
                                 .Misc = arry(3)
-                                .Timestamp = Mid(arry(4), 2, Len(arry(4)) - 2)
+                                Dim ts As String = arry(4)
+                                If Right(ts, 1) <> Chr(34) AndAlso arry.Length >= 6 Then ts = ts & "," & arry(5)
+                                .Timestamp = Mid(ts, 2, Len(ts) - 2)
                                 ' In text mode the message body is the line that follows its +CMGL
                                 ' header.
                                 .Payload = sp.ReadLine()
@@ -216,8 +218,8 @@ Public Class SMSInterfaceClass
         _logData.Log("Enter Write_WEB_EMAIL() for " & Destination_Email, MODULE_NAME, clsLog._logLevelType.LogLevelDebug)
         Try
 
-            Dim SMTPString As New SmtpClient("smtp.gmail.com")
-            Dim message As New MailMessage
+            Using SMTPString As New SmtpClient("smtp.gmail.com")
+            Using message As New MailMessage
 
             message.From = New MailAddress("info@contoso.example", "Contoso Alerts")
             message.To.Add(Destination_Email)
@@ -234,6 +236,8 @@ Public Class SMSInterfaceClass
             SMTPString.Credentials = New NetworkCredential("notifications@contoso.example", "<SMTP_PASSWORD>")
             SMTPString.EnableSsl = True
             SMTPString.Send(message)
+            End Using
+            End Using
 
             _logData.Log("Sent web email successfully!", "", clsLog._logLevelType.LogLevelInfo)
         Catch ex As Exception
