@@ -255,8 +255,8 @@ Public Class SiteSettingsClass
     ''' </summary>
     Public Function GetCOMPort() As String
         Try
-            Dim searcher As New System.Management.ManagementObjectSearcher("Select * from Win32_PnPEntity")
-            Dim collection As ManagementObjectCollection = searcher.Get()
+            Using searcher As New System.Management.ManagementObjectSearcher("Select * from Win32_PnPEntity")
+            Using collection As ManagementObjectCollection = searcher.Get()
 
             For Each ob As ManagementObject In collection
                 If Not ob("Name") Is Nothing Then
@@ -273,6 +273,8 @@ Public Class SiteSettingsClass
                     End If
                 End If
             Next
+            End Using
+            End Using
         Catch ex As Exception
             _logData.Log(ex.Message, MODULE_NAME, clsLog._logLevelType.LogLevelError)
         End Try
