@@ -70,6 +70,9 @@ Public Class WGRSMSService
     ''' </summary>
     Private workTimer As System.Threading.Timer
 
+    ' Held by the pass in progress; a tick that finds it taken skips its pass.
+    Private pollLock As New Object
+
     'Required by the Component Designer
     Private components As System.ComponentModel.IContainer
 
@@ -143,8 +146,8 @@ Public Class WGRSMSService
     End Sub
 
     ''' <summary>
-    ''' Exceptions are only written to the event log and OnStart still returns normally, so the
-    ''' service counts as running even when no timer was created.
+    ''' Exceptions are written to the event log and thrown again, so the service fails to start
+    ''' when no timer was created.
     ''' </summary>
     Protected Overrides Sub OnStart(ByVal args() As String)
 
@@ -161,6 +164,7 @@ Public Class WGRSMSService
 
         Catch ex As Exception
             _logData.WriteToEventLog(ex.Message, EventLogEntryType.Error)
+            Throw
         End Try
 
     End Sub
@@ -202,6 +206,7 @@ Public Class WGRSMSService
     ''' </summary>
     Private Sub PollProcess(ByVal state As [Object])
         _logData.Log("Polling Interval Elapsed", MODULE_NAME, clsLog._logLevelType.LOG_TRACE)
+        If Not Threading.Monitor.TryEnter(pollLock) Then Exit Sub
         Try
             OnTimedEvent()
         Catch ex As Exception
@@ -220,6 +225,8 @@ Public Class WGRSMSService
 
             _logData.Log(strException.ToString, MODULE_NAME, clsLog._logLevelType.LOG_ERROR)
             _logData.WriteToEventLog(ex.Message, EventLogEntryType.Error)
+        Finally
+            Threading.Monitor.Exit(pollLock)
         End Try
     End Sub
     ''' <summary>
