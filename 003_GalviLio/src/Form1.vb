@@ -72,8 +72,9 @@ Public Class Form1
         Dim strCmdCopy As String = "C:\share\RenameServer\RenameServer_Copy.cmd"
 
         Try
-            ' No copy is taken here, so the Move at the end needs RenameServer_Copy.SQL to exist
-            ' already.
+            ' A copy is taken here only when RenameServer_Copy.SQL does not exist already; an
+            ' existing one is kept for the Move at the end.
+            If Not File.Exists(SQL_Copy) Then File.Copy(SQL_Path, SQL_Copy)
             Dim fileReader_SQL As StreamReader = New StreamReader(SQL_Path)
             Dim str_SQL_Content As String = fileReader_SQL.ReadToEnd()
             fileReader_SQL.Close()
@@ -92,6 +93,7 @@ Public Class Form1
             rKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Cypress", True)
             ' Stored as a string exactly as typed.
             rKey.SetValue("SiteID", SiteID_TextBox.Text)
+            rKey.Close()
             Dim start_info As ProcessStartInfo = New ProcessStartInfo(strCmdPath)
             Dim p_Rename As Process = New Process
             p_Rename.StartInfo = start_info
@@ -101,6 +103,7 @@ Public Class Form1
             ' Read only after the script has exited.
             Dim fr_logFile As StreamReader = New StreamReader(strLogFile)
             str_Out = fr_logFile.ReadToEnd()
+            fr_logFile.Close()
             File.Delete(SQL_Path)
             File.Move(SQL_Copy, SQL_Path)
             TextBox3.Text = str_Out
@@ -154,6 +157,7 @@ Public Class Form1
 
             Dim fr_logFile As StreamReader = New StreamReader(strLogFile)
             str_Out = fr_logFile.ReadToEnd()
+            fr_logFile.Close()
             File.Delete(SQL_Path)
             File.Move(SQL_Copy, SQL_Path)
             TextBox2.Text = str_Out

@@ -80,18 +80,22 @@ Public Class Form1Tests
     Public Sub ServerCustomizationStoresSiteIDRunsTheSqlAndRestoresTheTemplate()
         ' The computer name change before it leaves this copy of the template.
         File.Copy(Share & "RenameServer.SQL", Share & "RenameServer_Copy.SQL")
-        Dim cypress As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Cypress", True)
-        Dim oldSiteID As Object = cypress.GetValue("SiteID")
+        ' Keys are opened afresh after the click: under Mono the form's Close ends every open handle to the key.
+        Dim oldSiteID As Object = Registry.LocalMachine.OpenSubKey("Software\Cypress").GetValue("SiteID")
         Try
             Box("SiteName_TextBox").Text = "GalviLio site 8002"
             Box("SiteID_TextBox").Text = "8002"
             Click("Cust_Button")
-            Assert.Equal("8002", cypress.GetValue("SiteID"))
+            Assert.Equal("8002", Registry.LocalMachine.OpenSubKey("Software\Cypress").GetValue("SiteID"))
             Assert.Equal("GalviLio site 8002", Query("SELECT SiteName FROM SiteSettings"))
             Assert.Contains("(1 rows affected)", Box("TextBox3").Text)
             AssertTemplateRestored("RenameServer.SQL")
+            ' Without the copy that the computer name change leaves, the template is copied first and so is kept.
+            Click("Cust_Button")
+            Assert.Contains("(1 rows affected)", Box("TextBox3").Text)
+            AssertTemplateRestored("RenameServer.SQL")
         Finally
-            cypress.SetValue("SiteID", oldSiteID)
+            Registry.LocalMachine.OpenSubKey("Software\Cypress", True).SetValue("SiteID", oldSiteID)
         End Try
     End Sub
 
