@@ -195,7 +195,7 @@ Partial Public Class AlarmHistory_ST
             ' Request.UserLanguages(0) is the browser's first language. Only a tag with a region
             ' part, such as "en-US", is passed to CultureInfo. A bare tag like "en" falls back to
             ' the thread culture set in InitializeCulture.
-            Dim ClientLanguages As String = Request.UserLanguages(0)
+            Dim ClientLanguages As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
 
             If ClientLanguages.Contains("-") Then
                 DTStart = Date.Parse(startDateTime, New CultureInfo(ClientLanguages))
@@ -254,6 +254,9 @@ Partial Public Class AlarmHistory_ST
         ' the export.
         Update(CType(Session("SortField"), String), CType(Session("SortType"), String))
         Dim dt As DataTable = DirectCast(GridGroupingControl_WSTMAlarmHistory.DataSource, DataTable)
+        If dt Is Nothing Then
+            Exit Sub
+        End If
         Dim context As HttpContext = HttpContext.Current
         context.Response.Clear()
         Dim iColumnCount As Integer = dt.Columns.Count
@@ -297,6 +300,9 @@ Partial Public Class AlarmHistory_ST
 
 
     Protected Sub AddNode_Button_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles AddNode_Button.Click
+        If (StartNodeID_DropDownList.Text = "Select") Then
+            Exit Sub
+        End If
         If SelectedNodeID_TextBox.Text <> "" Then
             SelectedNodeID_TextBox.Text = SelectedNodeID_TextBox.Text + "," + StartNodeID_DropDownList.Text.Split("-")(0)
         Else
@@ -313,9 +319,11 @@ Partial Public Class AlarmHistory_ST
             Dim i As Integer
             Dim temp As String = ""
 
-            ' Starts at index 1 to skip the placeholder. This requires at least one device in the
-            ' list.
-            temp = StartNodeID_DropDownList.Items(1).Text.Split("-")(0)
+            ' Starts at index 1 to skip the placeholder. With no device in the list, the
+            ' selection stays empty.
+            If StartNodeID_DropDownList.Items.Count > 1 Then
+                temp = StartNodeID_DropDownList.Items(1).Text.Split("-")(0)
+            End If
             For i = 2 To StartNodeID_DropDownList.Items.Count - 1
                 temp = temp + "," + StartNodeID_DropDownList.Items(i).Text.Split("-")(0)
             Next
@@ -343,7 +351,7 @@ Partial Public Class AlarmHistory_ST
             Dim startDateTime_Text As String
             Dim DTEnd As Date
             Dim DTStart As Date
-            Dim ClientLanguages As String = Request.UserLanguages(0)
+            Dim ClientLanguages As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
 
             If ClientLanguages.Contains("-") Then
                 DTStart = Date.Parse(StartDT_Text.Text, New CultureInfo(ClientLanguages))
@@ -363,9 +371,9 @@ Partial Public Class AlarmHistory_ST
             ' date minus 7. It counts from the end date, not the old start.
             Me.StartDT_Text.Text = DTEnd.AddDays(-day)
 
-            ' This compares the dates parsed before the shift. If the old start was after the end,
-            ' the grid is not reloaded.
-            If DTStart.CompareTo(DTEnd) = 1 Then
+            ' This compares the new start with the end. If it is after the end, the grid is not
+            ' reloaded.
+            If DTEnd.AddDays(-day).CompareTo(DTEnd) = 1 Then
                 Exit Sub
             End If
 
@@ -408,7 +416,10 @@ Partial Public Class AlarmHistory_ST
         MyBase.InitializeCulture()
 
         Dim selectedLanguage As String
-        selectedLanguage = Request.UserLanguages(0)
+        selectedLanguage = ""
+        If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 Then
+            selectedLanguage = Request.UserLanguages(0)
+        End If
 
         ' An empty first language leaves the culture unchanged.
         If selectedLanguage <> "" Then
@@ -425,8 +436,8 @@ Partial Public Class AlarmHistory_ST
     End Sub
 
     Protected Sub StartCalendar_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartCalendar.SelectionChanged
-        ' Calendar picks are written in en-US month-first form, e.g. "3/05/2024" style M/dd/yyyy.
-        StartDT_Text.Text = Convert.ToDateTime(StartCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        ' Calendar picks are written in the short date form of the culture used to read them back.
+        StartDT_Text.Text = StartCalendar.SelectedDate.ToString("d", GetClientDateCulture())
         StartCalendar.Visible = False
 
     End Sub
@@ -440,9 +451,17 @@ Partial Public Class AlarmHistory_ST
 
     End Sub
     Protected Sub EndCalendar_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndCalendar.SelectionChanged
-        EndDT_Text.Text = Convert.ToDateTime(EndCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        EndDT_Text.Text = EndCalendar.SelectedDate.ToString("d", GetClientDateCulture())
         EndCalendar.Visible = False
     End Sub
+
+    Private Function GetClientDateCulture() As CultureInfo
+        If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 _
+            AndAlso Request.UserLanguages(0).Contains("-") Then
+            Return New CultureInfo(Request.UserLanguages(0))
+        End If
+        Return CultureInfo.CurrentCulture
+    End Function
     Protected Sub EndCalendarImageBtn_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         If EndCalendar.Visible Then
             EndCalendar.Visible = False
