@@ -180,7 +180,7 @@ Partial Public Class AlarmHistory_freezer
 
             ' The browser's first preferred language is used as a parse culture only when it has a
             ' region part such as "en-GB". Otherwise the page's current culture is used.
-            Dim userLocalCulture As String = Request.UserLanguages(0)
+            Dim userLocalCulture As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
 
             If userLocalCulture.Contains("-") Then
                 dt = DateTime.Parse(My_datestring, New System.Globalization.CultureInfo(userLocalCulture))
@@ -285,6 +285,8 @@ Partial Public Class AlarmHistory_freezer
             ' below is not reached after a successful export.
             HttpContext.Current.Response.Flush() : HttpContext.Current.Response.SuppressContent = True
             HttpContext.Current.Response.End()
+        Catch ex As System.Threading.ThreadAbortException
+            Throw
         Catch ex As Exception
             globalObject.WriteToEventLog(ex.Message, EventLogEntryType.Error)
             ErrorDisplay_Label.Text = globalObject.Error_Message
@@ -323,7 +325,7 @@ Partial Public Class AlarmHistory_freezer
 
             ' All entries after the placeholder are joined into one comma list, replacing any
             ' manual selection.
-            listOfNodes = StartNodeID_DropDownList.Items(1).Text.Split("-")(0)
+            If StartNodeID_DropDownList.Items.Count > 1 Then listOfNodes = StartNodeID_DropDownList.Items(1).Text.Split("-")(0)
 
             For i = 2 To StartNodeID_DropDownList.Items.Count - 1 Step 1
                 listOfNodes = listOfNodes & "," & StartNodeID_DropDownList.Items(i).Text.Split("-")(0)
@@ -352,7 +354,7 @@ Partial Public Class AlarmHistory_freezer
             Dim dt2 As DateTime
             Dim My_datestring As String
             Dim My_datestring1 As String
-            Dim userLocalCulture As String = Request.UserLanguages(0)
+            Dim userLocalCulture As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             My_datestring = StartDT_Text.Text
             My_datestring1 = EndDT_Text.Text
 
@@ -426,7 +428,8 @@ Partial Public Class AlarmHistory_freezer
         MyBase.InitializeCulture()
         ' Sets culture before controls load posted values, so dates typed later are read in the
         ' browser's preferred culture.
-        Dim selectedLanguage As String = Me.Request.UserLanguages(0) 'will get the language preference of user 
+        Dim selectedLanguage As String = ""
+        If Me.Request.UserLanguages IsNot Nothing Then selectedLanguage = Me.Request.UserLanguages(0) 'will get the language preference of user 
         If (selectedLanguage <> "") Then
             globalObject.SetCulture(selectedLanguage, selectedLanguage)
         End If
@@ -442,9 +445,9 @@ Partial Public Class AlarmHistory_freezer
 
     Protected Sub StartCalendar_SelectionChanged(sender As Object, e As EventArgs) Handles StartCalendar.SelectionChanged 'Start Calendar changed
 
-        ' The calendar always writes the date as M/dd/yyyy, for example month 3 day 5 becomes
-        ' "3/05/" followed by the four-digit year.
-        StartDT_Text.Text = (Convert.ToDateTime(StartCalendar.SelectedDate, System.Globalization.CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy"))
+        ' The calendar writes the date as a short date in the current culture, the same form
+        ' the page uses for its default dates.
+        StartDT_Text.Text = StartCalendar.SelectedDate.ToShortDateString()
         StartCalendar.Visible = False
     End Sub
 
@@ -459,7 +462,7 @@ Partial Public Class AlarmHistory_freezer
     End Sub
 
     Protected Sub EndCalendar_SelectionChanged(sender As Object, e As EventArgs) Handles EndCalendar.SelectionChanged
-        EndDT_Text.Text = (Convert.ToDateTime(EndCalendar.SelectedDate, System.Globalization.CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy"))
+        EndDT_Text.Text = EndCalendar.SelectedDate.ToShortDateString()
         EndCalendar.Visible = False
     End Sub
 
