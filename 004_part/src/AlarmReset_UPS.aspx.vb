@@ -34,7 +34,7 @@ Partial Class AlarmReset_UPS
         Try
             Dim sqlcommand As String = ""
 
-            sqlcommand = "SELECT [NodeID], [Description], [SMSAlarm], [LCL_Tripped], [UCL_Tripped], [Excursion_Limit], [DeviceID], [LCL], [UCL] FROM [NodeSettings] where DeviceType in ('" + DeviceDetail + "', 'WBM') and DeviceDetail in (NULL,'UPS')"
+            sqlcommand = "SELECT [NodeID], [Description], [SMSAlarm], [LCL_Tripped], [UCL_Tripped], [Excursion_Limit], [DeviceID], [LCL], [UCL] FROM [NodeSettings] where DeviceType in ('" + DeviceDetail + "', 'WBM') and (DeviceDetail IS NULL OR DeviceDetail = 'UPS')"
 
             SqlDataSource1.SelectCommand = sqlcommand
             GridView1.DataBind()
@@ -49,10 +49,10 @@ Partial Class AlarmReset_UPS
         Dim connectionString As String = Nothing
         connectionString = ConfigurationManager.ConnectionStrings("TALVITRADataConnectionString").ConnectionString
         Dim sqlcommand As String = ""
-        ' For "WBC" the reset targets rows by DeviceDetail; any other value clears every row whose
+        ' For "WBC" the reset targets the rows the grid shows; any other value clears every row whose
         ' DeviceType is 'UPS'.
         If DeviceDetail = "WBC" Then
-            sqlcommand = "UPDATE [dbo].[NodeSettings] SET [LCL_Tripped] = 0,[UCL_Tripped] = 0 where DeviceDetail='" + DeviceDetail + "'"
+            sqlcommand = "UPDATE [dbo].[NodeSettings] SET [LCL_Tripped] = 0,[UCL_Tripped] = 0 where DeviceType in ('" + DeviceDetail + "', 'WBM') and (DeviceDetail IS NULL OR DeviceDetail = 'UPS')"
         Else
             sqlcommand = "UPDATE [dbo].[NodeSettings] SET [LCL_Tripped] = 0,[UCL_Tripped] = 0 where DeviceType='UPS'"
         End If
@@ -70,6 +70,7 @@ Partial Class AlarmReset_UPS
             ' Reset failures go to the event log, while query failures in Update go through Log.
             Dim writeToEventLog As New CGlobal
             writeToEventLog.WriteToEventLog(ex.Message, EventLogEntryType.Error)
+            ClientScript.RegisterStartupScript(Me.GetType(), "AlarmResetFailed", "alert('Alarm reset failed. Alarms were not cleared.');", True)
         End Try
 
         ' Rebinding runs even after a failed update, so the grid shows the flags as stored.
