@@ -85,7 +85,7 @@ Partial Public Class Diagnostic_History_WSTM
             Dim EndTime As DateTime
             Dim StartDateString As String = Me.StartDT_Text.Text + " " + Me.StartTime_DropDownList.SelectedValue
             Dim EndDateString As String = Me.EndDT_Text.Text + " " + Me.EndTime_DropDownList.SelectedValue
-            Dim userLang As String = Request.UserLanguages(0)
+            Dim userLang As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
 
             ' A full tag such as "en-GB" is used to read the date as the user typed it. A tag
             ' without a region is parsed with the current thread culture.
@@ -194,6 +194,9 @@ Partial Public Class Diagnostic_History_WSTM
         ' The query is rerun so that DataSource holds this request's DataTable.
         Update(Session("SortField"), Session("SortType"))
         Dim dt As DataTable = CType(GridGroupingControl_WSTMDiagnosticHistory.DataSource, DataTable)
+        If (dt Is Nothing) Then
+            Exit Sub
+        End If
         Dim context As System.Web.HttpContext = HttpContext.Current
 
         ' Clearing drops anything already buffered, so the download holds only the table.
@@ -290,7 +293,9 @@ Partial Public Class Diagnostic_History_WSTM
             SelectedNodeID_TextBox.Text = ""
             Dim NodeID As String = ""
             ' Items(1) is the first real node because item 0 is the placeholder.
-            NodeID = StartNodeID_DropDownList.Items(1).Text.Split(New Char() {"-"})(0)
+            If (StartNodeID_DropDownList.Items.Count > 1) Then
+                NodeID = StartNodeID_DropDownList.Items(1).Text.Split(New Char() {"-"})(0)
+            End If
             For Index As Integer = 2 To StartNodeID_DropDownList.Items.Count - 1
                 NodeID = NodeID + "," + StartNodeID_DropDownList.Items(Index).Text.Split(New Char() {"-"})(0)
             Next
@@ -310,7 +315,7 @@ Partial Public Class Diagnostic_History_WSTM
             If (e.Item.Text <> "") Then
                 SubractValue = CInt(e.Item.Text)
             End If
-            Dim userLang As String = Request.UserLanguages(0)
+            Dim userLang As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
 
             Dim StartDateString As String = Me.StartDT_Text.Text
             EndDate = Me.EndDT_Text.Text
@@ -332,8 +337,9 @@ Partial Public Class Diagnostic_History_WSTM
             ' The menu item text is a day count, and the start date becomes that many days before
             ' the end date. For "7", the start is one week before the end. Empty text gives 0, so
             ' start equals end.
-            Me.StartDT_Text.Text = EndTime.AddDays(0 - SubractValue)
-            ' This compares the start and end that were parsed before the new start was written.
+            StartTime = EndTime.AddDays(0 - SubractValue)
+            Me.StartDT_Text.Text = StartTime
+            ' This compares the new start with the end.
             ' If start is after end, no reload happens.
             If (StartTime.CompareTo(EndTime) = 1) Then
                 Exit Sub
@@ -355,7 +361,7 @@ Partial Public Class Diagnostic_History_WSTM
             Exit Sub
         End If
         If (SelectedNodeID_TextBox.Text <> "") Then
-            If SelectedNodeID_TextBox.Text.Contains(StartNodeID_DropDownList.Text.Split(New Char() {"-"})(0)) Then
+            If Array.IndexOf(SelectedNodeID_TextBox.Text.Split(New Char() {","}), StartNodeID_DropDownList.Text.Split(New Char() {"-"})(0)) >= 0 Then
                 Exit Sub
             End If
             SelectedNodeID_TextBox.Text = SelectedNodeID_TextBox.Text + "," + StartNodeID_DropDownList.Text.Split(New Char() {"-"})(0)
@@ -393,7 +399,10 @@ Partial Public Class Diagnostic_History_WSTM
     Protected Overrides Sub InitializeCulture()
         MyBase.InitializeCulture()
         ' Only the browser's first preferred language is used.
-        Dim lang As String = Request.UserLanguages(0)
+        Dim lang As String = ""
+        If (Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0) Then
+            lang = Request.UserLanguages(0)
+        End If
 
         If lang <> "" Then
             globalObject.SetCulture(lang, lang)
@@ -405,8 +414,8 @@ Partial Public Class Diagnostic_History_WSTM
     ''' To set start date text based on the date picked from start date calendar
     ''' </summary>
     Protected Sub StartCalendar_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartCalendar.SelectionChanged
-        ' The text is always written month-first as M/dd/yyyy, whatever the user culture.
-        Me.StartDT_Text.Text = Convert.ToDateTime(Me.StartCalendar.SelectedDate, System.Globalization.CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        ' The text is written as a short date in the culture that Update reads it with.
+        Me.StartDT_Text.Text = ToUserDateText(Me.StartCalendar.SelectedDate)
         Me.StartCalendar.Visible = False
     End Sub
 
@@ -425,9 +434,20 @@ Partial Public Class Diagnostic_History_WSTM
     ''' To set end date text based on the date picked from end date calendar
     ''' </summary>
     Protected Sub EndCalendar_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndCalendar.SelectionChanged
-        Me.EndDT_Text.Text = Convert.ToDateTime(Me.EndCalendar.SelectedDate, System.Globalization.CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        Me.EndDT_Text.Text = ToUserDateText(Me.EndCalendar.SelectedDate)
         Me.EndCalendar.Visible = False
     End Sub
+
+    ''' <summary>
+    ''' To write a date as a short date in the culture that Update parses it with
+    ''' </summary>
+    Private Function ToUserDateText(ByVal d As Date) As String
+        Dim langs() As String = Request.UserLanguages
+        If (langs IsNot Nothing AndAlso langs.Length > 0 AndAlso langs(0).Contains("-")) Then
+            Return d.ToString("d", New System.Globalization.CultureInfo(langs(0)))
+        End If
+        Return d.ToString("d")
+    End Function
 
     ''' <summary>
     ''' To show end date calendar on click of end popup button
