@@ -199,7 +199,11 @@ Partial Public Class Graph
         Dim selectedCulture As String
 
         Try
-            selectedCulture = Request.UserLanguages(0)
+            If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 Then
+                selectedCulture = Request.UserLanguages(0)
+            Else
+                selectedCulture = ""
+            End If
 
             If selectedCulture.Contains("-") Then
                 st = Date.Parse(StartDate, New CultureInfo(selectedCulture))
@@ -261,6 +265,9 @@ Partial Public Class Graph
                 Dim SeriesXXX As Syncfusion.Windows.Forms.Chart.ChartSeries
                 Dim viewModel As ChartImportData.ChartOversizedDataBindModel
                 Dim NewNode_DataTable As DataTable = GetData(nodeID, StartDate, EndDate, SeriesName, CompressedDataCount, Node_DataTable)
+                If NewNode_DataTable Is Nothing Then
+                    Continue For
+                End If
                 If Node_DataTable.Rows.Count > 0 AndAlso Node_DataTable.Rows(0).Item(4).ToString().Contains("LoRa") Then
                     If Node_DataTable.Rows(0).Item(4).ToString().Contains("Mode") Then
                         SeriesName = globalObject.GetLoRaNodeID_NewScheme(nodeID) & "-" & SeriesName
@@ -296,6 +303,7 @@ Partial Public Class Graph
             Chart1.Series.EndUpdate()
             globalObject.Log("Exit AddNode()", "TALVITRAWebApp", ModuleName)
         Catch ex As Exception
+            Chart1.Series.EndUpdate()
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
             Exit Sub
@@ -311,7 +319,7 @@ Partial Public Class Graph
             Else
                 Chart1.PrimaryYAxis.RangeType = Syncfusion.Windows.Forms.Chart.ChartAxisRangeType.Set
                 Chart1.PrimaryYAxis.Range = New Syncfusion.Windows.Forms.Chart.MinMaxInfo(Min_TextBox.Text, _
-                                                                                        Max_TextBox.Text, Max_TextBox.Text / 10)
+                                                                                        Max_TextBox.Text, (CDbl(Max_TextBox.Text) - CDbl(Min_TextBox.Text)) / 10)
             End If
 
         Catch ex As Exception
@@ -640,7 +648,7 @@ Partial Public Class Graph
                 days = CType(e.Item.Text, Integer)
             End If
 
-            Dim selectedCulture As String = Request.UserLanguages(0)
+            Dim selectedCulture As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             Dim st As String = StartDT_Text.Text
             Dim ed As String = EndDT_Text.Text
             Dim beginDate As Date
@@ -661,7 +669,7 @@ Partial Public Class Graph
 
             StartDT_Text.Text = endDate.AddDays(-days)
 
-            If (beginDate.CompareTo(endDate) = 1) Then
+            If (endDate.AddDays(-days).CompareTo(endDate) = 1) Then
                 UpdateGraph = False
             End If
             Page_Load(sender, e)
@@ -728,7 +736,7 @@ Partial Public Class Graph
 
             Dim StartDate As Date
             Dim EndDate As Date
-            Dim selectedCulture As String = Request.UserLanguages(0)
+            Dim selectedCulture As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
 
 
             If selectedCulture.Contains("-") Then
@@ -806,6 +814,8 @@ Partial Public Class Graph
             currentContext.Response.AppendHeader("Content-Disposition", "attachment; filename=TALVITRAGraphData.xls")
             currentContext.Response.Flush() : currentContext.Response.SuppressContent = True
             currentContext.Response.End()
+        Catch ex As System.Threading.ThreadAbortException
+            Throw
         Catch ex As Exception
             ErrorDisplay_Label.Text = globalObject.Error_Message
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
@@ -847,7 +857,7 @@ Partial Public Class Graph
         MyBase.InitializeCulture()
         Dim SelectedLanguage As String = ""
         If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 Then
-            SelectedLanguage = Request.UserLanguages(0)
+            SelectedLanguage = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
         End If
         If SelectedLanguage <> "" Then
             globalObject.SetCulture(SelectedLanguage, SelectedLanguage)
@@ -899,8 +909,7 @@ Partial Public Class Graph
         globalObject.Log("Exit Add_Button_Click()", "TALVITRAWebApp", ModuleName)
     End Sub
     Protected Sub StartCalendar_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles StartCalendar.SelectionChanged
-        StartDT_Text.Text = Convert.ToDateTime(StartCalendar.SelectedDate, _
-            System.Globalization.CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        StartDT_Text.Text = StartCalendar.SelectedDate.ToShortDateString()
         StartCalendar.Visible = False
     End Sub
     Protected Sub StartCalendarImageBtn_Click(ByVal sender As Object, ByVal e As EventArgs)
@@ -912,8 +921,7 @@ Partial Public Class Graph
     End Sub
 
     Protected Sub EndCalendar_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles EndCalendar.SelectionChanged
-        EndDT_Text.Text = Convert.ToDateTime(EndCalendar.SelectedDate, _
-            System.Globalization.CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        EndDT_Text.Text = EndCalendar.SelectedDate.ToShortDateString()
         EndCalendar.Visible = False
     End Sub
     Protected Sub EndCalendarImageBtn_Click(ByVal sender As Object, ByVal e As EventArgs)
