@@ -184,7 +184,7 @@ Partial Class Graph_BTRS_WBM
         'Set the Y-Axis Grid line color to Light Gray 
         secYAxis.GridLineType.ForeColor = Color.LightGray
         ' Add the secondary y-axis to the axes collection
-        If RSSI_CheckBox.Checked = True Then
+        If RSSI_CheckBox.Checked = True AndAlso Not Chart1.Axes.Contains(secYAxis) Then
             ' The secondary axis joins the chart only under the check box that also makes AddNode
             ' build RSSI series, the only series bound to it here.
             Chart1.Axes.Add(secYAxis)
@@ -361,7 +361,7 @@ Partial Class Graph_BTRS_WBM
         Try
             'Set Local culture for web app
             Dim CultureLocal As String
-            CultureLocal = Request.UserLanguages(0)
+            CultureLocal = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             If CultureLocal.Contains("-") Then
                 STDtTime = DateTime.Parse(StartDate, New System.Globalization.CultureInfo(CultureLocal))
             Else
@@ -456,6 +456,7 @@ Partial Class Graph_BTRS_WBM
             Next
             Chart1.Series.EndUpdate()
         Catch Ex As Exception
+            Chart1.Series.EndUpdate()
             globalObject.Log(Ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
         End Try
@@ -486,7 +487,7 @@ Partial Class Graph_BTRS_WBM
         Try
             'Set Local culture for web app
             Dim CultureLocal As String
-            CultureLocal = Request.UserLanguages(0)
+            CultureLocal = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             If CultureLocal.Contains("-") Then
                 STDtTime = DateTime.Parse(StartDate, New System.Globalization.CultureInfo(CultureLocal))
             Else
@@ -579,6 +580,7 @@ Partial Class Graph_BTRS_WBM
 
             Chart1.Series.EndUpdate()
         Catch Ex As Exception
+            Chart1.Series.EndUpdate()
             globalObject.Log(Ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
         End Try
@@ -608,7 +610,7 @@ Partial Class Graph_BTRS_WBM
         Try
             'Set Local culture for web app
             Dim CultureLocal As String
-            CultureLocal = Request.UserLanguages(0)
+            CultureLocal = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             ' A browser tag with a region, such as en-GB, parses with that culture. A neutral tag
             ' such as en uses the thread's current culture.
             If CultureLocal.Contains("-") Then
@@ -728,6 +730,7 @@ Partial Class Graph_BTRS_WBM
 
             Chart1.Series.EndUpdate()
         Catch Ex As Exception
+            Chart1.Series.EndUpdate()
             globalObject.Log(Ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
         End Try
@@ -754,7 +757,7 @@ Partial Class Graph_BTRS_WBM
         Try
             'Set Local culture for web app
             Dim CultureLocal As String
-            CultureLocal = Request.UserLanguages(0)
+            CultureLocal = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             If CultureLocal.Contains("-") Then
                 STDtTime = DateTime.Parse(StartDate, New System.Globalization.CultureInfo(CultureLocal))
             Else
@@ -853,6 +856,7 @@ Partial Class Graph_BTRS_WBM
             Next
             Chart1.Series.EndUpdate()
         Catch Ex As Exception
+            Chart1.Series.EndUpdate()
             globalObject.Log(Ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
         End Try
@@ -878,14 +882,14 @@ Partial Class Graph_BTRS_WBM
                 Chart1.PrimaryYAxis.RangeType = ChartAxisRangeType.Set
                 secYAxis.RangeType = ChartAxisRangeType.Set
 
-                ' The interval is Max/10, not (Max-Min)/10. Example: Min 0 and Max 200 give steps
-                ' of 20 over ten intervals, while Min 100 and Max 200 also give steps of 20, so
-                ' five intervals. Non-numeric text makes CDbl throw; the error is logged and
+                ' The interval is (Max-Min)/10, so the range always has ten intervals. Example:
+                ' Min 0 and Max 200 give steps of 20, and Min -100 and Max -20 give steps of 8.
+                ' Non-numeric text makes CDbl throw; the error is logged and
                 ' shown, and the range type is already Set while the ranges keep their earlier
                 ' values.
-                Chart1.PrimaryYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), CDbl(Max_TextBox.Text) / 10)
+                Chart1.PrimaryYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), (CDbl(Max_TextBox.Text) - CDbl(Min_TextBox.Text)) / 10)
 
-                secYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), CDbl(Max_TextBox.Text) / 10)
+                secYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), (CDbl(Max_TextBox.Text) - CDbl(Min_TextBox.Text)) / 10)
 
             End If
         Catch Ex As Exception
@@ -938,18 +942,18 @@ Partial Class Graph_BTRS_WBM
                     SeriesName = Node_DataTable.Rows(_point_index).Item(3)
                     SelectedTime = Node_DataTable.Rows(_point_index).Item(0)
                     If DataType = "SEQUENCE" Then
+                        If Node_DataTable.Rows(_point_index).Item(1) Is DBNull.Value Then Continue For
                         If Log_CheckBox.Checked Then
                             ' Zero is dropped in log mode because a logarithmic axis has no
                             ' position for zero.
                             If Node_DataTable.Rows(_point_index).Item(1) = 0 Then Continue For
                         End If
-                        If Node_DataTable.Rows(_point_index).Item(1) Is DBNull.Value Then Continue For
                         SelectedVoltage = Node_DataTable.Rows(_point_index).Item(1)
                     ElseIf DataType = "RSSI" Then
+                        If Node_DataTable.Rows(_point_index).Item(2) Is DBNull.Value Then Continue For
                         If Log_CheckBox.Checked Then
                             If Node_DataTable.Rows(_point_index).Item(2) = 0 Then Continue For
                         End If
-                        If Node_DataTable.Rows(_point_index).Item(2) Is DBNull.Value Then Continue For
                         SelectedVoltage = Node_DataTable.Rows(_point_index).Item(2)
                     End If
                     NodeTableData = table.NewRow
@@ -1508,7 +1512,7 @@ Partial Class Graph_BTRS_WBM
             Dim endDate As DateTime = Nothing
             'Fetch start date from the textbox
             Dim startDateSD As DateTime = Nothing  'at menu updating while need to update this start date and end date
-            Dim Culture_local As String = Request.UserLanguages(0) 'set Culture accroding local region
+            Dim Culture_local As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0)) 'set Culture accroding local region
             Dim StartDate As String = StartDT_TextBox.Text  'assigning start datetimetextbox and endtimetextbox text.
             Dim EndDateText As String = EndDT_TextBox.Text
             'Check Culture value having '-' character indicated having timezone value so using Culture as System.Globalization
@@ -1532,10 +1536,9 @@ Partial Class Graph_BTRS_WBM
             StartDT_TextBox.Value = endDate.AddDays(-selectedPeriod)
 
             'end date less then or squale then start data update changed database
-            If startDateSD.CompareTo(endDate) = 1 Then
-                ' The comparison uses the start date from before the change. UpdateGraph is False
-                ' only when that old start was after the end, and the rebuild below then shows no
-                ' series.
+            If endDate.AddDays(-selectedPeriod).CompareTo(endDate) = 1 Then
+                ' The comparison uses the new start date. UpdateGraph is False only when it is
+                ' after the end, and the rebuild below then shows no series.
                 UpdateGraph = False
             End If
 
@@ -1721,7 +1724,7 @@ Partial Class Graph_BTRS_WBM
         ' Choosing the placeholder adds nothing.
         If StartNodeID_DropDownList.Text = "Select" Then Exit Sub
         If SelectedNodeID_TextBox.Text <> "" Then
-            If SelectedNodeID_TextBox.Text.Contains(StartNodeID_DropDownList.Text.Split("-"c)(0)) Then Exit Sub
+            If Array.IndexOf(SelectedNodeID_TextBox.Text.Split(","c), StartNodeID_DropDownList.Text.Split("-"c)(0)) >= 0 Then Exit Sub
             SelectedNodeID_TextBox.Text = SelectedNodeID_TextBox.Text & "," & StartNodeID_DropDownList.Text.Split("-"c)(0)
         Else
             SelectedNodeID_TextBox.Text = StartNodeID_DropDownList.Text.Split("-"c)(0)
@@ -1744,7 +1747,7 @@ Partial Class Graph_BTRS_WBM
         ' This runs before postback data is loaded, so the culture is set before any posted date
         ' is parsed. It uses the first Accept-Language entry; an empty entry leaves the culture as
         ' it is.
-        Dim selectedLanguage As String = Request.UserLanguages(0)
+        Dim selectedLanguage As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
         If selectedLanguage <> "" Then
             globalObject.SetCulture(selectedLanguage, _
             selectedLanguage)
