@@ -248,7 +248,7 @@ Public Class Graph_BTRS_WSTM
         secYAxis.Orientation = Syncfusion.Windows.Forms.Chart.ChartOrientation.Vertical
         secYAxis.GridLineType.ForeColor = Color.LightGray
         '---------------------------------
-        If Temperature_CheckBox.Checked = True Then
+        If Temperature_CheckBox.Checked = True AndAlso Not Chart1.Axes.Contains(secYAxis) Then
             ' This axis is added only when its metric is checked, and AddNode_Temperature assigns
             ' it only under the same condition. A series therefore never points at an axis that is
             ' missing from Chart1.Axes.
@@ -274,7 +274,7 @@ Public Class Graph_BTRS_WSTM
         terYAxis.Orientation = Syncfusion.Windows.Forms.Chart.ChartOrientation.Vertical
         terYAxis.GridLineType.ForeColor = Color.LightGray
         '---------------------------------
-        If Sequence_CheckBox.Checked = True Then
+        If Sequence_CheckBox.Checked = True AndAlso Not Chart1.Axes.Contains(terYAxis) Then
             Chart1.Axes.Add(terYAxis)
         End If
 
@@ -295,7 +295,7 @@ Public Class Graph_BTRS_WSTM
         fourthYAxis.Orientation = Syncfusion.Windows.Forms.Chart.ChartOrientation.Vertical
         fourthYAxis.GridLineType.ForeColor = Color.LightGray
         '---------------------------------
-        If RSSI_CheckBox.Checked = True Then
+        If RSSI_CheckBox.Checked = True AndAlso Not Chart1.Axes.Contains(fourthYAxis) Then
             Chart1.Axes.Add(fourthYAxis)
         End If
 
@@ -456,7 +456,7 @@ Public Class Graph_BTRS_WSTM
             ' Only tags with a region, such as "fr-FR", are used as the parse culture, because a
             ' neutral tag like "fr" is not a formatting culture. Otherwise DateTime.Parse uses the
             ' current culture set in InitializeCulture.
-            If Request.UserLanguages(0).Contains("-") Then
+            If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages(0).Contains("-") Then
                 STDatetime = DateTime.Parse(StartDate, New System.Globalization.CultureInfo(Request.UserLanguages(0)))
             Else
                 STDatetime = DateTime.Parse(StartDate)
@@ -467,7 +467,7 @@ Public Class Graph_BTRS_WSTM
 
             Dim EndDatetime As Date
             Dim OrderEDDT As String
-            If Request.UserLanguages(0).Contains("-") Then
+            If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages(0).Contains("-") Then
                 EndDatetime = DateTime.Parse(EndDate, New System.Globalization.CultureInfo(Request.UserLanguages(0)))
             Else
                 EndDatetime = DateTime.Parse(EndDate)
@@ -574,6 +574,7 @@ Public Class Graph_BTRS_WSTM
             Chart1.Series.EndUpdate()
 
         Catch ex As Exception
+            Chart1.Series.EndUpdate()
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             'Error message display for user
             ErrorDisplay_Label.Text = globalObject.Error_Message
@@ -594,7 +595,7 @@ Public Class Graph_BTRS_WSTM
 
             Dim STDatetime As Date
             Dim OrderSTCDT As String
-            If Request.UserLanguages(0).Contains("-") Then
+            If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages(0).Contains("-") Then
                 STDatetime = DateTime.Parse(StartDate, New System.Globalization.CultureInfo(Request.UserLanguages(0)))
             Else
                 STDatetime = DateTime.Parse(StartDate)
@@ -603,7 +604,7 @@ Public Class Graph_BTRS_WSTM
 
             Dim EndDatetime As Date
             Dim OrderEDDT As String
-            If Request.UserLanguages(0).Contains("-") Then
+            If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages(0).Contains("-") Then
                 EndDatetime = DateTime.Parse(EndDate, New System.Globalization.CultureInfo(Request.UserLanguages(0)))
             Else
                 EndDatetime = DateTime.Parse(EndDate)
@@ -688,6 +689,7 @@ Public Class Graph_BTRS_WSTM
             Chart1.Series.EndUpdate()
 
         Catch ex As Exception
+            Chart1.Series.EndUpdate()
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             'Error message display for user
             ErrorDisplay_Label.Text = globalObject.Error_Message
@@ -708,7 +710,7 @@ Public Class Graph_BTRS_WSTM
 
             Dim STDatetime As Date
             Dim OrderSTCDT As String
-            If Request.UserLanguages(0).Contains("-") Then
+            If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages(0).Contains("-") Then
                 STDatetime = DateTime.Parse(StartDate, New System.Globalization.CultureInfo(Request.UserLanguages(0)))
             Else
                 STDatetime = DateTime.Parse(StartDate)
@@ -717,7 +719,7 @@ Public Class Graph_BTRS_WSTM
 
             Dim EndDatetime As Date
             Dim OrderEDDT As String
-            If Request.UserLanguages(0).Contains("-") Then
+            If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages(0).Contains("-") Then
                 EndDatetime = DateTime.Parse(EndDate, New System.Globalization.CultureInfo(Request.UserLanguages(0)))
             Else
                 EndDatetime = DateTime.Parse(EndDate)
@@ -804,6 +806,7 @@ Public Class Graph_BTRS_WSTM
             Chart1.Series.EndUpdate()
 
         Catch ex As Exception
+            Chart1.Series.EndUpdate()
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             'Error message display for user
             ErrorDisplay_Label.Text = globalObject.Error_Message
@@ -824,7 +827,7 @@ Public Class Graph_BTRS_WSTM
 
             Dim STDatetime As Date
             Dim OrderSTCDT As String
-            If Request.UserLanguages(0).Contains("-") Then
+            If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages(0).Contains("-") Then
                 STDatetime = DateTime.Parse(StartDate, New System.Globalization.CultureInfo(Request.UserLanguages(0)))
             Else
                 STDatetime = DateTime.Parse(StartDate)
@@ -833,7 +836,7 @@ Public Class Graph_BTRS_WSTM
 
             Dim EndDatetime As Date
             Dim OrderEDDT As String
-            If Request.UserLanguages(0).Contains("-") Then
+            If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages(0).Contains("-") Then
                 EndDatetime = DateTime.Parse(EndDate, New System.Globalization.CultureInfo(Request.UserLanguages(0)))
             Else
                 EndDatetime = DateTime.Parse(EndDate)
@@ -920,6 +923,7 @@ Public Class Graph_BTRS_WSTM
             Chart1.Series.EndUpdate()
 
         Catch ex As Exception
+            Chart1.Series.EndUpdate()
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             'Error message display for user
             ErrorDisplay_Label.Text = globalObject.Error_Message
@@ -947,15 +951,15 @@ Public Class Graph_BTRS_WSTM
                 terYAxis.RangeType = ChartAxisRangeType.Set
                 fourthYAxis.RangeType = ChartAxisRangeType.Set
 
-                ' The Min and Max text boxes apply to all four Y axes. The step is Max / 10: Min 0
-                ' and Max 120 give a step of 12. CDbl parses in the current culture, and empty or
+                ' The Min and Max text boxes apply to all four Y axes. The step is (Max - Min) / 10:
+                ' Min 0 and Max 120 give a step of 12. CDbl parses in the current culture, and empty or
                 ' non-numeric text throws into the handler below. The axes then stay in Set mode
                 ' with the range they already had.
-                Chart1.PrimaryYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), CDbl(Max_TextBox.Text) / 10)
-                secYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), CDbl(Max_TextBox.Text) / 10)
+                Chart1.PrimaryYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), (CDbl(Max_TextBox.Text) - CDbl(Min_TextBox.Text)) / 10)
+                secYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), (CDbl(Max_TextBox.Text) - CDbl(Min_TextBox.Text)) / 10)
 
-                terYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), CDbl(Max_TextBox.Text) / 10)
-                fourthYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), CDbl(Max_TextBox.Text) / 10)
+                terYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), (CDbl(Max_TextBox.Text) - CDbl(Min_TextBox.Text)) / 10)
+                fourthYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), (CDbl(Max_TextBox.Text) - CDbl(Min_TextBox.Text)) / 10)
             End If
 
         Catch ex As Exception
@@ -1001,9 +1005,9 @@ Public Class Graph_BTRS_WSTM
                         ' sequence, 4 RSSI, 5 node name. GetDataForGraph_WSTM_BTRS must return
                         ' them in that order. With Log_CheckBox checked, zero values are skipped
                         ' because a logarithmic axis cannot show zero.
-                        If Log_CheckBox.Checked = True AndAlso Node_DataTable.Rows(i)(1) = 0 Then
+                        If Node_DataTable.Rows(i)(1) Is DBNull.Value Then
                             Continue For
-                        ElseIf Node_DataTable.Rows(i)(1) Is DBNull.Value Then
+                        ElseIf Log_CheckBox.Checked = True AndAlso Node_DataTable.Rows(i)(1) = 0 Then
                             Continue For
                         Else
                             ' CInt rounds half to even, so plotted values are whole numbers: 12.5
@@ -1559,7 +1563,7 @@ Public Class Graph_BTRS_WSTM
                 DayVal = CInt(e.Item.Text)
             End If
 
-            ChartLanguage = Request.UserLanguages(0)
+            ChartLanguage = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             Dim StartDate As String
             Dim EndDate As String
             StartDate = StartDT_Text.Text
@@ -1581,9 +1585,8 @@ Public Class Graph_BTRS_WSTM
             ' with no time.
             StartDT_Text.Text = EndDatetime.AddDays(-1 * DayVal)
 
-            ' STDatetime still holds the start parsed before the box was overwritten. If that
-            ' earlier start was after the end, no graph is drawn.
-            If STDatetime.CompareTo(EndDatetime) = 1 Then
+            ' The new start is compared with the end. If it is after the end, no graph is drawn.
+            If EndDatetime.AddDays(-1 * DayVal).CompareTo(EndDatetime) = 1 Then
                 UpdateGraph = False
             End If
 
@@ -1742,8 +1745,8 @@ Public Class Graph_BTRS_WSTM
         If StartNodeID_DropDownList.Text = "Select" Then Exit Sub
 
         If SelectedNodeID_TextBox.Text <> "" Then
-            ' Skips appending when the ID text already occurs anywhere in the selection text.
-            If SelectedNodeID_TextBox.Text.Contains((StartNodeID_DropDownList.Text).Split(CChar("-"))(0)) Then
+            ' Skips appending when the ID is already one of the comma-separated selection entries.
+            If Array.IndexOf(SelectedNodeID_TextBox.Text.Split(CChar(",")), (StartNodeID_DropDownList.Text).Split(CChar("-"))(0)) > -1 Then
                 Exit Sub
             Else
                 SelectedNodeID_TextBox.Text = SelectedNodeID_TextBox.Text & "," & (StartNodeID_DropDownList.Text).Split(CChar("-"))(0)
@@ -1771,18 +1774,18 @@ Public Class Graph_BTRS_WSTM
     ''' </summary>
     Protected Overrides Sub InitializeCulture()
         MyBase.InitializeCulture()
-        Dim chartLang As String = (Request.UserLanguages(0))
+        Dim chartLang As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
         If chartLang <> "" Then
             globalObject.SetCulture(chartLang, chartLang)
         End If
     End Sub
 
     ''' <summary>
-    ''' Writes the picked day in en-US form: month 3, day 5 becomes "3/05/" followed by the year.
-    ''' The calendar is then hidden again.
+    ''' Writes the picked day as a short date in the current culture, the form the date parsing on
+    ''' this page reads. The calendar is then hidden again.
     ''' </summary>
     Protected Sub StartCalendar_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartCalendar.SelectionChanged
-        StartDT_Text.Text = Convert.ToDateTime(StartCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        StartDT_Text.Text = StartCalendar.SelectedDate.ToShortDateString()
         StartCalendar.Visible = False
     End Sub
 
@@ -1801,7 +1804,7 @@ Public Class Graph_BTRS_WSTM
     ''' Same as StartCalendar_SelectionChanged for the end date.
     ''' </summary>
     Protected Sub EndCalendar_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndCalendar.SelectionChanged
-        EndDT_Text.Text = Convert.ToDateTime(EndCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        EndDT_Text.Text = EndCalendar.SelectedDate.ToShortDateString()
         EndCalendar.Visible = False
     End Sub
 
