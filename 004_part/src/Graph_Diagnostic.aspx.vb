@@ -184,10 +184,10 @@ Public Class Graph_Diagnostic
             Dim maxDT As DateTime
             Chart1.PrimaryXAxis.ValueType = ChartValueType.DateTime ' Change the primary x axis to date
 
-            ' Only the date boxes are used here, so the axis runs from midnight to midnight and
-            ' ignores the hour lists.
-            minDT = CDate(StartDT_Text.Text)
-            maxDT = CDate(EndDT_Text.Text)
+            ' The date boxes and the hour lists are used together, so the axis runs from the
+            ' start hour to the end hour.
+            minDT = CDate(StartDT_Text.Text & " " & StartTime_DropDownList.SelectedValue)
+            maxDT = CDate(EndDT_Text.Text & " " & EndTime_DropDownList.SelectedValue)
 
             Dim min As Double = minDT.AddSeconds(0).ToOADate 'We can change values accordingly
             Dim max As Double = maxDT.AddSeconds(0).ToOADate
@@ -246,7 +246,7 @@ Public Class Graph_Diagnostic
         Chart1.Series.BeginUpdate()
         Chart1.Series.Clear()
         Try
-            Dim Datalang As String = Request.UserLanguages(0)
+            Dim Datalang As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             Dim EnDateTime As DateTime
             ' A language tag with a region, such as "de-DE", is used to read the typed date. A tag
             ' without one falls back to the current culture. The result is then rewritten in en-US
@@ -313,7 +313,7 @@ Public Class Graph_Diagnostic
                 If rowcnt = 0 Then
                     Continue For
                 End If
-                Dim DataTable As DataTable = GetData(NodeID, StartDT_Text.Text, EndDT_Text.Text, SeriesName, dt)
+                Dim DataTable As DataTable = GetData(NodeID, StartDate, EndDate, SeriesName, dt)
 
                 If dt.Rows.Count > 0 Then
                     ' Column 4 holds the node detail. "LoRa" picks a LoRa label for the node, and
@@ -365,6 +365,7 @@ Public Class Graph_Diagnostic
 
             Chart1.Series.EndUpdate()
         Catch ex As Exception
+            Chart1.Series.EndUpdate()
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
         End Try
@@ -376,10 +377,10 @@ Public Class Graph_Diagnostic
                 Chart1.PrimaryYAxis.RangeType = ChartAxisRangeType.Auto
             Else
                 Chart1.PrimaryYAxis.RangeType = ChartAxisRangeType.Set
-                ' The interval is one tenth of Max, not of the span. Min 100 and Max 500 give a
-                ' step of 50, which is 8 steps. Text that is not a number throws in CDbl and is
+                ' The interval is one tenth of the span. Min 100 and Max 500 give a step of 40,
+                ' which is 10 steps. Text that is not a number throws in CDbl and is
                 ' shown through the error label, with the range type already set to Set.
-                Chart1.PrimaryYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), CDbl(Max_TextBox.Text) / 10)
+                Chart1.PrimaryYAxis.Range = New MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), (CDbl(Max_TextBox.Text) - CDbl(Min_TextBox.Text)) / 10)
             End If
 
         Catch ex As Exception
@@ -671,8 +672,8 @@ Public Class Graph_Diagnostic
             SelectedNodeID_TextBox.Text = ""
             Dim strAllNodeNames As String = ""
             ' Index 0 is the "Select" entry, so node entries start at 1. With no nodes loaded,
-            ' Items(1) throws and nothing here catches it.
-            strAllNodeNames = StartNodeID_DropDownList.Items(1).Text.Split("-"c)(0)
+            ' the list stays empty.
+            If StartNodeID_DropDownList.Items.Count > 1 Then strAllNodeNames = StartNodeID_DropDownList.Items(1).Text.Split("-"c)(0)
             Dim index As Integer = 2
             For index = 2 To StartNodeID_DropDownList.Items.Count - 1
                 ' Only the label before the first "-" of each entry is kept, giving a comma list
@@ -741,7 +742,7 @@ Public Class Graph_Diagnostic
                 ' The menu item text is the number of days, and an empty text counts as 0.
                 timeDuration = CInt(e.Item.Text)
             End If
-            Datalang = Request.UserLanguages(0)
+            Datalang = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             Dim start As String = StartDT_Text.Text
             etime = EndDT_Text.Text
             If Datalang.Contains("-") Then
@@ -760,8 +761,8 @@ Public Class Graph_Diagnostic
             ' current culture. A menu value of 7 sets the start 7 days before the end date.
             StartDT_Text.Text = CDate(maxDT.AddDays(-timeDuration))
 
-            ' minDT still holds the start as it was before the line above replaced it.
-            If minDT.CompareTo(maxDT) = 1 Then
+            ' The check uses the start just written by the line above.
+            If maxDT.AddDays(-timeDuration).CompareTo(maxDT) = 1 Then
                 UpdateGraph = False
             End If
 
@@ -854,15 +855,15 @@ Public Class Graph_Diagnostic
     Protected Overrides Sub InitializeCulture()
         MyBase.InitializeCulture()
         'Fetching browser language from user profile.
-        Dim Datalang As String = Request.UserLanguages(0)
+        Dim Datalang As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
         If Datalang <> "" Then
             globalObject.SetCulture(Datalang, Datalang)
         End If
     End Sub
 
     Protected Sub StartCalendar_SelectionChanged(sender As Object, e As EventArgs) Handles StartCalendar.SelectionChanged
-        ' The date is always written month first, as M/dd/yyyy, whatever the browser culture is.
-        StartDT_Text.Text = Convert.ToDateTime(StartCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        ' The date is written in the short date form of the current culture, set from the browser.
+        StartDT_Text.Text = StartCalendar.SelectedDate.ToShortDateString()
         StartCalendar.Visible = False
     End Sub
 
@@ -875,7 +876,7 @@ Public Class Graph_Diagnostic
     End Sub
 
     Protected Sub EndCalendar_SelectionChanged(sender As Object, e As EventArgs) Handles EndCalendar.SelectionChanged
-        EndDT_Text.Text = Convert.ToDateTime(EndCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        EndDT_Text.Text = EndCalendar.SelectedDate.ToShortDateString()
         EndCalendar.Visible = False
     End Sub
 
