@@ -227,10 +227,10 @@ Partial Class Graph_Diagnostic_WFM
             Chart1.PrimaryXAxis.ValueType = ChartValueType.DateTime
 
             'Selected Start Date
-            Dim startDate As DateTime = CType(StartDT_Text.Text, DateTime)
+            Dim startDate As DateTime
 
             'Selected End Date
-            Dim endDate As DateTime = CType(EndDT_Text.Text, DateTime)
+            Dim endDate As DateTime
 
             If (StartDT_Text.Text <> "") Then
                 startDate = CType(StartDT_Text.Text, DateTime)
@@ -337,7 +337,7 @@ Partial Class Graph_Diagnostic_WFM
         Try
             Dim STTime As DateTime
             Dim EndTime As DateTime
-            Dim CultureInfo As String = Request.UserLanguages(0)
+            Dim CultureInfo As String = If(Request.UserLanguages IsNot Nothing, Request.UserLanguages(0), "")
 
             If (CultureInfo.Contains("-") = True) Then
                 STTime = DateTime.Parse(StartDate, New CultureInfo(CultureInfo))
@@ -445,6 +445,7 @@ Partial Class Graph_Diagnostic_WFM
             Chart1.Series.EndUpdate()
 
         Catch ex As Exception
+            Chart1.Series.EndUpdate()
             'Log fatal error at the global level
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
@@ -556,6 +557,7 @@ Partial Class Graph_Diagnostic_WFM
             Chart1.Series.EndUpdate()
 
         Catch ex As Exception
+            Chart1.Series.EndUpdate()
             'Log fatal error at the global level
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
@@ -667,6 +669,7 @@ Partial Class Graph_Diagnostic_WFM
             Chart1.Series.EndUpdate()
 
         Catch ex As Exception
+            Chart1.Series.EndUpdate()
             'Log fatal error at the global level
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
@@ -775,6 +778,7 @@ Partial Class Graph_Diagnostic_WFM
             Chart1.Series.EndUpdate()
 
         Catch ex As Exception
+            Chart1.Series.EndUpdate()
             'Log fatal error at the global level
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
@@ -847,7 +851,7 @@ Partial Class Graph_Diagnostic_WFM
 
                     If (DataType = "LSC") Then
                         If (Log_CheckBox.Checked = True) Then
-                            If (Node_DataTable.Rows(cnt)(1) = 0) Then
+                            If (Node_DataTable.Rows(cnt)(1) Is DBNull.Value) OrElse (Node_DataTable.Rows(cnt)(1) = 0) Then
                                 Continue For
                             End If
                         End If
@@ -857,7 +861,7 @@ Partial Class Graph_Diagnostic_WFM
                         dblValue = Node_DataTable.Rows(cnt)(1)
                     ElseIf (DataType = "HSC") Then
                         If (Log_CheckBox.Checked = True) Then
-                            If (Node_DataTable.Rows(cnt)(2) = 0) Then
+                            If (Node_DataTable.Rows(cnt)(2) Is DBNull.Value) OrElse (Node_DataTable.Rows(cnt)(2) = 0) Then
                                 Continue For
                             End If
                         End If
@@ -867,7 +871,7 @@ Partial Class Graph_Diagnostic_WFM
                         dblValue = Node_DataTable.Rows(cnt)(2)
                     ElseIf (DataType = "DOORSWITCH") Then
                         If (Log_CheckBox.Checked = True) Then
-                            If (Node_DataTable.Rows(cnt)(3) = 0) Then
+                            If (Node_DataTable.Rows(cnt)(3) Is DBNull.Value) OrElse (Node_DataTable.Rows(cnt)(3) = 0) Then
                                 Continue For
                             End If
                         End If
@@ -877,7 +881,7 @@ Partial Class Graph_Diagnostic_WFM
                         dblValue = Node_DataTable.Rows(cnt)(3)
                     ElseIf (DataType = "TEMPERATURE") Then
                         If (Log_CheckBox.Checked = True) Then
-                            If (Node_DataTable.Rows(cnt)(4) = 0) Then
+                            If (Node_DataTable.Rows(cnt)(4) Is DBNull.Value) OrElse (Node_DataTable.Rows(cnt)(4) = 0) Then
                                 Continue For
                             End If
                         End If
@@ -887,7 +891,7 @@ Partial Class Graph_Diagnostic_WFM
                         dblValue = Node_DataTable.Rows(cnt)(4)
                     ElseIf (DataType = "NODEID") Then
                         If (Log_CheckBox.Checked = True) Then
-                            If (Node_DataTable.Rows(cnt)(4) = 0) Then
+                            If (Node_DataTable.Rows(cnt)(6) Is DBNull.Value) OrElse (Node_DataTable.Rows(cnt)(6) = 0) Then
                                 Continue For
                             End If
                         End If
@@ -1445,7 +1449,7 @@ Partial Class Graph_Diagnostic_WFM
                 SelectedValue = e.Item.Text
             End If
 
-            Dim CultureInfo As String = Request.UserLanguages(0)
+            Dim CultureInfo As String = If(Request.UserLanguages IsNot Nothing, Request.UserLanguages(0), "")
             Dim startDT As String = StartDT_Text.Text
             Dim endDt As String = EndDT_Text.Text
 
@@ -1466,7 +1470,8 @@ Partial Class Graph_Diagnostic_WFM
                 EndTime = DateTime.Parse(endDt)
             End If
 
-            StartDT_Text.Text = EndTime.AddDays(0 - SelectedValue)
+            STTime = EndTime.AddDays(0 - SelectedValue)
+            StartDT_Text.Text = STTime
 
             If STTime.CompareTo(EndTime) = 1 Then
                 UpdateGraph = False
@@ -1668,7 +1673,7 @@ Partial Class Graph_Diagnostic_WFM
         End If
 
         If SelectedNodeID_TextBox.Text <> "" Then
-            If SelectedNodeID_TextBox.Text.Contains(StartNodeID_DropDownList.Text.Split("-")(0)) Then
+            If Array.IndexOf(SelectedNodeID_TextBox.Text.Split(","c), StartNodeID_DropDownList.Text.Split("-")(0)) >= 0 Then
                 Exit Sub
             End If
             SelectedNodeID_TextBox.Text = SelectedNodeID_TextBox.Text & "," & StartNodeID_DropDownList.Text.Split("-")(0)
@@ -1692,7 +1697,7 @@ Partial Class Graph_Diagnostic_WFM
     Protected Overrides Sub InitializeCulture()
         MyBase.InitializeCulture()
         'Setup the cultural attribute to the correct culture specified for the node.
-        Dim UserLanguageFromBrowser As String = Request.UserLanguages(0)
+        Dim UserLanguageFromBrowser As String = If(Request.UserLanguages IsNot Nothing, Request.UserLanguages(0), "")
         If UserLanguageFromBrowser <> "" Then
             globalObject.SetCulture(UserLanguageFromBrowser, UserLanguageFromBrowser)
         End If
@@ -1702,7 +1707,7 @@ Partial Class Graph_Diagnostic_WFM
     ''' close the calender after selecting start date
     ''' </summary>
     Protected Sub StartCalendar_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles StartCalendar.SelectionChanged
-        StartDT_Text.Text = Convert.ToDateTime(StartCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        StartDT_Text.Text = StartCalendar.SelectedDate.ToShortDateString()
         StartCalendar.Visible = False
     End Sub
 
@@ -1722,7 +1727,7 @@ Partial Class Graph_Diagnostic_WFM
     ''' close the end calender
     ''' </summary>
     Protected Sub EndCalendar_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles EndCalendar.SelectionChanged
-        EndDT_Text.Text = Convert.ToDateTime(EndCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        EndDT_Text.Text = EndCalendar.SelectedDate.ToShortDateString()
         EndCalendar.Visible = False
     End Sub
 
