@@ -299,7 +299,7 @@ Partial Class Graph_Diagnostic_WSTM
             End If
             ' A culture name such as "en-GB" parses with that culture. A bare language such as
             ' "en" falls back to the thread culture.
-            Dim UserCulture1 As String = Request.UserLanguages(0) 'gets the user language
+            Dim UserCulture1 As String = If(Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0, Request.UserLanguages(0), "") 'gets the user language
             StartDate = StartDT_Text.Text
             EndDate = EndDT_Text.Text
 
@@ -324,9 +324,8 @@ Partial Class Graph_Diagnostic_WSTM
             StartDT_Text.Text = DT1.AddDays(-Days)
 
 
-            ' DT still holds the start date from before this change, so the graph is suppressed
-            ' only when that earlier start was after the end.
-            If (DT.CompareTo(DT1) = 1) Then
+            ' The graph is suppressed only when the new start is after the end.
+            If (DT1.AddDays(-Days).CompareTo(DT1) = 1) Then
                 UpdateGraph = False
             End If
 
@@ -387,7 +386,7 @@ Partial Class Graph_Diagnostic_WSTM
             If SelectedNodeID_TextBox.Text <> "" Then
 
                 'Provide fix to add Start to the list only once
-                If SelectedNodeID_TextBox.Text.Contains(StartNodeID_DropDownList.Text.Split(CChar("-"))(0)) Then
+                If SelectedNodeID_TextBox.Text.Split(","c).Contains(StartNodeID_DropDownList.Text.Split(CChar("-"))(0)) Then
 
                 Else
                     SelectedNodeID_TextBox.Text = SelectedNodeID_TextBox.Text + "," + StartNodeID_DropDownList.Text.Split(CChar("-"))(0)
@@ -417,7 +416,7 @@ Partial Class Graph_Diagnostic_WSTM
         Dim userCulture As String = ""
         ' UserLanguages is Nothing when the request has no Accept-Language header.
         If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 Then
-            userCulture = Request.UserLanguages(0) 'gets the user language
+            userCulture = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0)) 'gets the user language
         End If
 
         If userCulture <> "" Then
@@ -430,8 +429,8 @@ Partial Class Graph_Diagnostic_WSTM
     End Sub
 
     Protected Sub StartCalendar_SelectionChanged(sender As Object, e As EventArgs) Handles StartCalendar.SelectionChanged
-        ' The calendar writes M/dd/yyyy in the en-US format, whatever the user's culture is.
-        StartDT_Text.Text = (Convert.ToDateTime(StartCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy"))
+        ' The calendar writes a short date in the current culture, set from the browser.
+        StartDT_Text.Text = StartCalendar.SelectedDate.ToShortDateString()
         StartCalendar.Visible = False
     End Sub
 
@@ -444,7 +443,7 @@ Partial Class Graph_Diagnostic_WSTM
     End Sub
 
     Protected Sub EndCalendar_SelectionChanged(sender As Object, e As EventArgs) Handles EndCalendar.SelectionChanged
-        EndDT_Text.Text = (Convert.ToDateTime(EndCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy"))
+        EndDT_Text.Text = EndCalendar.SelectedDate.ToShortDateString()
         EndCalendar.Visible = False
     End Sub
 
@@ -624,7 +623,7 @@ Partial Class Graph_Diagnostic_WSTM
             Dim EndDT As DateTime
 
             Try
-                UserCulture1 = Request.UserLanguages(0) 'gets the user language
+                UserCulture1 = If(Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0, Request.UserLanguages(0), "") 'gets the user language
 
                 If (UserCulture1.Contains("-")) Then
                     StDate = DateTime.Parse(StartDate, New CultureInfo(UserCulture1))
@@ -696,7 +695,7 @@ Partial Class Graph_Diagnostic_WSTM
                     ' GetData returns the series name through tempStr, taken from column 4 of the
                     ' last row it kept. If log scale drops every row, tempStr stays empty and the
                     ' name becomes "12-", for example.
-                    Dim modelDataTable = GetData(NodeIdList_int, StartDT_Text.Text, EndDT_Text.Text, tempStr, filteredData)
+                    Dim modelDataTable = GetData(NodeIdList_int, StDate.ToString(), EndDT.ToString(), tempStr, filteredData)
 
                     ' The series name has the form "NodeID-name". ContainsSeries matches on it, so
                     ' a node that appears twice in the list is drawn only once.
@@ -729,12 +728,13 @@ Partial Class Graph_Diagnostic_WSTM
                     End If
                 Next
 
-                Chart1.Series.EndUpdate()
             Catch ex As Exception
 
                 globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName) 
                 ErrorDisplay_Label.Text = globalObject.Error_Message
 
+            Finally
+                Chart1.Series.EndUpdate()
             End Try
         End If
     End Sub
@@ -749,10 +749,10 @@ Partial Class Graph_Diagnostic_WSTM
                 Chart1.PrimaryYAxis.RangeType = ChartAxisRangeType.Auto
             Else
                 Chart1.PrimaryYAxis.RangeType = ChartAxisRangeType.Set
-                ' The interval is Max/10 whatever Min is. For example, Min 0 and Max 500 give
+                ' The interval is a tenth of the span from Min to Max. For example, Min 0 and Max 500 give
                 ' steps of 50. Empty or non-numeric boxes make CDbl throw, and the error is shown
                 ' in the label.
-                Chart1.PrimaryYAxis.Range = New Syncfusion.Windows.Forms.Chart.MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), CDbl(Max_TextBox.Text) / 10)
+                Chart1.PrimaryYAxis.Range = New Syncfusion.Windows.Forms.Chart.MinMaxInfo(CDbl(Min_TextBox.Text), CDbl(Max_TextBox.Text), (CDbl(Max_TextBox.Text) - CDbl(Min_TextBox.Text)) / 10)
             End If
         Catch ex As Exception
 
@@ -767,8 +767,8 @@ Partial Class Graph_Diagnostic_WSTM
 
 
             ' The strings convert with the current thread culture, which InitializeCulture sets.
-            ' AddNode passes the date text boxes here, so the range starts and ends at 00:00 of
-            ' those dates, and the time dropdowns do not affect it.
+            ' AddNode passes the parsed start and end times here, so the range keeps the
+            ' selected hours.
             Dim StDate As DateTime = StartDate
             Dim EndDT As DateTime = EndDate
 
