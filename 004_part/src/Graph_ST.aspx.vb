@@ -308,7 +308,7 @@ Public Class Graph_ST
 
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
-            Return True
+            Return False
 
         End Try
     End Function
@@ -333,7 +333,7 @@ Public Class Graph_ST
             Dim TempStartDate As DateTime
             Dim TempEndDate As DateTime
             Dim CultureString As String
-            CultureString = Request.UserLanguages(0)
+            CultureString = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             If (CultureString.Contains("-")) Then
                 TempStartDate = DateTime.Parse(StartDate, New CultureInfo(CultureString))
             Else
@@ -394,7 +394,7 @@ Public Class Graph_ST
 
                     Dim ReadingString As String = ""
 
-                    NodeDescriptionString = Device_Description(NodeID1)
+                    If Not Device_Description.TryGetValue(NodeID1, NodeDescriptionString) Then NodeDescriptionString = ""
 
                     If DeviceNodeBinding = 0 Then
                         ReadingString = "InletTemp"
@@ -468,13 +468,13 @@ Public Class Graph_ST
                 Next
             Next
 
-            Chart1.Series.EndUpdate()
-
             globalObject.Log("Exit AddNode()", "TALVITRAWebApp", ModuleName)
 
         Catch ex As Exception
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
+        Finally
+            Chart1.Series.EndUpdate()
         End Try
     End Sub
 #End Region
@@ -916,7 +916,7 @@ Public Class Graph_ST
                 Intselectdays = CInt(e.Item.Text)
             End If
 
-            CultureString = Request.UserLanguages(0)
+            CultureString = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             If (CultureString.Contains("-")) Then
                 TempStartDate = DateTime.Parse(StartD, New CultureInfo(CultureString))
             Else
@@ -934,8 +934,14 @@ Public Class Graph_ST
 
 
             ' to set update graph variable to false when TempStartdate greater than TempEndDate
-            If (TempStartDate.CompareTo(TempEndDate) = 1) Then
+            If (TempEndDate.AddDays(0 - Intselectdays).CompareTo(TempEndDate) = 1) Then
                 UpdateGraph = False
+            End If
+
+            If UpdateGraph Then
+                Me.ClearAllGraph()
+                Me.UpdateChartUserSettings()
+                Me.AddNode(StartDT_Text.Text & " " & StartTime_DropDownList.SelectedValue, EndDT_Text.Text & " " & EndTime_DropDownList.SelectedValue)
             End If
 
         Catch ex As Exception
@@ -996,7 +1002,7 @@ Public Class Graph_ST
         End If
 
         If SelectedNodeID_TextBox.Text <> "" Then
-            If Not SelectedNodeID_TextBox.Text.Contains(StartNodeID_DropDownList.Text.Split("-"c)(0)) Then
+            If Array.IndexOf(SelectedNodeID_TextBox.Text.Split(","c), StartNodeID_DropDownList.Text.Split("-"c)(0)) < 0 Then
                 SelectedNodeID_TextBox.Text = SelectedNodeID_TextBox.Text & "," & StartNodeID_DropDownList.Text.Split("-"c)(0)
             Else
                 Exit Sub
@@ -1030,7 +1036,7 @@ Public Class Graph_ST
             Dim TempStartDate As DateTime
             Dim TempEndDate As DateTime
             Dim CultureString As String
-            CultureString = Request.UserLanguages(0)
+            CultureString = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             If (CultureString.Contains("-")) Then
                 TempStartDate = DateTime.Parse(StartDate, New CultureInfo(CultureString))
             Else
@@ -1085,6 +1091,8 @@ Public Class Graph_ST
             PageContext.Response.Flush() : PageContext.Response.SuppressContent = True
             PageContext.Response.End()
 
+        Catch ex As System.Threading.ThreadAbortException
+            Throw
         Catch ex As Exception
             ErrorDisplay_Label.Text = globalObject.Error_Message
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
@@ -1095,7 +1103,8 @@ Public Class Graph_ST
 
     Protected Overrides Sub InitializeCulture()
         MyBase.InitializeCulture()
-        Dim CultureString As String = Request.UserLanguages(0)
+        Dim CultureString As String = ""
+        If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 Then CultureString = Request.UserLanguages(0)
         If CultureString <> "" Then
             globalObject.SetCulture(CultureString, CultureString)
         End If
@@ -1109,7 +1118,7 @@ Public Class Graph_ST
     End Sub
 
     Protected Sub StartCalendar_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartCalendar.SelectionChanged
-        StartDT_Text.Text = Convert.ToDateTime(CObj(StartCalendar.SelectedDate), CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        StartDT_Text.Text = StartCalendar.SelectedDate.ToShortDateString()
         StartCalendar.Visible = False
     End Sub
 
@@ -1122,7 +1131,7 @@ Public Class Graph_ST
     End Sub
 
     Protected Sub EndCalendar_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndCalendar.SelectionChanged
-        EndDT_Text.Text = Convert.ToDateTime(CObj(EndCalendar.SelectedDate), CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        EndDT_Text.Text = EndCalendar.SelectedDate.ToShortDateString()
         EndCalendar.Visible = False
     End Sub
 
