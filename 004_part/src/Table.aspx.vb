@@ -124,7 +124,7 @@ Public Class Table
 
                 ' A tag with a region, such as "de-DE", parses with that culture. A bare language
                 ' tag falls back to the thread culture that InitializeCulture set.
-                Dim useLanguage As String = Request.UserLanguages(0)
+                Dim useLanguage As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
                 Dim StartdateTime, EndDateTime As Date
                 If useLanguage.Contains("-") Then
                     StartdateTime = Date.Parse(stringDateTime, New CultureInfo(useLanguage))
@@ -280,7 +280,7 @@ Public Class Table
             End If
 
             'Convert the datetime starting from user input to that of default system
-            useLanguage = Request.UserLanguages(0)
+            useLanguage = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
             stringDateTime = StartDT_Text.Text
             stringEndDateTime = EndDT_Text.Text
 
@@ -296,11 +296,12 @@ Public Class Table
             Else
                 EndDateTime = Date.Parse(stringEndDateTime)
             End If
-            StartDT_Text.Text = EndDateTime.AddDays(-nDay)
+            Dim newStartDateTime As Date = EndDateTime.AddDays(-nDay)
+            StartDT_Text.Text = newStartDateTime
 
-            ' CompareTo returns 1 when the start parsed before the change is later than the end.
+            ' CompareTo returns 1 when the new start is later than the end.
             ' Only otherwise is the grid reloaded with the new start.
-            If currentDateTime.CompareTo(EndDateTime) = 1 Then
+            If newStartDateTime.CompareTo(EndDateTime) = 1 Then
             Else
                 Page_Load(sender, e)
             End If
@@ -311,7 +312,10 @@ Public Class Table
     End Sub
 
     Protected Sub AddNode_Button_Click(ByVal sender As Object, ByVal e As EventArgs) Handles AddNode_Button.Click
+        If StartNodeID_DropDownList.Text = "Select" Then Exit Sub
+
         If SelectedNodeID_TextBox.Text <> "" Then
+            If New List(Of String)(SelectedNodeID_TextBox.Text.Split(",")).Contains(StartNodeID_DropDownList.Text.Split("-")(0)) Then Exit Sub
             ' Keeps the text before the first "-" of an "ID-description" item, so hyphens inside
             ' the description do not matter.
             SelectedNodeID_TextBox.Text = SelectedNodeID_TextBox.Text & "," & StartNodeID_DropDownList.Text.Split("-")(0)
@@ -434,11 +438,12 @@ Public Class Table
             ' .xls.
             Context.Response.ContentType = "text/csv"
             Context.Response.AppendHeader("Content-Disposition", "attachment; filename=TALVITRATableHistory.xls")
-            ' Response.End stops the request by raising ThreadAbortException. The Catch below sees
-            ' it, and the exception is raised again after the Catch, so the exit log line is not
-            ' reached after a normal export.
+            ' Response.End stops the request by raising ThreadAbortException. The first Catch below
+            ' raises it again, so the exit log line is not reached after a normal export.
             Context.Response.Flush() : Context.Response.SuppressContent = True
             Context.Response.End()
+        Catch ex As System.Threading.ThreadAbortException
+            Throw
         Catch ex As Exception
             ErrorDisplay_Label.Text = globalObject.Error_Message
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
@@ -487,7 +492,8 @@ Public Class Table
         MyBase.InitializeCulture()
 
         Dim useLanguage As String
-        useLanguage = Request.UserLanguages(0)
+        useLanguage = ""
+        If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 Then useLanguage = Request.UserLanguages(0)
         If (useLanguage <> "") Then
             globalObject.SetCulture(useLanguage, useLanguage)
         End If
@@ -543,9 +549,13 @@ Public Class Table
     End Sub
 
     Protected Sub StartCalendar_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles StartCalendar.SelectionChanged
-        ' The picked date is written as M/dd/yyyy in en-US form, with no time part. The hour comes
-        ' from the time list.
-        StartDT_Text.Text = Convert.ToDateTime(StartCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        ' The picked date is written as a short date in the culture Update parses with, with no
+        ' time part. The hour comes from the time list.
+        If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 AndAlso Request.UserLanguages(0).Contains("-") Then
+            StartDT_Text.Text = StartCalendar.SelectedDate.ToString("d", New CultureInfo(Request.UserLanguages(0)))
+        Else
+            StartDT_Text.Text = StartCalendar.SelectedDate.ToString("d")
+        End If
         StartCalendar.Visible = False
     End Sub
 
@@ -561,7 +571,7 @@ Public Class Table
     End Sub
 
     Protected Sub EndCalendar_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles EndCalendar.SelectionChanged
-        EndDT_Text.Text = Convert.ToDateTime(EndCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        EndDT_Text.Text = EndCalendar.SelectedDate.ToShortDateString()
         EndCalendar.Visible = False
     End Sub
 

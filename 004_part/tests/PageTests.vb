@@ -66,8 +66,20 @@ Public Class PageTests
         Dim page = Body(site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{Field & "StartCalendarImageBtn.x", "5"}, {Field & "StartCalendarImageBtn.y", "5"}}))
         Dim day = Regex.Match(page, "__doPostBack\('ctl00\$ContentPlaceHolder1\$StartCalendar','(\d+)'\)").Groups(1).Value
         page = Body(site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{"__EVENTTARGET", Field & "StartCalendar"}, {"__EVENTARGUMENT", day}}, html:=page))
-        Assert.Equal(New DateTime(2000, 1, 1).AddDays(CInt(day)).ToString("M/dd/yyyy"), startDate(page))
+        Assert.Equal(New DateTime(2000, 1, 1).AddDays(CInt(day)).ToString("d", New Globalization.CultureInfo("en-US")), startDate(page))
         Assert.DoesNotContain("id=""ctl00_ContentPlaceHolder1_StartCalendar""", page)
+        ' A browser that writes the day first reads the picked date back the same way, so the range holds today's reading.
+        AddNode(4104, "Vat", "TALVITRA") : AddReadings(4104, {31.5})
+        site.Client.DefaultRequestHeaders.Remove("Accept-Language") : site.Client.DefaultRequestHeaders.Add("Accept-Language", "de-DE")
+        Try
+            page = Body(site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{Field & "StartCalendarImageBtn.x", "5"}, {Field & "StartCalendarImageBtn.y", "5"}}))
+            day = Regex.Match(page, "__doPostBack\('ctl00\$ContentPlaceHolder1\$StartCalendar','(\d+)'\)").Groups(1).Value
+            page = Body(site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{"__EVENTTARGET", Field & "StartCalendar"}, {"__EVENTARGUMENT", day}}, html:=page))
+            Assert.Equal(New DateTime(2000, 1, 1).AddDays(CInt(day)).ToString("d", New Globalization.CultureInfo("de-DE")), startDate(page))
+            Assert.Contains(">31,5<", Body(site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{"SelectedNodeID_TextBox", "4104"}}, "Update_Button", page)))
+        Finally
+            site.Client.DefaultRequestHeaders.Remove("Accept-Language") : site.Client.DefaultRequestHeaders.Add("Accept-Language", "en-US")
+        End Try
 
         page = Body(site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{"__EVENTTARGET", Field & "Menu1"}, {"__EVENTARGUMENT", "1"}}))
         Dim typed = site.PostBack("Table.aspx", New Dictionary(Of String, String) From {{"__EVENTTARGET", Field & "StartDT_Text"}, {"StartDT_Text", "12/1/2026"}}, html:=page)
