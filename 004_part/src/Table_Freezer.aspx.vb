@@ -101,7 +101,7 @@ Partial Public Class Table_Freezer
             Dim tempUserDT As String = StartDT_Text.Text & " " & StartTime_DropDownList.SelectedValue
             Dim tempEndDT As String = EndDT_Text.Text & " " & EndTime_DropDownList.SelectedValue
 
-            Dim cultureStr As String = Request.UserLanguages(0)
+            Dim cultureStr As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
 
             Dim startDt As DateTime
             ' A tag with a region, such as "de-DE", is parsed in that culture. A bare tag such as
@@ -135,9 +135,9 @@ Partial Public Class Table_Freezer
                 "' ORDER by NodeID ASC,[timestamp] DESC"
 
             Dim dt As DataTable = globalObject.GetDBSelectResult(strSQL, DataType)
-            ' With no rows the grid keeps its earlier binding. Export reads DataSource back, so
+            ' An empty result is bound as well, so the grid clears. Export reads DataSource back, so
             ' this is the table it writes.
-            If dt.Rows.Count > 0 Then
+            If dt IsNot Nothing Then
                 Me.GridGroupingControl_WFMTable.DataSource = dt
                 Me.GridGroupingControl_WFMTable.DataBind()
             End If
@@ -260,6 +260,8 @@ Partial Public Class Table_Freezer
             currentContext.Response.Flush() : currentContext.Response.SuppressContent = True
             currentContext.Response.End()
 
+        Catch ex As System.Threading.ThreadAbortException
+            ' Response.End ends the request with this exception.
         Catch ex As Exception
             globalObject.WriteToEventLog(ex.Message, EventLogEntryType.Error)
             ErrorDisplay_Label.Text = globalObject.Error_Message
@@ -384,7 +386,7 @@ Partial Public Class Table_Freezer
                 offset = CType(e.Item.Text, Integer)
             End If
 
-            Dim cultureStr As String = Request.UserLanguages(0)
+            Dim cultureStr As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
 
             StartDT_Text1 = StartDT_Text.Text
             EndDT_Text1 = EndDT_Text.Text
@@ -408,9 +410,9 @@ Partial Public Class Table_Freezer
             StartDT_Text.Text = EndDT.AddDays(-offset)
 
 
-            ' This compares the previous start, because the text was already changed above. If the
-            ' previous start was after the end, the new start is shown but not queried.
-            If (StartDT.CompareTo(EndDT) = 1) Then
+            ' This compares the new start with the end. If the new start is after the end, it is
+            ' shown but not queried.
+            If (EndDT.AddDays(-offset).CompareTo(EndDT) = 1) Then
                 Exit Sub
             End If
 
@@ -439,7 +441,7 @@ Partial Public Class Table_Freezer
         'add nodeID to nodeID list only if it is not already on the list
         If Not SelectedNodeID_TextBox.Text = "" Then
 
-            If (SelectedNodeID_TextBox.Text.Contains(StartNodeID_DropDownList.Text.Split("-"c)(0))) Then
+            If (Array.IndexOf(SelectedNodeID_TextBox.Text.Split(","c), StartNodeID_DropDownList.Text.Split("-"c)(0)) >= 0) Then
                 Exit Sub
             Else
                 SelectedNodeID_TextBox.Text = SelectedNodeID_TextBox.Text & "," & StartNodeID_DropDownList.Text.Split("-"c)(0)
@@ -462,7 +464,8 @@ Partial Public Class Table_Freezer
 
     Protected Overrides Sub InitializeCulture()
         MyBase.InitializeCulture()
-        Dim cultureStr As String = Request.UserLanguages(0)
+        Dim cultureStr As String = ""
+        If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 Then cultureStr = Request.UserLanguages(0)
 
         If Not cultureStr = "" Then
             Me.globalObject.SetCulture(cultureStr, cultureStr)
@@ -480,9 +483,9 @@ Partial Public Class Table_Freezer
 
     End Sub
     Protected Sub StartCalendar_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles StartCalendar.SelectionChanged
-        ' The date is written month-first in en-US form. Update parses it in the browser culture
-        ' when that tag has a region.
-        StartDT_Text.Text = Convert.ToDateTime(StartCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        ' The date is written in the short form of the current culture, like the default text set
+        ' in Page_Load. Update parses it in the browser culture.
+        StartDT_Text.Text = StartCalendar.SelectedDate.ToShortDateString()
         StartCalendar.Visible = False
     End Sub
     Protected Sub StartCalendarImageBtn_Click(ByVal sender As Object, ByVal e As EventArgs)
@@ -496,7 +499,7 @@ Partial Public Class Table_Freezer
 
     End Sub
     Protected Sub EndCalendar_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles EndCalendar.SelectionChanged
-        EndDT_Text.Text = Convert.ToDateTime(EndCalendar.SelectedDate, CultureInfo.GetCultureInfo("en-US")).ToString("M/dd/yyyy")
+        EndDT_Text.Text = EndCalendar.SelectedDate.ToShortDateString()
         EndCalendar.Visible = False
     End Sub
 
