@@ -14,6 +14,7 @@ Public Class CGlobal
 
     Public DataCountLimitForCompression As Integer = 2000
     Private ModuleName As String = "CGlobal.vb"
+    <ThreadStatic()> Private Shared InEventLogWrite As Boolean
 
     Structure NodeInfoAll
         Public NodeID As Integer
@@ -165,7 +166,14 @@ Public Class CGlobal
             End If
             appEventLog.Source = applicationName
             appEventLog.WriteEntry(Entry, EventType)
-            Log(Entry, "TALVITRAWebApp", "CGlobal")
+            If Not InEventLogWrite Then
+                InEventLogWrite = True
+                Try
+                    Log(Entry, "TALVITRAWebApp", "CGlobal")
+                Finally
+                    InEventLogWrite = False
+                End Try
+            End If
             Return True
         Catch
             Return False
@@ -184,7 +192,7 @@ Public Class CGlobal
             If Not (File.Exists(PathName)) Then
 
                 ' This does nothing when the folder already exists.
-                My.Computer.FileSystem.CreateDirectory("c:\TALVITRALog")
+                My.Computer.FileSystem.CreateDirectory("c:\WGRlog")
                 S = File.CreateText(PathName)
                 S.WriteLine(LogFileName + " Info-")
             Else
@@ -944,7 +952,7 @@ Public Class CGlobal
             OffsetStr = "WR.Reading5"
         End If
 
-        Dim strselectqueery As String = "SELECT * from (SELECT Top(1) " & OffsetStr & ", NSH.Temperature FROM [dbo].[WTRLastReadings] WR  JOIN [dbo].[WTRNode_status_and_Health] NSH ON NSH.Timestamp=WR.Timestamp " & " where WR.NodeID=" & DeviceID & " order by WR.[timestamp] desc " & " UNION SELECT Top(1) WR.Reading, NSH.Temperature FROM [dbo].[LastReadings] WR  JOIN [dbo].[WTRNode_status_and_Health] NSH ON NSH.Timestamp=WR.Timestamp " & " where WR.NodeID=" & DeviceID & " order by WR.[timestamp] desc ) as tmpTable"
+        Dim strselectqueery As String = "SELECT * from (SELECT * from (SELECT Top(1) " & OffsetStr & ", NSH.Temperature FROM [dbo].[WTRLastReadings] WR  JOIN [dbo].[WTRNode_status_and_Health] NSH ON NSH.Timestamp=WR.Timestamp " & " where WR.NodeID=" & DeviceID & " order by WR.[timestamp] desc ) as tmp1 " & " UNION SELECT * from (SELECT Top(1) WR.Reading, NSH.Temperature FROM [dbo].[LastReadings] WR  JOIN [dbo].[WTRNode_status_and_Health] NSH ON NSH.Timestamp=WR.Timestamp " & " where WR.NodeID=" & DeviceID & " order by WR.[timestamp] desc ) as tmp2 ) as tmpTable"
         Dim SQLConn As SqlConnection = Nothing
 
         Dim FlagFound As Boolean = False
@@ -1708,7 +1716,7 @@ Public Class CGlobal
             Dim temp As Decimal = (Convert.ToInt64(Reading)) >> 8
             Dim humidity As Integer
             If (temp >= &H8000) Then
-                temp = temp - &HFFFF
+                temp = temp - &H10000
             End If
             temp = temp / 10
             If (Not IsCelsius) Then
@@ -1773,7 +1781,7 @@ Public Class CGlobal
 
                 temp = (Convert.ToInt64(Reading)) >> 8
                 If (temp >= &H8000) Then
-                    temp = temp - &HFFFF
+                    temp = temp - &H10000
                 End If
                 temp = temp / 10
                 If Not IsCelsius Then

@@ -46,5 +46,6 @@ Public Class CGlobalTests
         Assert.Equal(72.3D, g.GetLoRaTempValue(185130D, True))
         Assert.Equal(-10D, g.GetLoRaTempValue(16751666D, True))
         Assert.Equal(50D, g.GetLoRaTempLimit(50D, False))
+        Assert.Equal(-10D, g.GetLoRaTempLimit(CDec(&HFF9C14), True))
     End Sub
 End Class
