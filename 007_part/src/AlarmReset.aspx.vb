@@ -31,8 +31,9 @@ Partial Public Class AlarmReset
 
             End Using
         Catch ex As Exception
-            ' Failures are only logged, and the grid is still rebound below.
+            ' Failures are logged and reported to the user, and the grid is still rebound below.
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
+            ClientScript.RegisterStartupScript(Me.GetType(), "AlarmResetFailed", "alert('Alarm reset failed. Alarms were not cleared.');", True)
         End Try
 
         GridView1.DataBind()
