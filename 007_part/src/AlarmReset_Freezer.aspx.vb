@@ -34,9 +34,10 @@ Public Class AlarmReset_Freezer
                 connection.Close()
             End Using
         Catch ex As Exception
-            ' A failure is only logged, and the grid below still rebinds, so the user sees the old
-            ' flags.
+            ' A failure is logged and then raised again, so the grid below is not rebound and the
+            ' user sees the error.
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
+            Throw
         End Try
 
         ' Rebinding makes the grid re-run its query, so the cleared flags show.
