@@ -161,7 +161,9 @@ Partial Class SiteSettings
 
         ' Click handlers run after Page_Load, so this clears only messages left from an earlier
         ' request. Errors set by the current click still show.
-        ErrorDisplay_Label.Text = ""
+        If IsPostBack Then
+            ErrorDisplay_Label.Text = ""
+        End If
     End Sub
 
     ''' <summary>
@@ -562,6 +564,7 @@ Partial Class SiteSettings
             End If
             ' For example, "2" with a unit item "in" is stored as "2 in".
             itemText = Trim(Me.WSTMCategoryName_TextBox.Text.Trim() + " " + Me.WSTMCatUnit_DropDownList.SelectedItem.Text)
+            cate = New System.Web.UI.WebControls.ListItem(itemText)
         End If
 
         'make sure no duplicates
