@@ -38,7 +38,7 @@ Public Class NodeStatusPage
 
         If e.TableCellIdentity.TableCellType = GridTableCellType.RecordFieldCell OrElse e.TableCellIdentity.TableCellType = GridTableCellType.AlternateRecordFieldCell Then
             Dim record2 As Record = e.TableCellIdentity.DisplayElement.ParentRecord
-            Dim devicedetail As String = record2.GetValue("NodeDetail")
+            Dim devicedetail As String = Convert.ToString(record2.GetValue("NodeDetail"))
 
             ' This is a case-sensitive substring test, so any NodeDetail containing "LoRa" counts.
             If devicedetail.Contains("LoRa") Then
