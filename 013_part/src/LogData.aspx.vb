@@ -24,13 +24,19 @@ Public Class LogData
             If QueryString = "NODECONFIG" Then
                 Dim strFile As System.IO.StreamReader
                 strFile = New System.IO.StreamReader("c:\\WGRlog\\NodeConfig_Trace.txt")
-                TextBox1.Text = strFile.ReadToEnd
-                strFile.Close()
+                Try
+                    TextBox1.Text = strFile.ReadToEnd
+                Finally
+                    strFile.Close()
+                End Try
             ElseIf QueryString = "SITESETTINGS" Then
                 Dim strFile As System.IO.StreamReader
                 strFile = New System.IO.StreamReader("c:\\WGRlog\\SiteSettings_Trace.txt")
-                TextBox1.Text = strFile.ReadToEnd
-                strFile.Close()
+                Try
+                    TextBox1.Text = strFile.ReadToEnd
+                Finally
+                    strFile.Close()
+                End Try
             End If
         Catch ex As Exception
 
