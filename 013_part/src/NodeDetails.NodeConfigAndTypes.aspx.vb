@@ -33,6 +33,7 @@ Partial Class NodeDetails
             "Order By NodeID"
 
         connection = Nothing
+        Dim tagFile As System.IO.StreamWriter = Nothing
         Try
             connection = New SqlConnection(TALVITRAConnectionstring)
             connection.Open()
@@ -43,7 +44,6 @@ Partial Class NodeDetails
             Dim WGRID As String
             Dim NodeID As Integer
             Dim unit As String
-            Dim tagFile As System.IO.StreamWriter
             Dim sb As StringBuilder
             Dim DeviceID As Long
             Dim LoRaMode As String
@@ -192,6 +192,9 @@ Partial Class NodeDetails
             connection.Close()
 
         Catch ex As Exception
+            If tagFile IsNot Nothing Then
+                tagFile.Close()
+            End If
             connection.Close()
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
@@ -272,6 +275,9 @@ Partial Class NodeDetails
             ThermoCoupleApproximationPoly.Add(ThermoCoupleApproximationPolyHEX8)
             ThermoCoupleApproximationPoly.Add(ThermoCoupleApproximationPolyHEX9)
             ThermoCoupleApproximationPoly.Add(ThermoCoupleApproximationPolyHEX10)
+        Else
+            ErrorDisplay_Label.Text = "Cold junction Temp must be within " + TemptureRangeStr + " C for Thermocouple calibration."
+            Return GainFactor
         End If
         'Correct for with exponential function, According to official NIST documentation
         CorrectionExpPolyHex1 = 0.1185976
@@ -652,7 +658,7 @@ Partial Class NodeDetails
             Responsitivity_CheckBox.Checked = False
             EnableResponsitivity(False)
         Else
-            WTRType_DropDownList.Enabled = True
+            WTRType_DropDownList.Enabled = Status
         End If
 
         ' Sub-channel fields show for WTR in LoRa mode 1 or for non-WTR in LoRa mode 2. This
