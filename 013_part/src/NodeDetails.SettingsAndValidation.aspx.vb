@@ -176,6 +176,9 @@ Partial Public Class NodeDetails
             VOffset_TextBox.Text = ""
             POffset_TextBox.Text = ""
             ColdJunction_TextBox.Text = ""
+            VOffset_TextBox.Enabled = Status
+            POffset_TextBox.Enabled = Status
+            ColdJunction_TextBox.Enabled = Status
         ElseIf Status = True Then
             VOffset_TextBox.Enabled = Status
             POffset_TextBox.Enabled = Status
@@ -276,12 +279,12 @@ Partial Public Class NodeDetails
     Protected Sub Next_Button_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Next_Button.Click
         globalObject.Log("Enter Next_Button_Click()", "TALVITRAWebApp", ModuleName)
         ErrorDisplay_Label.Text = ""
-        ' VB's Or does not short-circuit, so ValidateNodeData still runs and can set the error
-        ' label when the node ID is blank.
-        If NodeIDTextBox.Text = "" Or ValidateNodeData() = False Then
-            Return
-        End If
         Try
+            ' VB's Or does not short-circuit, so ValidateNodeData still runs and can set the error
+            ' label when the node ID is blank.
+            If NodeIDTextBox.Text = "" Or ValidateNodeData() = False Then
+                Return
+            End If
             Dim nodeIdStr As String = ""
 
             If LoRaCheckBox.Checked Then
@@ -327,20 +330,23 @@ Partial Public Class NodeDetails
             Dim TALVITRAString As String = "sp_GetNodeConfiguration"
 
             Dim conn As SqlConnection = New SqlConnection(System.Configuration.ConfigurationManager.ConnectionStrings("TALVITRADataConnectionString").ConnectionString)
-            conn.Open()
-
-            Dim cmd As SqlCommand = New SqlCommand(TALVITRAString, conn)
-            cmd.CommandType = CommandType.StoredProcedure
-
-            cmd.Parameters.AddWithValue("@DeviceType", nodeType)
-
-            Dim dr As SqlDataReader = cmd.ExecuteReader()
-
             Dim table1 As DataTable = New DataTable()
-            table1.Load(dr)
+            Try
+                conn.Open()
 
-            dr.Close()
-            conn.Close()
+                Dim cmd As SqlCommand = New SqlCommand(TALVITRAString, conn)
+                cmd.CommandType = CommandType.StoredProcedure
+
+                cmd.Parameters.AddWithValue("@DeviceType", nodeType)
+
+                Dim dr As SqlDataReader = cmd.ExecuteReader()
+
+                table1.Load(dr)
+
+                dr.Close()
+            Finally
+                conn.Close()
+            End Try
 
             Dim currentNodeListIDStr As String = ""
             Dim currentNodeListDetailStr As String = ""
@@ -480,8 +486,8 @@ Partial Public Class NodeDetails
     ''' </summary>
     Private Function ValidateNodeData() As Boolean
         If Precision_TextBox.Text <> "" Then
-            ' A precision above 3 is rejected.
-            If Int32.Parse(Precision_TextBox.Text) > 3 Then
+            ' A precision outside 0 to 3 is rejected.
+            If Int32.Parse(Precision_TextBox.Text) < 0 OrElse Int32.Parse(Precision_TextBox.Text) > 3 Then
                 ErrorDisplay_Label.Text = "The Decimal Precision must be a numeric value between 0 and 3."
                 Return False
             End If
@@ -684,6 +690,7 @@ Partial Public Class NodeDetails
             End If
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
+            Return True
         End Try
     End Function
 
