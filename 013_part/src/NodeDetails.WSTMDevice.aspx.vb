@@ -291,6 +291,7 @@ Inherits System.Web.UI.Page
             WSTMDeviceCMD.Parameters(("@Return")).Direction = ParameterDirection.ReturnValue
 
             SPDataReader = WSTMDeviceCMD.ExecuteReader()
+            SPDataReader.Close()
 
             ' A nonzero return is logged and shown, but the OPC tag update and dirty flags below
             ' still run.
