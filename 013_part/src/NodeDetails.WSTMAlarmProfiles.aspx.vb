@@ -53,13 +53,13 @@ Partial Public Class NodeDetails
                     NodeInfo1.Description = DBSelectReader.Item(1)
                     NodeInfo1.SampleRateSec = DBSelectReader.Item(2)
                     NodeInfo1.Units = DBSelectReader.Item(3)
-                    NodeInfo1.SMSAlarm = DBSelectReader.Item(21)
+                    NodeInfo1.SMSAlarm = DBSelectReader.Item(19)
                     ' NULL text columns become empty strings so the string fields never receive
                     ' DBNull. Precision uses -1 instead.
-                    If DBSelectReader.Item(22) Is System.DBNull.Value Then
+                    If DBSelectReader.Item(20) Is System.DBNull.Value Then
                         NodeInfo1.ExcursionLimit = ""
                     Else
-                        NodeInfo1.ExcursionLimit = DBSelectReader.Item(22)
+                        NodeInfo1.ExcursionLimit = DBSelectReader.Item(20)
                     End If
 
                     If DBSelectReader.Item(4) Is System.DBNull.Value Then
@@ -303,9 +303,13 @@ Partial Public Class NodeDetails
         ' of the current request.
         WSTMNewAlarmProfile = True
 
-        ' The new item's value comes from its position in the list, not from the database. With 3
-        ' items the new profile gets value "4".
-        Dim newItem As New ListItem(WSTMProfileName_TextBox.Text, (WSTMAlarmProfile_DropDownList.Items.Count + 1).ToString)
+        ' The new item's value is one more than the highest value in the list, not from the
+        ' database. With values 1, 2 and 5 the new profile gets value "6".
+        Dim newID As Integer = 0
+        For Each item As ListItem In WSTMAlarmProfile_DropDownList.Items
+            newID = Math.Max(newID, CInt(item.Value))
+        Next
+        Dim newItem As New ListItem(WSTMProfileName_TextBox.Text, (newID + 1).ToString)
 
         WSTMAlarmProfile_DropDownList.Items.Add(newItem)
         WSTMAlarmProfile_DropDownList.SelectedValue = newItem.Value
@@ -355,7 +359,10 @@ Partial Public Class NodeDetails
         Dim DeviceID As Integer
         Dim ProfileID As Integer
 
-        DeviceID = CInt(WSTMDeviceID_TextBox.Text)
+        If Not Integer.TryParse(WSTMDeviceID_TextBox.Text, DeviceID) Then
+            ErrorDisplay_Label.Text = "The Node ID must be a numeric value between 1 and 255."
+            Exit Sub
+        End If
         ProfileID = CInt(WSTMAlarmProfile_DropDownList.SelectedValue)
         ' Profile 1 is the default that devices fall back to, so it is never deleted.
         If ProfileID = 1 Then
@@ -363,10 +370,10 @@ Partial Public Class NodeDetails
             ErrorDisplay_Label.Text = "Default Profile cannot be deleted."
             Exit Sub
         Else
-            ' Both statements run in one batch, with the reassignment first so this device is
-            ' moved to the default before its profile row is removed. Only this device's
-            ' DeviceInfo row is reassigned.
-            DBCmd = " update DeviceInfo set AlarmProfileID = 1 where DeviceID = @DeviceID and AlarmProfileID = @ProfileID" &
+            ' Both statements run in one batch, with the reassignment first so devices are
+            ' moved to the default before their profile row is removed. Every DeviceInfo row
+            ' using the profile is reassigned.
+            DBCmd = " update DeviceInfo set AlarmProfileID = 1 where AlarmProfileID = @ProfileID" &
                     " delete AlarmProfiles where AlarmProfileID = @ProfileID"
         End If
 
@@ -381,14 +388,18 @@ Partial Public Class NodeDetails
             Dim DBSelectReader As SqlDataReader = DBSelectComm.ExecuteScalar()
             DBConn.Close()
         Catch ex As Exception
+            bSuccess = False
             DBConn.Close()
             globalObject.Log(ex.Message, "TALVITRAWebApp", ModuleName)
             ErrorDisplay_Label.Text = globalObject.Error_Message
         End Try
-        ' This runs whether or not the delete succeeded. The list must contain an item with value
-        ' 1, and the deleted profile's item is not removed from the list here.
-        WSTMAlarmProfile_DropDownList.SelectedValue = 1
-        UpdateWSTMAlarmProfileControls(CInt(WSTMAlarmProfile_DropDownList.SelectedValue))
+        ' This runs only when the delete succeeded. The list must contain an item with value
+        ' 1, and the deleted profile's item is removed from the list here.
+        If bSuccess Then
+            WSTMAlarmProfile_DropDownList.Items.Remove(WSTMAlarmProfile_DropDownList.Items.FindByValue(ProfileID.ToString))
+            WSTMAlarmProfile_DropDownList.SelectedValue = 1
+            UpdateWSTMAlarmProfileControls(CInt(WSTMAlarmProfile_DropDownList.SelectedValue))
+        End If
 
     End Sub
 
@@ -416,7 +427,7 @@ Partial Public Class NodeDetails
         ElseIf WSTMName_TextBox.Text = "" Then
             ErrorDisplay_Label.Text = "Please enter the node name."
             Return (False)
-        ElseIf IsNumeric(WSTMUpdateRate_TextBox.Text) AndAlso WSTMUpdateRate_TextBox.Text <= 0 Then
+        ElseIf Not IsNumeric(WSTMUpdateRate_TextBox.Text) OrElse WSTMUpdateRate_TextBox.Text < 1 OrElse WSTMUpdateRate_TextBox.Text > 65535 Then
             ErrorDisplay_Label.Text = "The sample rate must be a numeric value between 1 and 65535."
             Return (False)
         ElseIf Not IsNumeric(WSTMPressure_TextBox.Text) OrElse WSTMPressure_TextBox.Text < 0 Then
