@@ -62,11 +62,13 @@ Partial Public Class NodeDetails
             Dim i As Integer
 
             'for wstm excursion limit range setting
-            For i = 0 To 100
-                ' The list gets the 101 values 0 through 100 on every request, including
-                ' postbacks, because this runs before the IsPostBack check.
-                WSTMExcursionLimit_DropDownList.Items.Add(CStr(i))
-            Next
+            If (Not Page.IsPostBack) Then
+                For i = 0 To 100
+                    ' The list gets the 101 values 0 through 100 on the first request only;
+                    ' postbacks keep the items restored from view state.
+                    WSTMExcursionLimit_DropDownList.Items.Add(CStr(i))
+                Next
+            End If
 
             If (Not Page.IsPostBack) Then
                 'get the Device detail
@@ -592,14 +594,13 @@ Partial Public Class NodeDetails
                         End If
 
                         If (Not (POffset_TextBox.Text = "") Or Not (VOffset_TextBox.Text = "")) Then
-                            VOffset_TextBox.Text = ""
                             Offset_CheckBox.Checked = True
                             EnableOffset(True)
                         Else
                             Offset_CheckBox.Checked = False
                             EnableOffset(False)
                         End If
-                        WTRType_DropDownList.Text = strLoc(6).Split("="c)(1)
+                        WTRType_DropDownList.Text = strLoc(7).Split("="c)(1)
                     Else
                         Offset_CheckBox.Checked = False
                         EnableOffset(False)
