@@ -348,7 +348,6 @@ Partial Class NodeDetails
                                 EnableResponsitivity(True)
                             End If
                             If POffset_TextBox.Text <> "" Or VOffset_TextBox.Text <> "" Then
-                                VOffset_TextBox.Text = ""
                                 Offset_CheckBox.Checked = True
                                 EnableOffset(True)
                             Else
