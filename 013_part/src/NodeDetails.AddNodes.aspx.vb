@@ -557,6 +557,8 @@ Partial Public Class NodeDetails
 
                 If globalObject.IsNodeIDExists(NodeIDList(I)) Then
                     updateNodeID = True
+                Else
+                    updateNodeID = False
                 End If
                 If LoRaCheckBox.Checked Then
                     If LoRaMode_DropDown.SelectedIndex = 0 Then
@@ -597,9 +599,9 @@ Partial Public Class NodeDetails
                         NodeDescription = ""
                         globalObject.Log("NodeID " + NodeIDTextBox.Text + " updated.", "NodeConfig_Trace", "")
                     End If
-                    ' After the update branch the loop ends. At most one node is updated per call,
-                    ' and later IDs are neither updated nor inserted.
-                    Exit For
+                    ' After the update branch the loop moves on to the next ID, so the insert
+                    ' below is skipped for this one.
+                    Continue For
                 End If
                 ' Each node kind gets a default name from its own ID scheme.
                 If (NodeDescription = "") Then
