@@ -34,21 +34,21 @@ Partial Public Class NodeDetails
         ' Both the bare letter and the degree-sign form of each unit are accepted. Any other value
         ' leaves the boxes and labels unchanged.
         If WSTMUnit_DropDownList.SelectedValue = "F" Or WSTMUnit_DropDownList.SelectedValue = "°F" Then
-            WSTMInletMinGoodTemp_TextBox.Text = CStr((InletMinGood * 1.8) + 32)
-            WSTMInletMaxOOSTemp_TextBox.Text = CStr((InletMaxOOS * 1.8) + 32)
-            WSTMOutletMaxLeakingTemp_TextBox.Text = CStr((OutletMaxLeaking * 1.8) + 32)
-            WSTMOutletMaxGoodTemp_TextBox.Text = CStr((OutletMaxGood * 1.8) + 32)
-            WSTMOutletMaxOOSTemp_TextBox.Text = CStr((OutletMaxOOS * 1.8) + 32)
+            WSTMInletMinGoodTemp_TextBox.Text = ((InletMinGood * 1.8) + 32).ToString(System.Globalization.CultureInfo.InvariantCulture)
+            WSTMInletMaxOOSTemp_TextBox.Text = ((InletMaxOOS * 1.8) + 32).ToString(System.Globalization.CultureInfo.InvariantCulture)
+            WSTMOutletMaxLeakingTemp_TextBox.Text = ((OutletMaxLeaking * 1.8) + 32).ToString(System.Globalization.CultureInfo.InvariantCulture)
+            WSTMOutletMaxGoodTemp_TextBox.Text = ((OutletMaxGood * 1.8) + 32).ToString(System.Globalization.CultureInfo.InvariantCulture)
+            WSTMOutletMaxOOSTemp_TextBox.Text = ((OutletMaxOOS * 1.8) + 32).ToString(System.Globalization.CultureInfo.InvariantCulture)
             ' The headings follow the unit so the limits read in the unit they were just converted
             ' to.
             Label56.Text = "Inlet Temperature Limits (°F)"
             Label57.Text = "Outlet Temperature Limits (°F)"
         ElseIf WSTMUnit_DropDownList.SelectedValue = "C" Or WSTMUnit_DropDownList.SelectedValue = "°C" Then
-            WSTMInletMinGoodTemp_TextBox.Text = CStr((InletMinGood - 32) / 1.8)
-            WSTMInletMaxOOSTemp_TextBox.Text = CStr((InletMaxOOS - 32) / 1.8)
-            WSTMOutletMaxLeakingTemp_TextBox.Text = CStr((OutletMaxLeaking - 32) / 1.8)
-            WSTMOutletMaxGoodTemp_TextBox.Text = CStr((OutletMaxGood - 32) / 1.8)
-            WSTMOutletMaxOOSTemp_TextBox.Text = CStr((OutletMaxOOS - 32) / 1.8)
+            WSTMInletMinGoodTemp_TextBox.Text = ((InletMinGood - 32) / 1.8).ToString(System.Globalization.CultureInfo.InvariantCulture)
+            WSTMInletMaxOOSTemp_TextBox.Text = ((InletMaxOOS - 32) / 1.8).ToString(System.Globalization.CultureInfo.InvariantCulture)
+            WSTMOutletMaxLeakingTemp_TextBox.Text = ((OutletMaxLeaking - 32) / 1.8).ToString(System.Globalization.CultureInfo.InvariantCulture)
+            WSTMOutletMaxGoodTemp_TextBox.Text = ((OutletMaxGood - 32) / 1.8).ToString(System.Globalization.CultureInfo.InvariantCulture)
+            WSTMOutletMaxOOSTemp_TextBox.Text = ((OutletMaxOOS - 32) / 1.8).ToString(System.Globalization.CultureInfo.InvariantCulture)
             Label56.Text = "Inlet Temperature Limits (°C)"
             Label57.Text = "Outlet Temperature Limits (°C)"
         End If
