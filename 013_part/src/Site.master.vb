@@ -42,7 +42,7 @@ Partial Public Class MasterPage
                     sitename = IIf(DataReader(0) Is DBNull.Value, "", DataReader(0))
                     ' Modem_PhoneNum holds the device type list here. With several rows, the last
                     ' row's values win for both the site name and the device types.
-                    DeviceType = DataReader(1)
+                    DeviceType = IIf(DataReader(1) Is DBNull.Value, "", DataReader(1))
                 Loop
                 ' An empty list falls back to TALVITRA/WTR alone, with the leading semicolon the split
                 ' in UpdateMenu expects.
