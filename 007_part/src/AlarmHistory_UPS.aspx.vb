@@ -368,7 +368,7 @@ Partial Class AlarmHistory_UPS
             sqlstartDateTime = Me.EndDT_TextBox.Text & " " & Me.EndTime_DropDownList.SelectedValue
 
             ' This is the browser's first Accept-Language entry, e.g. "en-GB".
-            Dim currentlang As String = Request.UserLanguages(0)
+            Dim currentlang As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
 
             If currentlang.Contains("-") Then
 
@@ -536,7 +536,7 @@ Partial Class AlarmHistory_UPS
                 day = CInt(e.Item.Text)
             End If
 
-            Dim currentlang As String = Request.UserLanguages(0)
+            Dim currentlang As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
 
             StartDateTime_String = Me.StartDT_TextBox.Text
 
@@ -626,7 +626,7 @@ Partial Class AlarmHistory_UPS
         MyBase.InitializeCulture()
         ' UserLanguages is Nothing when the request has no Accept-Language header, and indexing it
         ' then throws.
-        Dim currentlang As String = Request.UserLanguages(0)
+        Dim currentlang As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
 
         If currentlang <> "" Then
             ' Runs before controls load, so the date parsing in Update and Menu1_MenuItemClick
