@@ -204,8 +204,8 @@ namespace PelvaRen.Dtos
                     ((_LCL == 0f) ? "0/0" : ((_LCL > 0f && _LCL <= 100f) ? _LCL.ToString() + "/100" :
                     (((int)_LCL & 0xFF).ToString() + "/" +
                         Math.Round((((string.Compare(Units, "F", true) == 0) || (string.Compare(Units, "°F", true) == 0)) ?
-                        ((decimal)32 + ((decimal)18 / 10) * ((decimal)(((int)_LCL >> 8) < 32768 ? (((int)_LCL >> 8)) : (((int)_LCL >> 8) - 65535)) / 10))
-                        : ((((int)_LCL >> 8) < 32768) ? (decimal)((int)_LCL >> 8) : (decimal)((int)_LCL >> 8) - 65535) / 10), 0).ToString()))
+                        ((decimal)32 + ((decimal)18 / 10) * ((decimal)(((int)_LCL >> 8) < 32768 ? (((int)_LCL >> 8)) : (((int)_LCL >> 8) - 65536)) / 10))
+                        : ((((int)_LCL >> 8) < 32768) ? (decimal)((int)_LCL >> 8) : (decimal)((int)_LCL >> 8) - 65536) / 10), 0).ToString()))
                         )
                     : LCL.ToString();
 
@@ -213,8 +213,8 @@ namespace PelvaRen.Dtos
                     ((_UCL == 0f) ? "0/0" : ((_UCL > 0f && _UCL <= 100f) ? _UCL.ToString() + "/100" :
                     (((int)_UCL & 0xFF).ToString() + "/" +
                        Math.Round((((string.Compare(Units, "F", true) == 0) || (string.Compare(Units, "°F", true) == 0)) ?
-                        ((decimal)32 + ((decimal)18 / 10) * ((decimal)(((int)_UCL >> 8) < 32768 ? (((int)_UCL >> 8)) : (((int)_UCL >> 8) - 65535)) / 10))
-                        : ((((int)_UCL >> 8) < 32768) ? (decimal)((int)_UCL >> 8) : (decimal)((int)_UCL >> 8) - 65535) / 10), 0).ToString()))
+                        ((decimal)32 + ((decimal)18 / 10) * ((decimal)(((int)_UCL >> 8) < 32768 ? (((int)_UCL >> 8)) : (((int)_UCL >> 8) - 65536)) / 10))
+                        : ((((int)_UCL >> 8) < 32768) ? (decimal)((int)_UCL >> 8) : (decimal)((int)_UCL >> 8) - 65536) / 10), 0).ToString()))
                         )
                     : UCL.ToString();
 
@@ -338,8 +338,8 @@ namespace PelvaRen.Dtos
                     ((_LCL == 0f) ? "0/0" : ((_LCL > 0f && _LCL <= 100f) ? _LCL.ToString()+"/100" :
                     (((int)_LCL & 0xFF).ToString() + "/" +
                         Math.Round((((string.Compare(Units, "F", true) == 0) || (string.Compare(Units, "°F", true) == 0)) ? 
-                        ((decimal)32 + ((decimal)18/10 )* ((decimal)(((int)_LCL >> 8) < 32768 ? (((int)_LCL >> 8)) : (((int)_LCL >> 8) - 65535)) / 10) )
-                        : ((((int)_LCL >> 8) < 32768) ? (decimal)((int) _LCL >> 8) : (decimal)((int)_LCL >> 8) - 65535)/10),0).ToString() ))
+                        ((decimal)32 + ((decimal)18/10 )* ((decimal)(((int)_LCL >> 8) < 32768 ? (((int)_LCL >> 8)) : (((int)_LCL >> 8) - 65536)) / 10) )
+                        : ((((int)_LCL >> 8) < 32768) ? (decimal)((int) _LCL >> 8) : (decimal)((int)_LCL >> 8) - 65536)/10),0).ToString() ))
                         )
                     : LCL.ToString();
 
@@ -347,8 +347,8 @@ namespace PelvaRen.Dtos
                     ((_UCL == 0f) ? "0/0" : ((_UCL > 0f && _UCL <= 100f) ? _UCL.ToString() + "/100" : 
                     (((int)_UCL & 0xFF).ToString() + "/" + 
                        Math.Round((((string.Compare(Units, "F", true) == 0) || (string.Compare(Units, "°F", true) == 0)) ?
-                        ((decimal)32 + ((decimal)18 / 10) * ((decimal)(((int)_UCL >> 8) < 32768 ? (((int)_UCL >> 8)) : (((int)_UCL >> 8) - 65535)) / 10))
-                        : ((((int)_UCL >> 8) < 32768) ? (decimal)((int)_UCL >> 8) : (decimal)((int)_UCL >> 8) - 65535) / 10), 0).ToString()))
+                        ((decimal)32 + ((decimal)18 / 10) * ((decimal)(((int)_UCL >> 8) < 32768 ? (((int)_UCL >> 8)) : (((int)_UCL >> 8) - 65536)) / 10))
+                        : ((((int)_UCL >> 8) < 32768) ? (decimal)((int)_UCL >> 8) : (decimal)((int)_UCL >> 8) - 65536) / 10), 0).ToString()))
                         )
                     : UCL.ToString();
 
