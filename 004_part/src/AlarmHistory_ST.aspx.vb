@@ -437,7 +437,7 @@ Partial Public Class AlarmHistory_ST
 
     Protected Sub StartCalendar_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartCalendar.SelectionChanged
         ' Calendar picks are written in the short date form of the culture used to read them back.
-        StartDT_Text.Text = StartCalendar.SelectedDate.ToString("d", GetClientDateCulture())
+        StartDT_Text.Text = StartCalendar.SelectedDate.ToShortDateString()
         StartCalendar.Visible = False
 
     End Sub
@@ -451,17 +451,9 @@ Partial Public Class AlarmHistory_ST
 
     End Sub
     Protected Sub EndCalendar_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndCalendar.SelectionChanged
-        EndDT_Text.Text = EndCalendar.SelectedDate.ToString("d", GetClientDateCulture())
+        EndDT_Text.Text = EndCalendar.SelectedDate.ToShortDateString()
         EndCalendar.Visible = False
     End Sub
-
-    Private Function GetClientDateCulture() As CultureInfo
-        If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 _
-            AndAlso Request.UserLanguages(0).Contains("-") Then
-            Return New CultureInfo(Request.UserLanguages(0))
-        End If
-        Return CultureInfo.CurrentCulture
-    End Function
     Protected Sub EndCalendarImageBtn_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         If EndCalendar.Visible Then
             EndCalendar.Visible = False

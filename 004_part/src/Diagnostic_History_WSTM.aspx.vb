@@ -415,7 +415,7 @@ Partial Public Class Diagnostic_History_WSTM
     ''' </summary>
     Protected Sub StartCalendar_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles StartCalendar.SelectionChanged
         ' The text is written as a short date in the culture that Update reads it with.
-        Me.StartDT_Text.Text = ToUserDateText(Me.StartCalendar.SelectedDate)
+        Me.StartDT_Text.Text = Me.StartCalendar.SelectedDate.ToShortDateString()
         Me.StartCalendar.Visible = False
     End Sub
 
@@ -434,20 +434,9 @@ Partial Public Class Diagnostic_History_WSTM
     ''' To set end date text based on the date picked from end date calendar
     ''' </summary>
     Protected Sub EndCalendar_SelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles EndCalendar.SelectionChanged
-        Me.EndDT_Text.Text = ToUserDateText(Me.EndCalendar.SelectedDate)
+        Me.EndDT_Text.Text = Me.EndCalendar.SelectedDate.ToShortDateString()
         Me.EndCalendar.Visible = False
     End Sub
-
-    ''' <summary>
-    ''' To write a date as a short date in the culture that Update parses it with
-    ''' </summary>
-    Private Function ToUserDateText(ByVal d As Date) As String
-        Dim langs() As String = Request.UserLanguages
-        If (langs IsNot Nothing AndAlso langs.Length > 0 AndAlso langs(0).Contains("-")) Then
-            Return d.ToString("d", New System.Globalization.CultureInfo(langs(0)))
-        End If
-        Return d.ToString("d")
-    End Function
 
     ''' <summary>
     ''' To show end date calendar on click of end popup button

@@ -551,11 +551,7 @@ Public Class Table
     Protected Sub StartCalendar_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles StartCalendar.SelectionChanged
         ' The picked date is written as a short date in the culture Update parses with, with no
         ' time part. The hour comes from the time list.
-        If Request.UserLanguages IsNot Nothing AndAlso Request.UserLanguages.Length > 0 AndAlso Request.UserLanguages(0).Contains("-") Then
-            StartDT_Text.Text = StartCalendar.SelectedDate.ToString("d", New CultureInfo(Request.UserLanguages(0)))
-        Else
-            StartDT_Text.Text = StartCalendar.SelectedDate.ToString("d")
-        End If
+        StartDT_Text.Text = StartCalendar.SelectedDate.ToShortDateString()
         StartCalendar.Visible = False
     End Sub
 
