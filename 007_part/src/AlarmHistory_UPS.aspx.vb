@@ -624,8 +624,8 @@ Partial Class AlarmHistory_UPS
     Protected Overrides Sub InitializeCulture()
 
         MyBase.InitializeCulture()
-        ' UserLanguages is Nothing when the request has no Accept-Language header, and indexing it
-        ' then throws.
+        ' UserLanguages is Nothing when the request has no Accept-Language header; the culture
+        ' then stays as it is.
         Dim currentlang As String = If(Request.UserLanguages Is Nothing, "", Request.UserLanguages(0))
 
         If currentlang <> "" Then
