@@ -481,7 +481,7 @@ Public Class NodeInfoClass
         Dim readingData As String = ""
         Dim cmdTextLastEngValue As String = ""
         If Duration <> 0 Then
-            Dim desiredTime As String = Convert.ToString(Now.AddHours(-Duration))
+            Dim desiredTime As String = Now.AddHours(-Duration).ToString("s")
             cmdTextLastEngValue = "SELECT TOP 1 NodeID, reading, Timestamp FROM Readings_EngValue WHERE (Timestamp >= '" & desiredTime & "') AND (NodeID = " & Convert.ToString(NodeID) & ") ORDER BY [Timestamp]"
         Else
             cmdTextLastEngValue = "SELECT TOP 1 NodeID, reading, Timestamp FROM Readings_EngValue WHERE (NodeID = " & Convert.ToString(NodeID) & ") ORDER BY [Timestamp] DESC"
@@ -560,7 +560,7 @@ Public Class NodeInfoClass
         Dim readingData4 As Double
         Dim readingData6 As String = ""
         If Duration <> 0 Then
-            Dim desiredTime As String = Convert.ToString(Now.AddHours(-Duration))
+            Dim desiredTime As String = Now.AddHours(-Duration).ToString("s")
             cmdTextLastEngValue = "SELECT TOP 1 NodeID, Reading1, Reading2, Reading5, Reading4, Timestamp FROM WTRReadings_EngValue WHERE (Timestamp >= '" & desiredTime & "') AND (NodeID = " & Convert.ToString(NodeID) & ") ORDER BY [Timestamp]"
         Else
             cmdTextLastEngValue = "SELECT TOP 1 NodeID, Reading1, Reading2, Reading5, Reading4, Timestamp FROM WTRReadings_EngValue WHERE (NodeID = " & Convert.ToString(NodeID) & ") ORDER BY [Timestamp] DESC"
@@ -613,7 +613,7 @@ Public Class NodeInfoClass
         Dim readingData3 As Double
         Dim readingData4 As Double
         If Duration <> 0 Then
-            Dim desiredTime As String = Convert.ToString(Now.AddHours(-Duration))
+            Dim desiredTime As String = Now.AddHours(-Duration).ToString("s")
             cmdTextLastEngValue = "SELECT TOP 1 NodeID, Reading3, Reading4, Reading5, Timestamp FROM WTR2Readings_EngValue WHERE (Timestamp >= '" & desiredTime & "') AND (NodeID = " & Convert.ToString(NodeID) & ") ORDER BY [Timestamp]"
         Else
             cmdTextLastEngValue = "SELECT TOP 1 NodeID, Reading3, Reading4, Reading5, Timestamp FROM WTR2Readings_EngValue WHERE (NodeID = " & Convert.ToString(NodeID) & ") ORDER BY [Timestamp] DESC"
@@ -661,7 +661,7 @@ Public Class NodeInfoClass
         Dim readingData2 As Double
         Dim readingData3 As Double
         If Duration <> 0 Then
-            Dim desiredTime As String = Convert.ToString(Now.AddHours(-Duration))
+            Dim desiredTime As String = Now.AddHours(-Duration).ToString("s")
             cmdTextLastEngValue = "SELECT TOP 1 NodeID, Reading1, Reading2, Reading3, Timestamp FROM WTRUPSReadings_EngValue WHERE (Timestamp >= '" & desiredTime & "') AND (NodeID = " & Convert.ToString(NodeID) & ") ORDER BY [Timestamp]"
         Else
             cmdTextLastEngValue = "SELECT TOP 1 NodeID, Reading1, Reading2, Reading3, Timestamp FROM WTRUPSReadings_EngValue WHERE (NodeID = " & Convert.ToString(NodeID) & ") ORDER BY [Timestamp] DESC"
@@ -999,11 +999,11 @@ Public Class NodeInfoClass
                 SQLDataReader = SQLCommand.ExecuteReader
                 ChannelList.Clear()
 
-                ' ns is reused across rows. Fields not assigned below carry over from the previous
-                ' row: TSCounter, the excursion counters and the humidity and temperature trip
-                ' flags. Writing ns into NodeList also replaces that node's own in-memory values
-                ' for those fields.
+                ' ns starts from the node's own in-memory entry, or a new one, so the fields not
+                ' assigned below (TSCounter, the excursion counters and the humidity and
+                ' temperature trip flags) keep that node's values across a reload.
                 While SQLDataReader.Read
+                    If NodeList.ContainsKey(SQLDataReader(0)) Then ns = NodeList(SQLDataReader(0)) Else ns = New NodeStructure
                     ns.Description = SQLDataReader(1)
                     ns.MinValue = SQLDataReader(2)
                     ns.MaxValue = SQLDataReader(3)

@@ -170,4 +170,25 @@ Public Class ServiceTests
         Assert.Equal("", check.CheckHTExceedance(humid, info, Nothing, site))
         Assert.Contains("70% exceeds upper limit of 60", check.CheckHTExceedance(humid, info, Nothing, site))
     End Sub
+
+    <Fact>
+    Public Sub AReloadKeepsEachNodesExcursionCountAndAReadingSinceSomeHoursIsFoundUnderADayFirstCulture()
+        Node(2170, "Room 2170", "C", -25, 5, 3, DBNull.Value, "Temperature", "TALVITRA", "TALVITRA")
+        Node(2171, "Room 2171", "C", -25, 5, 3, DBNull.Value, "Temperature", "TALVITRA", "TALVITRA")
+        Dim info As New Svc.NodeInfoClass
+        info.LoadNodeSettings()
+        info.Excursion_Counter(2170) = 2
+        info.UCL_Tripped(2171) = True   ' a trip clears ReadDB, so the next load reads every node again
+        info.LoadNodeSettings()
+        Assert.Equal({2, 0}, {info.Excursion_Counter(2170), info.Excursion_Counter(2171)})
+        ' A reading 5 hours back and one 1 hour back: the last 2 hours hold only the second
+        Sql("INSERT INTO Readings VALUES (DATEADD(hour, -5, getdate()), 2170, 9.5), (DATEADD(hour, -1, getdate()), 2170, 3.5)")
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-GB")
+        Try
+            Assert.StartsWith("TALVITRA - Room 2170:" & vbCrLf & "3.5C, ", info.GetReadings(2170, 2))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
 End Class
