@@ -215,9 +215,9 @@ Partial Class AlarmHistory_UPS
             Next
         Next
 
-        ' Drops the trailing comma. If no entry was appended, sb is empty and Remove(-1, 1) throws
-        ' ArgumentOutOfRangeException.
-        SelectedBatteryList_str = sb.ToString.Remove(sb.ToString.Length - 1, 1)
+        ' Drops the trailing comma. If no entry was appended, the list is empty and so is the node
+        ' list.
+        SelectedBatteryList_str = sb.ToString.TrimEnd(","c)
         NodeInfo1 = ""
 
         If (UPS_DropDownList.SelectedValue = "ALL") Then

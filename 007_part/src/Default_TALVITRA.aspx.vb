@@ -86,11 +86,12 @@ Partial Public Class Default_TALVITRA
             Using conn As SqlConnection = New SqlConnection(ConnectionString)
                 conn.Open()
 
-                SqlSelect = "SELECT   CASE WHEN (dbo.LastReadings.BatteryStatus <=@BatteryVoltageTripLimit) THEN 'TRUE' ELSE '' END AS BatteryExcursion from LastReadings where dbo.LastReadings.NodeID in (Select NodeID from Nodesettings where DeviceDetail='TALVITRA') "
+                SqlSelect = "SELECT   CASE WHEN (dbo.LastReadings.BatteryStatus <=@BatteryVoltageTripLimit) THEN 'TRUE' ELSE '' END AS BatteryExcursion from LastReadings where dbo.LastReadings.NodeID in (Select NodeID from Nodesettings where DeviceDetail='TALVITRA') ORDER BY BatteryExcursion DESC"
                 Dim cmd0 As New SqlCommand(SqlSelect, conn)
                 cmd0.Parameters.AddWithValue("@BatteryVoltageTripLimit", BatteryVoltageTripLimit)
-                ' ExecuteScalar reads the first column of the first row only. With no rows it
-                ' returns Nothing, which falls to the Else branch.
+                ' ExecuteScalar reads the first column of the first row only: the order puts a
+                ' low battery of any node first. With no rows it returns Nothing, which falls to
+                ' the Else branch.
                 If cmd0.ExecuteScalar = "TRUE" Then
                     globalObject.Log("BatteryExcursionDetect = TRUE", "TALVITRAWebApp", ModuleName)
                     Button1.BackColor = Drawing.Color.Red
@@ -106,9 +107,9 @@ Partial Public Class Default_TALVITRA
                 SqlSelect = "SELECT * FROM ExcursionDetect"
                 Dim cmd As New SqlCommand(SqlSelect, conn)
 
-                ' This check always sets BackColor, so its result overrides the battery colour
-                ' chosen above. Only the battery ToolTip carries through.
-                If cmd.ExecuteScalar = "TRUE" Then
+                ' An excursion turns the button red too. Without one, a red set for a low
+                ' battery above stays.
+                If cmd.ExecuteScalar = "TRUE" OrElse Button1.BackColor = Drawing.Color.Red Then
 
                     Button1.BackColor = Drawing.Color.Red
                     Button1.Text = "Alarm Status"
@@ -435,7 +436,8 @@ Partial Public Class Default_TALVITRA
             End If
 
             ' The branches set precedence: No Data, Inactive, Error, below LCL, above UCL, LoRa
-            ' humidity limits, low battery, then OK. Only the first match colours the row.
+            ' humidity limits, low battery, then OK. Only the first match colours the row; a LoRa
+            ' humidity node within its limits goes on to the low battery check.
             If rcd.GetValue("Timestamp").ToString = "" Then
                 deviceStatus = "No Data" 'vip node with no data row present
                 e.Style.BackColor = System.Drawing.Color.LightGray
@@ -483,7 +485,8 @@ Partial Public Class Default_TALVITRA
                         e.Style.CellValue = deviceStatus
                     End If
                 End If
-
+            End If
+            If deviceStatus <> "" Then
             ElseIf tempBatteryValue <> -1 And tempBatteryValue <= BatteryVoltageTripLimit Then 'low battery check
                 deviceStatus = "Low Battery"
                 e.Style.BackColor = System.Drawing.Color.Yellow

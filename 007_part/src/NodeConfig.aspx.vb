@@ -474,8 +474,8 @@ Partial Public Class NodeConfig
                         Fields = ImportData(rowCount).Trim().Split(vbTab)
                     End If
 
-                    ' LoRa IDs arrive in slash-separated form. Four parts select the old scheme,
-                    ' and any other count selects the new one. The export and the grid choose the
+                    ' LoRa IDs (NodeID and the DeviceID in column 12) arrive in slash-separated
+                    ' form. Four parts select the old scheme, and any other count selects the new one. The export and the grid choose the
                     ' scheme differently, by whether NodeDetail contains "Mode".
                     If Fields(0).Contains("/") Then
                         ' check LoRa Zone - Node scheme
@@ -483,9 +483,11 @@ Partial Public Class NodeConfig
                         If FieldOptions = 4 Then
                             ' old scheme
                             NodeID = globalObject.GetLoRaDBNodeID(Fields(0))
+                            Fields(12) = globalObject.GetLoRaDBNodeID(Fields(12))
                         Else
                             'new scheme
                             NodeID = globalObject.GetLoRaDBNodeID_NewScheme(Fields(0))
+                            Fields(12) = globalObject.GetLoRaDBNodeID_NewScheme(Fields(12))
                         End If
 
                     Else
@@ -550,6 +552,26 @@ Partial Public Class NodeConfig
                         Precision = "-1"
                     Else
                         Precision = Fields(13)
+                    End If
+
+                    ' The export writes a LoRa humidity row's limits as "humidity / temperature",
+                    ' the temperature in whole degrees of the row's units, and its excursion limits
+                    ' as "first / second". They are packed again as NodeDetails stores them: tenths
+                    ' of a degree Celsius above the low byte, and the second excursion limit above
+                    ' the low 16 bits. "0 / 0" is a stored 0.
+                    If NodeConfigDetail.Contains("LoRa") AndAlso NodeConfigDetail.Contains("Humidity") Then
+                        For Each c As Integer In {6, 7}
+                            If Fields(c).Contains("/") AndAlso Fields(c).Replace(" ", "") <> "0/0" Then
+                                Dim LimitTemp As Decimal = Val(Fields(c).Split("/")(1))
+                                If Not (Fields(3) = "C" Or Fields(3) = "°C") Then LimitTemp = (LimitTemp - CDec(32)) / 1.8
+                                Fields(c) = ((Decimal.ToInt32(Math.Round(LimitTemp * CDec(10), 0)) << 8) + CInt(Val(Fields(c).Split("/")(0)))).ToString()
+                            ElseIf Fields(c).Contains("/") Then
+                                Fields(c) = "0"
+                            End If
+                        Next
+                        If Fields(11).Contains("/") Then
+                            Fields(11) = ((CInt(Val(Fields(11).Split("/")(1))) << 16) + CInt(Val(Fields(11).Split("/")(0)))).ToString()
+                        End If
                     End If
 
                     If (NodeIDmatch) Then
@@ -940,12 +962,12 @@ Partial Public Class NodeConfig
                 cmd.Parameters.AddWithValue("@Return", ReturnCode)
                 cmd.Parameters("@Return").Direction = ParameterDirection.ReturnValue
                 Dim reader As SqlDataReader = cmd.ExecuteReader()
+                reader.Close()
                 ReturnCode = cmd.Parameters("@Return").Value
                 If (ReturnCode <> 0) Then
                     globalObject.Log("Error while adding Node data, Error#=" & ReturnCode, "TALVITRAWebApp", MainModule)
                     ErrorDisplay_Label.Text = globalObject.Error_Message
                 End If
-                reader.Close()
 
                 globalObject.Log("NodeID " & NodeInfoAll.DeviceID & " updated.", "NodeConfig_Trace", "")
 
@@ -974,12 +996,15 @@ Partial Public Class NodeConfig
         Dim UpLoadPath As String = "c:/WGRlog/Nodeconfiguration.xls"     ' Set file path on server
         Dim MyFile As HttpPostedFile = FileUpload1.PostedFile
 
-        ' Returns False when nothing was posted, when the file is empty, or when saving throws.
+        ' Returns False when nothing was posted, when the file is empty or over the limit, or when
+        ' saving throws.
         If MyFile Is Nothing = False And MyFile.ContentLength > 0 Then
             Dim FileName As String = Path.GetFileName(FileUpload1.PostedFile.FileName)
             Try
                 If (FileUpload1.PostedFile.ContentLength <= FileSizeLimitBytes) Then
                     FileUpload1.PostedFile.SaveAs(UpLoadPath)
+                Else
+                    Return False
                 End If
             Catch ex As Exception
                 Return False
@@ -1041,7 +1066,7 @@ Partial Public Class NodeConfig
                 While myReader.Read()
                     ' LoRa rows write NodeID and DeviceID in the form returned by the
                     ' GetLoRaNodeID functions rather than the stored integers. Humidity rows also
-                    ' convert LCL, UCL and the excursion pair.
+                    ' convert LCL, UCL and the excursion pair; the import packs them again.
                     If myReader(14).ToString().Contains("LoRa") Then
                         If myReader(14).ToString().Contains("Mode") Then
                             TmpNodeID = globalObject.GetLoRaNodeID_NewScheme((myReader(0)))

@@ -45,7 +45,7 @@ Public Class PageTests
             Assert.Equal(parts(1) & "|" & parts(2), r(12))
         Next
         Dim lora = Web7.Row(page, grid, 0, "lorahum")
-        Assert.Equal({"|0/0/27/96", "|48% / 74.2", "|64 / 78", "|42 / 72"}, {lora(1), lora(3), lora(8), lora(9)})
+        Assert.Equal({"White|0/0/27/96", "White|48% / 74.2", "White|64 / 78", "White|42 / 72", "White|OK"}, {lora(1), lora(3), lora(8), lora(9), lora(12)})
         Assert.Equal("White|20.46", Web7.Row(page, grid, 1, "7001")(3))
         Assert.Contains("style=""background-color:Red;""", Regex.Match(page, "<input[^>]*Button1[^>]*>").Value)
 
@@ -59,6 +59,15 @@ Public Class PageTests
             Assert.Contains(vbTab & "No Data" & vbTab, file)
             Assert.Matches("\t\r?\n\z", file)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub ALowBatteryWithNoExcursionTurnsTheAlarmRedAndShowsOnALoRaHumidityNodeInItsLimits()
+        Web7.Node(7021, "fine", "C", 10, 50, "Analog", "TALVITRA") : Web7.Reading(7021, 20, battery:=50)
+        Web7.Node(7022, "lorahum", "C", 185130, 200000, "LoRa Humidity", "TALVITRA", -1) : Web7.Reading(7022, 190000, battery:=10)
+        Dim page = W.Get("Default_TALVITRA.aspx")
+        Assert.Equal("Yellow|Low Battery", Web7.Row(page, "ctl00_ContentPlaceHolder1_GridGroupingControl_TALVITRA", 0, "lorahum")(12))
+        Assert.Matches("title=""Lower Battery""[^>]*background-color:Red;", Regex.Match(page, "<input[^>]*Button1[^>]*>").Value)
     End Sub
 
     <Fact>
@@ -132,6 +141,8 @@ Public Class PageTests
 
         page = W.PostBack("AlarmHistory_UPS.aspx", page, Change(P & "UPS_DropDownList", "U7", P & "Bank_DropDownList", "B1", P & "Battery_ListBox", "2", P & "Update_Button", "Update"))
         Assert.Equal({"|7210"}, Web7.Grid(page, grid).Skip(1).Select(Function(r) r(0)).ToArray())
+        Dim none = W.PostBack("AlarmHistory_UPS.aspx", page, Change(P & "Bank_DropDownList", "B1", P & "Battery_ListBox", Nothing, P & "Update_Button", "Update"))
+        Assert.Equal("", Web7.Text(none, "ErrorDisplay_Label"))
         Dim bad = W.PostBack("AlarmHistory_UPS.aspx", page, Change(P & "StartDT_TextBox", "13/45/2026", P & "Update_Button", "Update"))
         Assert.Equal("Please verify the input and try again.", Web7.Text(bad, "ErrorDisplay_Label"))
         Dim export = W.Post("AlarmHistory_UPS.aspx", page, Change(P & "Export_Button", "Export"))
@@ -188,6 +199,8 @@ Public Class PageTests
         Web7.Node(7001, "ok", "C", 10, 50, "Analog", "TALVITRA")
         Web7.Node(7003, "third", "C", 10, 50, "Analog", "TALVITRA")
         Web7.Node(7300, "freezer", "C", -30, -10, "Analog", "WFM")
+        ' 40 % / -10.0 C (14 F), 70 % / 30.0 C (86 F), excursion limits 3 and 5
+        Web7.Node(7008, "hum", "F", (-100 << 8) + 40, (300 << 8) + 70, "LoRa Humidity", "TALVITRA", -1, threshold:=(5 << 16) + 3)
         Const grid = "ctl00_ContentPlaceHolder1_GridGroupingControl_Nodeconfig"
         Dim page = W.Get("NodeConfig.aspx?DeviceDetail=WFM")
         Assert.Equal({"|Edit", "|NodeID", "|DeviceID", "|Description", "|SMSAlarm", "|DeviceDetail"}, Web7.Grid(page, grid)(0))
@@ -204,11 +217,13 @@ Public Class PageTests
         Dim line3 = lines.Single(Function(l) l.StartsWith("7003" & vbTab))
         Assert.StartsWith("7003" & vbTab & "third" & vbTab & "60" & vbTab & "C" & vbTab & "0" & vbTab & "100" & vbTab & "10" & vbTab & "50" & vbTab & "False", line3)
         Dim file = lines(0) & vbCrLf & lines.Single(Function(l) l.StartsWith("7001" & vbTab)).Replace(vbTab & "ok" & vbTab, vbTab & "edited" & vbTab) & vbCrLf &
-                   line3.Replace("7003", "7009") & vbCrLf
+                   line3.Replace("7003", "7009") & vbCrLf & lines.Single(Function(l) l.StartsWith("0/0/27/96" & vbTab)).Replace(vbTab & "hum" & vbTab, vbTab & "hum2" & vbTab) & vbCrLf
         page = W.Upload("NodeConfig.aspx?DeviceDetail=TALVITRA", page, Change(P & "FileImport_Button", "Import"), P & "FileUpload1", file)
         Assert.Equal("", Web7.Text(page, "ErrorDisplay_Label"))
         Assert.Equal("edited", Sql("SELECT Description FROM NodeSettings WHERE NodeID = 7001"))
         Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID = 7009 AND DeviceID = 7009 AND Description = 'third' AND SMSAlarm = @p0", False)))
+        Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM NodeSettings WHERE NodeID = 7008 AND DeviceID = 7008 AND Description = 'hum2' AND LCL = @p0 AND UCL = @p1 AND Excursion_Limit = @p2",
+                                 (-100 << 8) + 40, (300 << 8) + 70, (5 << 16) + 3)))
 
         Web7.Reading(7009, 1)
         page = W.PostBack("NodeConfig.aspx?DeviceDetail=TALVITRA", W.Get("NodeConfig.aspx?DeviceDetail=TALVITRA"), Change(P & "NodeIDTextBox", "7009", P & "Delete_Button", "Delete"))
