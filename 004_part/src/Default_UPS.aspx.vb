@@ -62,12 +62,12 @@ Partial Public Class Default_UPS
         ' it.
         NodeList = globalObject.GetNodeInfoListFromDB("UPS", "")
 
-        ' A missing or empty registry value keeps the default of 4. A non-numeric value makes CInt
-        ' throw.
-        If regkey.GetValue("NodeSampleIntervalCount") <> "" Then
+        ' A missing key, or a missing or empty registry value, keeps the default of 4. A
+        ' non-numeric value makes CInt throw.
+        If regkey IsNot Nothing AndAlso regkey.GetValue("NodeSampleIntervalCount") <> "" Then
             NodeSampleIntervalCount = CInt(regkey.GetValue("NodeSampleIntervalCount"))
         End If
-        regkey.Close()
+        If regkey IsNot Nothing Then regkey.Close()
 
         ' The lists and the first bind happen only on first load, so postbacks keep the user's
         ' selections.

@@ -242,6 +242,10 @@ Public Class admin
 
     Protected Sub Button7_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button7.Click
         Dim strBase As String = Path.GetFullPath("C:\TALVITRALog")
+        ' With no file chosen in the list there is nothing to show.
+        If ListBox1.SelectedItem Is Nothing Then
+            Return
+        End If
         Dim strPath As String = Path.GetFullPath(ListBox1.SelectedItem.Text)
 
         ' only files inside the log folder are shown
@@ -322,12 +326,12 @@ Public Class admin
             Next
 
             ' With nothing checked, TALVITRA/WTR is stored and checked so the site always has a device
-            ' type.
+            ' type. A TALVITRA/WTR the user checked stays checked for the default page below.
             If strDeviceType = "" Then
                 ' Not selected, set the default device type
                 strDeviceType = ";TALVITRA/WTR"
                 DeviceType_CheckBoxList.Items(0).Selected = True
-            Else
+            ElseIf Not strDeviceType.Contains("TALVITRA/WTR") Then
                 DeviceType_CheckBoxList.Items(0).Selected = False
             End If
 

@@ -139,6 +139,9 @@ Public Class PageTests
             Dim drawn = Enumerable.Range(0, bmp.Width \ 2).Any(Function(x) Enumerable.Range(0, bmp.Height \ 2).Any(Function(y) bmp.GetPixel(2 * x, 2 * y).ToArgb() = Color.SandyBrown.ToArgb()))
             Assert.True(drawn)
         End Using
+        ' a site ID that names another folder writes nothing
+        site.Client.GetStringAsync(Site004.Url & "Graph.aspx?CR=1&SID=1/../../x&NID=4103&FP=c:%5CWGRlog" & range).Wait()
+        Assert.False(IO.File.Exists(Path.Combine(Site004.Folder, "c:/x_4103.png")))
     End Sub
 
     ''' <summary>Above the compression limit (2000 points) a steady node is drawn with at most half its points; below it, each point.</summary>
@@ -161,6 +164,13 @@ Public Class PageTests
             Dim page = Body(site.PostBack("admin.aspx", New Dictionary(Of String, String) From {{"DeviceType_CheckBoxList$0", Nothing}, {"DeviceType_CheckBoxList$1", "WFM"}, {"DeviceType_CheckBoxList$3", "WBM"}}, "Update_Button"))
             Assert.Equal(";WFM;WBM", Sql("SELECT Modem_PhoneNum FROM SiteSettings"))
             Assert.Contains(">WBM<", page)
+            site.PostBack("admin.aspx", New Dictionary(Of String, String) From {{"DeviceType_CheckBoxList$0", "TALVITRA/WTR"}, {"DeviceType_CheckBoxList$1", Nothing}, {"DeviceType_CheckBoxList$3", "WBM"}}, "Update_Button")
+            Assert.Equal(";TALVITRA/WTR;WBM", Sql("SELECT Modem_PhoneNum FROM SiteSettings"))
+            ' the default page file (named c:\\wgrlog\\default.aspx, which Mono's path mapping can't open again): read by cat
+            Dim cat = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("sh", "-c ""cat " & Site004.Folder & "/*wgrlog*default.aspx""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Assert.Contains("Response.Redirect(""Default_TALVITRA.aspx"")", cat.StandardOutput.ReadToEnd())
+            ' the log viewer with no file chosen
+            Assert.Equal(Net.HttpStatusCode.OK, site.PostBack("admin.aspx", New Dictionary(Of String, String) From {{"ListBox1", Nothing}}, "Button7").StatusCode)
         Finally
             Sql("UPDATE SiteSettings SET Modem_PhoneNum = @p0", oldList)
         End Try
