@@ -62,6 +62,11 @@ namespace LoRa_IND_DeviceImporter
             RemoveSortCore();
         }
 
+        protected override void RemoveSortCore()
+        {
+            sortPropertyValue = null;
+        }
+
         protected void AddCustomCompare(string propertyName, Comparison<T> comparison)
         {
             _customComparisons.Add(propertyName, comparison);

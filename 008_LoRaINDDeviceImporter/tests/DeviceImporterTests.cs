@@ -73,11 +73,14 @@ public class DeviceImporterTests
                 onHeaderClick.Invoke(grid, new object[] { click });
                 onHeaderClick.Invoke(grid, new object[] { click });
                 moveUp();
+                var list = (SortableList<NodeSetting>)grid.DataSource;
+                try { bool sorted = ((System.ComponentModel.IBindingList)list).IsSorted; list.RemoveSort(); seen.Add(sorted + " then " + ((System.ComponentModel.IBindingList)list).IsSorted); }
+                catch (Exception ex) { seen.Add(ex.GetType().Name); }
                 updater.Close();
             };
             timer.Start();
             Field<Button>(form, "btnNodeSettings").PerformClick();
-            Assert.Equal(new[] { "8001/PSI,8002/PSI", "8001,8002 open", "8002,8001 open" }, seen);
+            Assert.Equal(new[] { "8001/PSI,8002/PSI", "8001,8002 open", "8002,8001 open", "True then False" }, seen);
         }
     }
 
