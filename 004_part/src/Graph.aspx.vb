@@ -177,11 +177,12 @@ Partial Public Class Graph
         AddNode(StartDate, EndDate)
 
         ' The site and node IDs are part of the file name, so they may not lead out of the folder.
-        If ("NodeReading_" & SiteID & "_" & NodeID & ".png").IndexOfAny(IO.Path.GetInvalidFileNameChars()) >= 0 Then
+        Dim file_name As String = "NodeReading_" & SiteID & "_" & NodeID & ".png"
+        If file_name.IndexOfAny(IO.Path.GetInvalidFileNameChars()) >= 0 Then
             ErrorDisplay_Label.Text = globalObject.Error_Message
             Exit Sub
         End If
-        Dim image_name As String = (FilePath & "\NodeReading_" & SiteID + "_" + NodeID & ".png")
+        Dim image_name As String = (FilePath & "\" & file_name)
         Chart1.SaveImage(image_name)
     End Sub
 

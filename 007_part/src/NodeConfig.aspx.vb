@@ -475,8 +475,9 @@ Partial Public Class NodeConfig
                     End If
 
                     ' LoRa IDs (NodeID and the DeviceID in column 12) arrive in slash-separated
-                    ' form. Four parts select the old scheme, and any other count selects the new one. The export and the grid choose the
-                    ' scheme differently, by whether NodeDetail contains "Mode".
+                    ' form. Four parts select the old scheme, and any other count selects the new
+                    ' one. The export and the grid choose the scheme differently, by whether
+                    ' NodeDetail contains "Mode".
                     If Fields(0).Contains("/") Then
                         ' check LoRa Zone - Node scheme
                         Dim FieldOptions As Integer = Fields(0).Split("/").Length
@@ -561,16 +562,18 @@ Partial Public Class NodeConfig
                     ' the low 16 bits. "0 / 0" is a stored 0.
                     If NodeConfigDetail.Contains("LoRa") AndAlso NodeConfigDetail.Contains("Humidity") Then
                         For Each c As Integer In {6, 7}
-                            If Fields(c).Contains("/") AndAlso Fields(c).Replace(" ", "") <> "0/0" Then
-                                Dim LimitTemp As Decimal = Val(Fields(c).Split("/")(1))
-                                If Not (Fields(3) = "C" Or Fields(3) = "°C") Then LimitTemp = (LimitTemp - CDec(32)) / 1.8
-                                Fields(c) = ((Decimal.ToInt32(Math.Round(LimitTemp * CDec(10), 0)) << 8) + CInt(Val(Fields(c).Split("/")(0)))).ToString()
-                            ElseIf Fields(c).Contains("/") Then
+                            Dim Pair() As String = Fields(c).Split("/")
+                            If Pair.Length > 1 AndAlso Fields(c).Replace(" ", "") = "0/0" Then
                                 Fields(c) = "0"
+                            ElseIf Pair.Length > 1 Then
+                                Dim LimitTemp As Decimal = Val(Pair(1))
+                                If Not (Fields(3) = "C" Or Fields(3) = "°C") Then LimitTemp = (LimitTemp - CDec(32)) / 1.8
+                                Fields(c) = ((Decimal.ToInt32(Math.Round(LimitTemp * CDec(10), 0)) << 8) + CInt(Val(Pair(0)))).ToString()
                             End If
                         Next
-                        If Fields(11).Contains("/") Then
-                            Fields(11) = ((CInt(Val(Fields(11).Split("/")(1))) << 16) + CInt(Val(Fields(11).Split("/")(0)))).ToString()
+                        Dim Limits() As String = Fields(11).Split("/")
+                        If Limits.Length > 1 Then
+                            Fields(11) = ((CInt(Val(Limits(1))) << 16) + CInt(Val(Limits(0)))).ToString()
                         End If
                     End If
 
